@@ -1,0 +1,171 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class frmEducatorSubjectMajor
+    Inherits System.Windows.Forms.Form
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    Public cd1Print As System.Windows.Forms.PrintDialog
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(frmEducatorSubjectMajor))
+        Me.cd1Print = New System.Windows.Forms.PrintDialog()
+        Me.GroupBox1 = New System.Windows.Forms.GroupBox()
+        Me.cmdPrevious = New System.Windows.Forms.Button()
+        Me.Label2 = New System.Windows.Forms.Label()
+        Me.Label1 = New System.Windows.Forms.Label()
+        Me.cmdPrintPage = New System.Windows.Forms.Button()
+        Me.cmdEducatorList = New System.Windows.Forms.Button()
+        Me.cmdNext = New System.Windows.Forms.Button()
+        Me.cmdSave = New System.Windows.Forms.Button()
+        Me.GroupBox2 = New System.Windows.Forms.GroupBox()
+        Me.gridQual = New AxFPSpread.AxvaSpread()
+        Me.GroupBox1.SuspendLayout()
+        Me.GroupBox2.SuspendLayout()
+        CType(Me.gridQual, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.SuspendLayout()
+        '
+        'GroupBox1
+        '
+        Me.GroupBox1.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+            Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
+        Me.GroupBox1.Controls.Add(Me.cmdPrevious)
+        Me.GroupBox1.Controls.Add(Me.Label2)
+        Me.GroupBox1.Controls.Add(Me.Label1)
+        Me.GroupBox1.Controls.Add(Me.cmdPrintPage)
+        Me.GroupBox1.Controls.Add(Me.cmdEducatorList)
+        Me.GroupBox1.Controls.Add(Me.cmdNext)
+        Me.GroupBox1.Controls.Add(Me.cmdSave)
+        Me.GroupBox1.Location = New System.Drawing.Point(658, 12)
+        Me.GroupBox1.Name = "GroupBox1"
+        Me.GroupBox1.Size = New System.Drawing.Size(134, 569)
+        Me.GroupBox1.TabIndex = 0
+        Me.GroupBox1.TabStop = False
+        '
+        'cmdPrevious
+        '
+        Me.cmdPrevious.Location = New System.Drawing.Point(8, 91)
+        Me.cmdPrevious.Name = "cmdPrevious"
+        Me.cmdPrevious.Size = New System.Drawing.Size(123, 23)
+        Me.cmdPrevious.TabIndex = 6
+        Me.cmdPrevious.Text = "Previous Page"
+        Me.cmdPrevious.UseVisualStyleBackColor = True
+        '
+        'Label2
+        '
+        Me.Label2.Location = New System.Drawing.Point(23, 374)
+        Me.Label2.Name = "Label2"
+        Me.Label2.Size = New System.Drawing.Size(97, 43)
+        Me.Label2.TabIndex = 5
+        Me.Label2.Text = "ENTER to move between cells on grids"
+        Me.Label2.TextAlign = System.Drawing.ContentAlignment.TopCenter
+        '
+        'Label1
+        '
+        Me.Label1.Location = New System.Drawing.Point(20, 316)
+        Me.Label1.Name = "Label1"
+        Me.Label1.Size = New System.Drawing.Size(100, 45)
+        Me.Label1.TabIndex = 4
+        Me.Label1.Text = "TAB button to move between controls"
+        Me.Label1.TextAlign = System.Drawing.ContentAlignment.TopCenter
+        '
+        'cmdPrintPage
+        '
+        Me.cmdPrintPage.Location = New System.Drawing.Point(8, 230)
+        Me.cmdPrintPage.Name = "cmdPrintPage"
+        Me.cmdPrintPage.Size = New System.Drawing.Size(123, 23)
+        Me.cmdPrintPage.TabIndex = 3
+        Me.cmdPrintPage.Text = "Print Page"
+        Me.cmdPrintPage.UseVisualStyleBackColor = True
+        '
+        'cmdEducatorList
+        '
+        Me.cmdEducatorList.Location = New System.Drawing.Point(8, 189)
+        Me.cmdEducatorList.Name = "cmdEducatorList"
+        Me.cmdEducatorList.Size = New System.Drawing.Size(123, 23)
+        Me.cmdEducatorList.TabIndex = 2
+        Me.cmdEducatorList.Text = "Staff List"
+        Me.cmdEducatorList.UseVisualStyleBackColor = True
+        '
+        'cmdNext
+        '
+        Me.cmdNext.Location = New System.Drawing.Point(8, 55)
+        Me.cmdNext.Name = "cmdNext"
+        Me.cmdNext.Size = New System.Drawing.Size(123, 23)
+        Me.cmdNext.TabIndex = 1
+        Me.cmdNext.Text = "Next Page"
+        Me.cmdNext.UseVisualStyleBackColor = True
+        '
+        'cmdSave
+        '
+        Me.cmdSave.Location = New System.Drawing.Point(8, 19)
+        Me.cmdSave.Name = "cmdSave"
+        Me.cmdSave.Size = New System.Drawing.Size(123, 23)
+        Me.cmdSave.TabIndex = 0
+        Me.cmdSave.Text = "Save"
+        Me.cmdSave.UseVisualStyleBackColor = True
+        '
+        'GroupBox2
+        '
+        Me.GroupBox2.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+            Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
+        Me.GroupBox2.Controls.Add(Me.gridQual)
+        Me.GroupBox2.Location = New System.Drawing.Point(12, 12)
+        Me.GroupBox2.Name = "GroupBox2"
+        Me.GroupBox2.Size = New System.Drawing.Size(640, 569)
+        Me.GroupBox2.TabIndex = 1
+        Me.GroupBox2.TabStop = False
+        '
+        'gridQual
+        '
+        Me.gridQual.Location = New System.Drawing.Point(6, 11)
+        Me.gridQual.Name = "gridQual"
+        Me.gridQual.OcxState = CType(resources.GetObject("gridQual.OcxState"), System.Windows.Forms.AxHost.State)
+        Me.gridQual.Size = New System.Drawing.Size(628, 552)
+        Me.gridQual.TabIndex = 0
+        '
+        'frmEducatorSubjectMajor
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.AutoSize = True
+        Me.ClientSize = New System.Drawing.Size(805, 590)
+        Me.Controls.Add(Me.GroupBox2)
+        Me.Controls.Add(Me.GroupBox1)
+        Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
+        Me.MinimumSize = New System.Drawing.Size(821, 629)
+        Me.Name = "frmEducatorSubjectMajor"
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
+        Me.Text = "3. EDUCATOR INFORMATION"
+        Me.GroupBox1.ResumeLayout(False)
+        Me.GroupBox2.ResumeLayout(False)
+        CType(Me.gridQual, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.ResumeLayout(False)
+
+    End Sub
+    Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
+    Friend WithEvents GroupBox2 As System.Windows.Forms.GroupBox
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents cmdPrintPage As System.Windows.Forms.Button
+    Friend WithEvents cmdEducatorList As System.Windows.Forms.Button
+    Friend WithEvents cmdNext As System.Windows.Forms.Button
+    Friend WithEvents cmdSave As System.Windows.Forms.Button
+    Friend WithEvents gridQual As AxFPSpread.AxvaSpread
+    Friend WithEvents cmdPrevious As System.Windows.Forms.Button
+End Class
