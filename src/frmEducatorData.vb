@@ -128,7 +128,7 @@ Public Class frmEducatorData
     Private Sub cmdPrintPage_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdPrintPage.Click
         Dim dr As DialogResult
         Try
-            Dim myPrintdoc As New Printing.PrintDocument
+            Dim myPrintdoc As New System.Drawing.Printing.PrintDocument
             Dim myPrintDialog As New PrintDialog
             myPrintDialog.Document = myPrintdoc
 
@@ -325,7 +325,7 @@ Public Class frmEducatorData
     Public Sub Printgrid()
         Dim dr As DialogResult
         Try
-            Dim myPrintdoc As New Printing.PrintDocument
+            Dim myPrintdoc As New System.Drawing.Printing.PrintDocument
             Dim myPrintDialog As New PrintDialog
             myPrintDialog.Document = myPrintdoc
 

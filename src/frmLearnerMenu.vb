@@ -1,0 +1,3 @@
+Public Class frmLearnerMenu
+    Inherits System.Windows.Forms.Form
+End Class
