@@ -37,3 +37,21 @@ Public NotInheritable Class Dialogs
         poll.Dispose()
     End Sub
 End Class
+
+Public Module TestDatabase
+    ''' <summary>Makes a new survey database from the program's schema script, in a folder of its own, and points
+    ''' the program at it, as Select Database does.</summary>
+    Public Function FreshDatabase() As String
+        Dim folder = IO.Path.Combine(IO.Path.GetTempPath(), "obvirel-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(folder)
+        Dim path = IO.Path.Combine(folder, "AnnualSurveyPRIRIFEN2021.mdb")
+        Dim script = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AnnualSurveyPRIRIFEN2021.sql")
+        Dim info As New ProcessStartInfo("sqlite3", """" & path & """ "".read '" & script & "'""") With {.UseShellExecute = False}
+        Using sqlite = Process.Start(info)
+            sqlite.WaitForExit()
+            If sqlite.ExitCode <> 0 Then Throw New InvalidOperationException("sqlite3 failed on " & script)
+        End Using
+        Global.ObviRel.ModDatabaseConnection.vDBpath = path
+        Return path
+    End Function
+End Module
