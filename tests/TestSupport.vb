@@ -1,16 +1,17 @@
 ' Test helpers: answer the program's message boxes as a user would, and keep their texts.
 Imports System.Reflection
 
-''' <summary>While alive, closes each message box the program shows, with the next queued answer (OK when
-''' none is queued), and keeps its text in Messages.</summary>
+''' <summary>While alive, closes each message box, input box or print dialog the program shows, with the next queued
+''' answer (a DialogResult, or a String typed into an input box; OK when none is queued), and keeps its text in
+''' Messages.</summary>
 Public NotInheritable Class Dialogs
     Implements IDisposable
 
     Public ReadOnly Messages As New List(Of String)
-    Private ReadOnly answers As New Queue(Of DialogResult)
+    Private ReadOnly answers As New Queue(Of Object)
     Private WithEvents poll As New Timer With {.Interval = 20}
 
-    Public Sub New(ParamArray replies() As DialogResult)
+    Public Sub New(ParamArray replies() As Object)
         For Each reply In replies
             answers.Enqueue(reply)
         Next
@@ -19,9 +20,16 @@ Public NotInheritable Class Dialogs
 
     Private Sub poll_Tick(sender As Object, e As EventArgs) Handles poll.Tick
         For Each box As Form In Application.OpenForms.Cast(Of Form).ToList()
-            If box.GetType().Name = "MessageBoxForm" AndAlso box.Visible AndAlso box.DialogResult = DialogResult.None Then
-                Messages.Add(CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)))
-                box.DialogResult = If(answers.Count > 0, answers.Dequeue(), DialogResult.OK)
+            If box.Modal AndAlso box.Visible AndAlso box.DialogResult = DialogResult.None AndAlso
+                    box.GetType().Assembly IsNot GetType(Global.ObviRel.frmSelectDatabase).Assembly Then
+                Dim text = box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                Messages.Add(If(text Is Nothing, box.Text, CStr(text.GetValue(box))))
+                Dim answer = If(answers.Count > 0, answers.Dequeue(), DialogResult.OK)
+                If TypeOf answer Is String Then
+                    box.Controls.OfType(Of TextBox)().First().Text = answer
+                    answer = DialogResult.OK
+                End If
+                box.DialogResult = answer
             End If
         Next
     End Sub
