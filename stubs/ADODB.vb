@@ -142,7 +142,7 @@ Namespace Global.ADODB
                 cmd.CommandText = sql
                 If values IsNot Nothing Then
                     For Each v In values
-                        cmd.Parameters.Add(New SqliteParameter With {.Value = Stored(v)})
+                        cmd.Parameters.Add(New SqliteParameter With {.Value = v})
                     Next
                 End If
                 Using reader = cmd.ExecuteReader()
@@ -164,12 +164,6 @@ Namespace Global.ADODB
                 parts(i) = Regex.Replace(s, "(?<![\w.])(\d+(?:\.\d+)?)(?=[a-z_])", "$1 ", RegexOptions.IgnoreCase)
             Next
             Return String.Concat(parts)
-        End Function
-
-        ''' <summary>A value as SQLite keeps it: True and False as 1 and 0 (so SQL's true/false match), Nothing as Null.</summary>
-        Friend Shared Function Stored(v As Object) As Object
-            If TypeOf v Is Boolean Then Return If(CBool(v), 1, 0)
-            Return If(v, DBNull.Value)
         End Function
     End Class
 
@@ -196,7 +190,8 @@ Namespace Global.ADODB
         End Sub
 
         ''' <summary>Keeps every row the reader gives. Columns without a name of their own (an unnamed sum(…))
-        ''' are called Expr1000, Expr1001, … by their place, as Jet called them; Yes/No columns give Booleans.</summary>
+        ''' are called Expr1000, Expr1001, … by their place, as Jet called them. Mono.Data.Sqlite gives BOOLEAN columns as
+        ''' Booleans and binds True as 1, which SQL's true matches.</summary>
         Friend Sub Load(conn As Connection, table As String, reader As SqliteDataReader)
             Close()
             Me.conn = conn
@@ -210,7 +205,6 @@ Namespace Global.ADODB
                 Dim row(names.Count - 1) As Object
                 For i = 0 To row.Length - 1
                     row(i) = reader.GetValue(i + first)
-                    If reader.GetDataTypeName(i + first).ToUpperInvariant() = "BOOLEAN" AndAlso Not IsDBNull(row(i)) Then row(i) = CBool(row(i))
                 Next
                 rows.Add(row)
                 rowids.Add(If(first = 1, reader.GetValue(0), Nothing))
