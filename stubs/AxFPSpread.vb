@@ -1028,7 +1028,7 @@ Namespace Global.AxFPSpread
             RaiseEvent KeyPressEvent(Me, New _DSpreadEvents_KeyPressEvent(CShort(AscW(e.KeyChar))))
         End Sub
 
-        Private Sub chooser_SelectionChangeCommitted(sender As Object, e As EventArgs) Handles chooser.SelectionChangeCommitted
+        Private Sub chooser_SelectedIndexChanged(sender As Object, e As EventArgs) Handles chooser.SelectedIndexChanged
             If quiet OrElse Not editing Then Return
             Store(At(editCol, editRow), chooser.SelectedItem)
             Changed()
