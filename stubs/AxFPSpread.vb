@@ -804,7 +804,7 @@ Namespace Global.AxFPSpread
         ' ---- The user: keys, mouse, editing ----
 
         Private Function Editable(cell As Cell) As Boolean
-            Return cell IsNot Nothing AndAlso Not cell.Locked AndAlso cell.Kind <> "label" AndAlso cell.Kind <> "sum"
+            Return cell IsNot Nothing AndAlso Not isList AndAlso Not cell.Locked AndAlso cell.Kind <> "label" AndAlso cell.Kind <> "sum"
         End Function
 
         Protected Overrides Function IsInputKey(keyData As Keys) As Boolean
