@@ -243,7 +243,6 @@ Namespace Global.AxFPSpread
                     proto.Max = CDbl(kind(1))
                 End If
             End If
-            If proto.Kind = "dec" Then proto.Min = Double.MinValue
             i += 1
             Do While proto.Kind = "sum" AndAlso axis(i)
                 If words(i)(0) = "c"c Then proto.SumCols = words(i).Substring(1) Else proto.SumRows = words(i).Substring(1)
@@ -582,11 +581,9 @@ Namespace Global.AxFPSpread
             Dim page = ClientSize.Height - headH
             vbar.Visible = total > page
             If Not vbar.Visible Then vbar.Value = 0
-            Dim fit = Math.Max(1, page \ lineH - 1)
-            vbar.LargeChange = fit
+            vbar.LargeChange = Math.Max(1, page \ lineH - 1)
             vbar.Maximum = Math.Max(0, shown.Count - 1)
-            Dim widthSum = colW.Sum()
-            hbar.Visible = widthSum > ClientSize.Width - headW - If(vbar.Visible, vbar.Width, 0)
+            hbar.Visible = colW.Sum() > ClientSize.Width - headW - If(vbar.Visible, vbar.Width, 0)
             hbar.LargeChange = 1
             hbar.Maximum = Math.Max(0, maxCols - 1)
             If Not hbar.Visible Then hbar.Value = 0
