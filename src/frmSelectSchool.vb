@@ -52,6 +52,7 @@ Public Class frmSelectSchool
         If txtSearch.Text = "" Then
             ' With no search text, no search is made and the grid is left as it is.
             Call modExtendedMsgBox.UserMessage("Please enter the search text.")
+            Exit Sub
         ElseIf optEMIS.Checked = True Then 'Check if the EMIS radio buttons is checked
             ' Clear the txt school name textbox
             txtSchoolName.Text = ""

@@ -26,7 +26,9 @@ Public NotInheritable Class Dialogs
                 Messages.Add(If(text Is Nothing, box.Text, CStr(text.GetValue(box))))
                 Dim answer = If(answers.Count > 0, answers.Dequeue(), DialogResult.OK)
                 If TypeOf answer Is String Then
-                    box.Controls.OfType(Of TextBox)().First().Text = answer
+                    box.Controls.OfType(Of TextBox)().Cast(Of Control).Concat(box.Controls.OfType(Of ComboBox)().Where(
+                        Function(c) c.DropDownStyle <> ComboBoxStyle.DropDownList)).First().Text = answer
+                    If box.AcceptButton IsNot Nothing Then box.AcceptButton.PerformClick() : Continue For
                     answer = DialogResult.OK
                 End If
                 box.DialogResult = answer
@@ -62,4 +64,58 @@ Public Module TestDatabase
         Global.ObviRel.ModDatabaseConnection.vDBpath = path
         Return path
     End Function
+End Module
+
+''' <summary>The program started as a user starts it, and what a user does on its grids.</summary>
+Public Module Session
+    ''' <summary>Select Database on a fresh survey database for Gauteng (province 7), Continue, and the login as
+    ''' Administrator; gives the main menu. The rows are put into the database first.</summary>
+    Public Function StartAsAdministrator(ParamArray rows() As String) As Global.ObviRel.frmSelectSchool
+        Dim path = FreshDatabase()
+        Dim db As New ADODB.Connection
+        db.Properties("Data Source").Value = path
+        db.Open()
+        For Each row In rows
+            db.Execute(row)
+        Next
+        db.Close()
+        Dim forms = Global.ObviRel.My.MyProject.Forms
+        forms.frmSelectDatabase.Show()
+        forms.frmSelectDatabase.txtPath.Text = path
+        forms.frmSelectDatabase.cboProvCD.SelectedIndex = 6
+        forms.frmSelectDatabase.cmdStart.PerformClick()
+        forms.frmPasswordExisting.txtUser.Text = "Administrator"
+        forms.frmPasswordExisting.txtUserPassword.Text = "admin"
+        forms.frmPasswordExisting.cmdOk.PerformClick()
+        Return forms.frmSelectSchool
+    End Function
+
+    ''' <summary>Closes every form the test left open, without ending the test run.</summary>
+    Public Sub CloseAll()
+        Global.ObviRel.modCentralRoutines.closeApplicationFlag = False
+        For Each open As Form In Application.OpenForms.Cast(Of Form).ToList()
+            open.Dispose()
+        Next
+        Global.ObviRel.modCentralRoutines.closeApplicationFlag = True
+    End Sub
+
+    Private Function Inside(grid As Object, name As String, ParamArray args() As Object) As Object
+        Return grid.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, args)
+    End Function
+
+    ''' <summary>A user's click on a shown cell.</summary>
+    Public Sub ClickCell(grid As AxFPSpread.AxvaSpread, col As Integer, row As Integer)
+        Dim box As Drawing.Rectangle = Inside(grid, "CellBox", col, row)
+        Dim at As New MouseEventArgs(MouseButtons.Left, 1, box.X + box.Width \ 2, box.Y + box.Height \ 2, 0)
+        Inside(grid, "OnMouseDown", at)
+        Inside(grid, "OnMouseClick", at)
+    End Sub
+
+    ''' <summary>A user typing text into a cell, which the grid reports as the user's edit.</summary>
+    Public Sub TypeInto(grid As AxFPSpread.AxvaSpread, col As Integer, row As Integer, text As String)
+        grid.SetActiveCell(col, row)
+        Inside(grid, "OnKeyPress", New KeyPressEventArgs(text(0)))
+        Dim editor As TextBox = grid.GetType().GetField("_editor", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(grid)
+        editor.Text = text
+    End Sub
 End Module
