@@ -175,7 +175,6 @@ Partial Class frmSelectSchool
         Me.Button2.TabIndex = 6
         Me.Button2.Text = "Annexure B"
         Me.Button2.UseVisualStyleBackColor = True
-        Me.Button2.Visible = False
         '
         'cmdMenu5
         '
