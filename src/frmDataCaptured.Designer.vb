@@ -88,7 +88,6 @@ Partial Class frmDataCaptured
         Me.txtLearnerEnrol.Name = "txtLearnerEnrol"
         Me.txtLearnerEnrol.Size = New System.Drawing.Size(68, 20)
         Me.txtLearnerEnrol.TabIndex = 4
-        Me.txtLearnerEnrol.Visible = False
         '
         'txtGeneral
         '
@@ -116,7 +115,6 @@ Partial Class frmDataCaptured
         Me.Label2.Size = New System.Drawing.Size(120, 13)
         Me.Label2.TabIndex = 1
         Me.Label2.Text = "Student Enrolment Data"
-        Me.Label2.Visible = False
         '
         'Label1
         '
@@ -164,7 +162,6 @@ Partial Class frmDataCaptured
         Me.optLearnerEnrollment.TabStop = True
         Me.optLearnerEnrollment.Text = "Student Enrolment Data capture"
         Me.optLearnerEnrollment.UseVisualStyleBackColor = True
-        Me.optLearnerEnrollment.Visible = False
         '
         'optGen
         '

@@ -206,7 +206,6 @@ Partial Class frmSelectSchool
         Me.cmdMenu3.TabIndex = 3
         Me.cmdMenu3.Text = "Student Information"
         Me.cmdMenu3.UseVisualStyleBackColor = True
-        Me.cmdMenu3.Visible = False
         '
         'cmdMenu2
         '
