@@ -65,7 +65,7 @@ Module modCentralRoutines
         Rs.Open("SELECT tbl_Learner_Enrolled.NatEmis,  Sum(tbl_Learner_Enrolled.Quantity) AS Total, tbl_Learner_Enrolled.LevelCD FROM tbl_Learner_Enrolled where natemis = " & gEmisnumber & " and CaptureCD = " & gcaptureCD & " and DataYear =" & gYear & " GROUP BY tbl_Learner_Enrolled.NatEmis,  tbl_Learner_Enrolled.LevelCD", cn)
         If Rs.EOF Then
             UserMessage("You cannot continue as you have not entered your control totals in Question 2.3")
-            For Each ctl As Windows.Forms.Control In frm.Controls
+            For Each ctl As Windows.Forms.Control In frm.Controls.Find("cmdSave", True)
                 If ctl.Name = "cmdSave" Then
                     ctl.Enabled = False
                     Exit For
