@@ -19,6 +19,7 @@ Public Class frmLearnerInfo10
         ' The flag is cleared first so the closing handler, if raised, does not end the
         ' application; the form is disposed only when CheckSaveButton returns True.
         If CheckSaveButton(cmdSave, Me) = True Then
+            frmSelectSchool.Show()
             Me.Dispose()
         End If
     End Sub
@@ -86,10 +87,9 @@ Public Class frmLearnerInfo10
 
         ' check is total has been entered
         Dim Total As Object = Nothing
-        ' Column 7, row 3 is a marker cell. GetPlacement sets it to 1 when saved placement rows
-        ' exist and to empty when none do. Saving stops only when it returns nothing.
+        ' Column 7, row 3 totals the placement figures. Saving stops while it is blank or 0.
         gridPlacement.GetText(7, 3, Total)
-        If Total Is Nothing Then
+        If Total Is Nothing OrElse Val(Total) = 0 Then
             If Val(Total) = 0 Then
                 UserMessage("Please complete Question 3.14 to continue")
                 Exit Sub
