@@ -1,0 +1,382 @@
+' Issue 7, jobs J83-J99: the student section reached from the main menu, the learner menu, the learner pages
+' through the forms, and the audits their saves rest on.
+Imports System.Reflection
+Imports AxFPSpread
+Imports ObviRel.My.MyProject
+
+Public Class LearnerTests
+    Implements IDisposable
+
+    Private Const Emis = 101000001.0
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Global.ObviRel.modCentralRoutines.closeApplicationFlag = False
+        For Each open As Form In Application.OpenForms.Cast(Of Form).ToList()
+            open.Dispose()
+        Next
+        Global.ObviRel.modCentralRoutines.closeApplicationFlag = True
+    End Sub
+
+    ''' <summary>Runs SQL on the survey database with values for its ? marks; gives the first value read, if any.</summary>
+    Private Shared Function Db(sql As String, ParamArray values() As Object) As Object
+        Dim cn As New ADODB.Connection
+        cn.Properties("Data Source").Value = Global.ObviRel.ModDatabaseConnection.vDBpath
+        cn.Open()
+        Try
+            Dim rs = New ADODB.Command With {.ActiveConnection = cn, .CommandText = sql}.Execute(Nothing, values)
+            Return If(rs.EOF, Nothing, rs.Fields(0).Value)
+        Finally
+            cn.Close()
+        End Try
+    End Function
+
+    ''' <summary>From the start to the learner menu: a fresh database holding one CLC centre, Select Database, the
+    ''' login as Administrator, and Student Information on the main menu.</summary>
+    Private Shared Function LearnerMenu() As Global.ObviRel.frmLearnerMenu
+        Dim path = FreshDatabase()
+        Db("insert into tbl_General_Information(NatEMIS, ProvinceCD, Centres_Name, CentreType) values (?, 1, 'Test centre', 1)", Emis)
+        Forms.frmSelectDatabase.Show()
+        Forms.frmSelectDatabase.txtPath.Text = path
+        Forms.frmSelectDatabase.cboProvCD.SelectedIndex = 0
+        Forms.frmSelectDatabase.cmdStart.PerformClick()
+        Forms.frmPasswordExisting.txtUser.Text = "Administrator"
+        Forms.frmPasswordExisting.txtUserPassword.Text = "admin"
+        Forms.frmPasswordExisting.cmdOk.PerformClick()
+        Forms.frmSelectSchool.cmdMenu3.PerformClick()
+        Return Forms.frmLearnerMenu
+    End Function
+
+    ''' <summary>A key the user types on cell (col,row) of the grid.</summary>
+    Private Shared Sub Type(grid As AxvaSpread, col As Integer, row As Integer, key As Char)
+        grid.SetActiveCell(col, row)
+        GetType(Control).GetMethod("OnKeyPress", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New KeyPressEventArgs(key)})
+    End Sub
+
+    ''' <summary>Sets cells as the user types them, given in threes: col, row, value.</summary>
+    Private Shared Sub Fill(grid As AxvaSpread, ParamArray cells() As Object)
+        For i = 0 To cells.Length - 1 Step 3
+            grid.SetText(CInt(cells(i)), CInt(cells(i + 1)), cells(i + 2))
+        Next
+    End Sub
+
+    ''' <summary>The 2.3 control totals and 2.4 citizenship entered on the first learner page and saved: level 1 has 3
+    ''' male and 2 female students, level 9 has 1 and 1, level 10 has 1 and 0, levels 2 to 8 are not applicable; all
+    ''' are South African.</summary>
+    Private Shared Function ControlTotals() As Global.ObviRel.frmLearnerInfo2
+        LearnerMenu().cmdEnrolment.PerformClick()
+        Dim page = Forms.frmLearnerInfo2
+        For c = 3 To 9
+            Type(page.gridEnrolment, c, 9, "x"c)
+        Next
+        Fill(page.gridEnrolment, 2, 10, 3, 2, 11, 2, 10, 10, 1, 10, 11, 1, 11, 10, 1, 11, 11, 0)
+        Fill(page.gridEnrolment, 4, 18, 3, 4, 19, 2, 12, 18, 1, 12, 19, 1, 13, 18, 1, 13, 19, 0)
+        page.cmdSave.PerformClick()
+        Return page
+    End Function
+
+    ''' <summary>Back to the main menu from a page with its Menu button, and Student Information again.</summary>
+    Private Shared Function BackToLearnerMenu(menu As Button) As Global.ObviRel.frmLearnerMenu
+        menu.PerformClick()
+        Forms.frmSelectSchool.cmdMenu3.PerformClick()
+        Return Forms.frmLearnerMenu
+    End Function
+
+    <Fact>
+    Public Sub ControlTotalsAndCitizenshipSaveOnlyWhenEveryLevelIsAnsweredAndTheyAgree()
+        Using d As New Dialogs
+            LearnerMenu().cmdEnrolment.PerformClick()
+            Dim page = Forms.frmLearnerInfo2
+            Fill(page.gridEnrolment, 2, 10, 3, 2, 11, 2, 4, 18, 3, 4, 19, 2)
+            page.cmdSave.PerformClick()
+            Assert.Equal("You must enter headcount data or mark the grade/level as Not Applicable for LANMERO Sub-Level 2 before you can save.", d.Last)
+            For c = 3 To 11
+                Type(page.gridEnrolment, c, 9, "x"c)
+            Next
+            Fill(page.gridEnrolment, 4, 18, 2)
+            page.cmdSave.PerformClick()
+            Assert.Equal("THE SUM OF THE TOTALS OF 2.4.1 AND 2.4.2 MUST EQUAL THE TOTALS FROM 2.3", d.Last)
+            Assert.Equal(0L, Db("select count(*) from tbl_Learner_Enrolled"))
+            Fill(page.gridEnrolment, 4, 25, 1)
+            page.cmdSave.PerformClick()
+            Assert.Equal(2, d.Messages.Count)
+            Assert.Equal(System.Drawing.SystemColors.Control, page.cmdSave.BackColor)
+        End Using
+        Assert.Equal(5L, Db("select sum(Quantity) from tbl_Learner_Enrolled where NatEMIS = ?", Emis))
+        Assert.Equal(9L, Db("select count(*) from tbl_Levels_Offered where Answer = 2"))
+        Assert.Equal(1L, Db("select sum(Quantity) from tbl_Learner_Enrolled_Citizenship where CitezenshipCD = 2"))
+    End Sub
+
+    <Fact>
+    Public Sub EnrolmentViewCountsTheCentresWithControlTotals()
+        BackToLearnerMenu(ControlTotals().cmdMenu).cmdMenu.PerformClick()
+        Forms.frmSelectSchool.cmdAdministration.PerformClick()
+        Dim view = Forms.frmDataCaptured
+        Assert.True(view.optLearnerEnrollment.Visible)
+        Assert.Equal("1", view.txtLearnerEnrol.Text)
+        view.optLearnerEnrollment.Checked = True
+        Dim total As Object = Nothing
+        view.gridschools.GetText(3, 1, total)
+        Assert.Equal(8.0, total)
+    End Sub
+
+    ''' <summary>Saves a page with figures that do not balance with 2.3 (its message, nothing written), then with the
+    ''' rest entered too (no message; the table holds the figures' total).</summary>
+    Private Shared Sub SavesOnlyWhenBalanced(save As Button, grid As AxvaSpread, table As String, total As Double, message As String, bad As Object(), rest As Object())
+        Using d As New Dialogs
+            Fill(grid, bad)
+            save.PerformClick()
+            Assert.Equal(message, d.Last)
+            Assert.Equal(0L, Db("select count(*) from " & table))
+            Fill(grid, rest)
+            save.PerformClick()
+            Assert.Equal(1, d.Messages.Count)
+        End Using
+        Assert.Equal(total, CDbl(Db("select sum(Quantity) from " & table & " where NatEMIS = ?", Emis)))
+    End Sub
+
+    Private Const NotBalanced = "does not balance with the headcount total for this level entered in Question 2.3" & vbCrLf & "You cannot save your data unless your totals balance."
+
+    <Fact>
+    Public Sub RaceBalancesWithEachLevel()
+        BackToLearnerMenu(ControlTotals().cmdMenu).cmdRace.PerformClick()
+        Dim page = Forms.frmLearnerInfo2_1
+        SavesOnlyWhenBalanced(page.cmdSave, page.gridRace, "tbl_Learner_Race", 8, "Your total " & NotBalanced,
+                              {3, 6, 3, 3, 7, 2, 11, 6, 1, 11, 7, 1}, {12, 6, 1})
+    End Sub
+
+    <Fact>
+    Public Sub AgesBalanceWithTheMaleAndFemaleTotals()
+        BackToLearnerMenu(ControlTotals().cmdMenu).cmdAgeMale.PerformClick()
+        Dim males = Forms.frmLearnerInfo3
+        SavesOnlyWhenBalanced(males.cmdSave, males.gridAge, "tbl_Learner_AgeEnrolment", 5, "THE TOTALS FOR TABLE 3.2.1 MUST EQUAL THE TOTAL OF MALES IN ROW 2.3.1 IN TABLE 2.3",
+                              {2, 7, 3, 10, 10, 1}, {11, 20, 1})
+        males.cmdNext.PerformClick()
+        Dim females = Forms.frmLearnerInfo4
+        Using d As New Dialogs
+            Fill(females.gridAge, 2, 8, 2)
+            females.cmdSave.PerformClick()
+            Assert.Equal("THE TOTALS FOR TABLE 3.2.2 MUST EQUAL THE TOTAL OF FEMALES IN ROW 2.3.2 IN TABLE 2.3", d.Last)
+            Fill(females.gridAge, 10, 9, 1)
+            females.cmdSave.PerformClick()
+            Assert.Equal(1, d.Messages.Count)
+        End Using
+        Assert.Equal(8.0, CDbl(Db("select sum(Quantity) from tbl_Learner_AgeEnrolment")))
+    End Sub
+
+    <Fact>
+    Public Sub HomeLanguageBalancesWithEachLevel()
+        BackToLearnerMenu(ControlTotals().cmdMenu).cmdLanguage.PerformClick()
+        Dim page = Forms.frmLearnerInfo6
+        SavesOnlyWhenBalanced(page.cmdSave, page.gridHomeLang, "tbl_Learner_Language", 8, "Your total in Column LANMERO Sub-Level 1 " & NotBalanced,
+                              {2, 6, 4}, {2, 6, 5, 10, 7, 2, 11, 18, 1})
+    End Sub
+
+    <Fact>
+    Public Sub OccupationalQualificationsBalanceWithLevel9AndKeepTheirNqfField()
+        BackToLearnerMenu(ControlTotals().cmdMenu).cmdQualification.PerformClick()
+        Dim page = Forms.frmLearnerInfo7
+        SavesOnlyWhenBalanced(page.cmdSave, page.gridQualification, "tbl_OccupationalQualifications", 2,
+                              "Your total does not balance with the headcount total for these levels entered in Question 2.3" & vbCrLf & "You cannot save your data unless your totals balance.",
+                              {2, 6, 123, 3, 6, "Welding", 4, 6, 4, 5, 6, 2, 6, 6, 1}, {6, 6, 2})
+        Assert.Equal(5L, Db("select NQF_Field from tbl_OccupationalQualifications"))
+        BackToLearnerMenu(page.cmdMenu).cmdQualification.PerformClick()
+        Dim field As Object = Nothing
+        Forms.frmLearnerInfo7.gridQualification.GetText(4, 6, field)
+        Assert.Equal("5", field)
+    End Sub
+
+    <Fact>
+    Public Sub SkillsProgrammesBalanceWithLevel10()
+        BackToLearnerMenu(ControlTotals().cmdMenu).cmdProgram.PerformClick()
+        Dim page = Forms.frmLearnerInfo7_2
+        SavesOnlyWhenBalanced(page.cmdSave, page.gridProgram, "tbl_LearningProgramme", 1,
+                              "Your total does not balance with the headcount total for these levels entered in Question 2.3" & vbCrLf & "You cannot save your data unless your totals balance.",
+                              {2, 6, "Sewing", 5, 6, "Basic", 10, 6, 6, 12, 6, 2}, {12, 6, 1})
+        Using d As New Dialogs
+            BackToLearnerMenu(page.cmdMenu).cmdProgram.PerformClick()
+            Assert.Empty(d.Messages)
+        End Using
+        Dim name As Object = Nothing
+        Forms.frmLearnerInfo7_2.gridProgram.GetText(2, 6, name)
+        Assert.Equal("Sewing", name)
+    End Sub
+
+    <Fact>
+    Public Sub EmploymentStatusBalancesWithEachLevel()
+        BackToLearnerMenu(ControlTotals().cmdMenu).cmdFirstTime.PerformClick()
+        Dim page = Forms.frmLearnerInfo7_3
+        SavesOnlyWhenBalanced(page.cmdSave, page.gridFirstTimeEnrolment, "tbl_Learner_EmploymentStatus", 8, "Your total for table 3.9 " & NotBalanced,
+                              {2, 6, 1, 3, 13, 3, 3, 14, 2, 11, 15, 1, 11, 16, 1}, {12, 21, 1})
+        Assert.Equal(1L, Db("select sum(Quantity) from tbl_Learner_FirstTime_Enrolment"))
+    End Sub
+
+    <Fact>
+    Public Sub PlacementSavesOnceItsFiguresAreEntered()
+        BackToLearnerMenu(ControlTotals().cmdMenu).cmdPlacement.PerformClick()
+        Dim page = Forms.frmLearnerInfo10
+        SavesOnlyWhenBalanced(page.cmdSave, page.gridPlacement, "tbl_Learner_Placement_Test", 2, "Please complete Question 3.14 to continue",
+                              {4, 28, 1}, {3, 6, 2})
+        Assert.Equal(1L, Db("select sum(Quantity) from tbl_Learner_OrdinarySchools"))
+    End Sub
+
+    <Theory>
+    <InlineData("cmdPromotedMale", "gridpromoted", 2, 7, "tbl_Learner_AgePromotion")>
+    <InlineData("cmdPromotedFemale", "gridpromoted", 2, 49, "tbl_Learner_AgePromotion")>
+    <InlineData("cmdSNEMale", "gridSNE", 10, 5, "tbl_Learner_Disability")>
+    <InlineData("cmdSNEFemale", "gridSNE", 11, 21, "tbl_Learner_Disability")>
+    <InlineData("cmdLearningLanguage", "gridLearningProgramme", 3, 27, "tbl_Learner_LearningLanguage")>
+    <InlineData("cmdLearningProgramme", "gridLearningProgramme", 2, 21, "tbl_Learner_LearningProgramme")>
+    <InlineData("cmdRepeating", "gridRepeating", 3, 24, "tbl_Learner_Success")>
+    Public Sub PagesWithoutAnAuditSaveTheirFigures(button As String, grid As String, col As Integer, row As Integer, table As String)
+        CType(BackToLearnerMenu(ControlTotals().cmdMenu).Controls.Find(button, True)(0), Button).PerformClick()
+        Dim page = Application.OpenForms.Cast(Of Form).Last()
+        CType(page.Controls.Find(grid, True)(0), AxvaSpread).SetText(col, row, 4)
+        CType(page.Controls.Find("cmdSave", True)(0), Button).PerformClick()
+        Assert.Equal(4.0, CDbl(Db("select sum(Quantity) from " & table & " where NatEMIS = ?", Emis)))
+    End Sub
+
+    Private Shared ReadOnly Chain As String() = {"frmLearnerInfo2", "frmLearnerInfo2_1", "frmLearnerInfo3", "frmLearnerInfo4", "frmLearnerInfo5", "frmLearnerInfo5_2",
+        "frmLearnerInfo6", "frmLearnerInfo7", "frmLearnerInfo7_2", "frmLearnerInfo7_3", "frmSNELearners", "frmSNELearners2", "frmLearnerInfo9",
+        "frmLearnerInfo9_1", "frmLearnerInfo10", "frmLearnerInfo11_2"}
+
+    Private Shared Function Shown() As Form
+        Return Application.OpenForms.Cast(Of Form).Last(Function(f) f.Visible)
+    End Function
+
+    Private Shared Function Press(form As Form, button As String) As Form
+        CType(form.Controls.Find(button, True)(0), Button).PerformClick()
+        Return Shown()
+    End Function
+
+    <Fact>
+    Public Sub LearnerMenuOpensEachPageInChainOrderAndEachPagesMenuLeadsBack()
+        Assert.Equal("2021 CLCs Annual Survey [STUDENT INFORMATION] - (Emis Number = 101000001,  CaptureID = 1)", LearnerMenu().Text)
+        Assert.False(Forms.frmSelectSchool.Visible)
+        Using d As New Dialogs
+            For i = 0 To Chain.Length - 1
+                Forms.frmLearnerMenu.GroupBox2.Controls.Cast(Of Button).OrderBy(Function(b) b.Top)(i).PerformClick()
+                Assert.Equal(Chain(i), Shown().Name)
+                Assert.Same(Forms.frmSelectSchool, Press(Shown(), "cmdMenu"))
+                Forms.frmSelectSchool.cmdMenu3.PerformClick()
+            Next
+            Assert.Equal(Chain.Length - 1, d.Messages.Count)
+        End Using
+        Assert.Same(Forms.frmSelectSchool, Press(Forms.frmLearnerMenu, "cmdMenu"))
+    End Sub
+
+    <Fact>
+    Public Sub NextPrintPageAndPreviousOnEveryPage()
+        Dim page As Form = ControlTotals()
+        Using d As New Dialogs
+            For Each name In Chain
+                Assert.Equal(name, page.Name)
+                Press(page, "cmdPrintPage")
+                If name <> Chain.Last() Then page = Press(page, "cmdNext")
+            Next
+            For Each name In Chain.Reverse()
+                Assert.Equal(name, page.Name)
+                If name <> Chain.First() Then page = Press(page, "cmdPrevious")
+            Next
+            Assert.Equal(Enumerable.Repeat("Print", Chain.Length), d.Messages)
+        End Using
+        Dim staffList As String = Nothing
+        Using closer As New Timer With {.Interval = 20}
+            AddHandler closer.Tick, Sub()
+                                        If Forms.frmSelectEducator.Visible Then
+                                            staffList = Forms.frmSelectEducator.Text
+                                            Forms.frmSelectEducator.cmdMenu.PerformClick()
+                                        End If
+                                    End Sub
+            closer.Start()
+            BackToLearnerMenu(CType(page, Global.ObviRel.frmLearnerInfo2).cmdMenu).cmdRepeating.PerformClick()
+            Forms.frmLearnerInfo11_2.cmdNext.PerformClick()
+        End Using
+        Assert.Contains("[STAFF LIST]", staffList)
+    End Sub
+
+    <Fact>
+    Public Sub CitizenshipMustMatchTheControlTotalsLevelByLevel()
+        LearnerMenu().cmdEnrolment.PerformClick()
+        Dim page = Forms.frmLearnerInfo2
+        For c = 3 To 11
+            Type(page.gridEnrolment, c, 9, "x"c)
+        Next
+        Fill(page.gridEnrolment, 2, 10, 3, 2, 11, 2, 4, 18, 2, 5, 18, 1, 4, 19, 2)
+        Using d As New Dialogs
+            page.cmdSave.PerformClick()
+            Assert.Equal("THE GRAND TOTALS OF 2.4 MUST EQUAL THE GRAND TOTALS FROM 2.3", d.Last)
+        End Using
+        Assert.Equal(0L, Db("select count(*) from tbl_Learner_Enrolled_Citizenship"))
+    End Sub
+
+    <Fact>
+    Public Sub NotApplicableMarkClearsAndLocksTheLevelAndComesBackOnReload()
+        Dim grid = ControlTotals().gridEnrolment
+        Dim read = Function(col As Integer, row As Integer)
+                       Dim v As Object = Nothing
+                       Forms.frmLearnerInfo2.gridEnrolment.GetText(col, row, v)
+                       Return v
+                   End Function
+        Type(grid, 3, 10, "7"c)
+        Assert.Null(read(3, 10))
+        Type(grid, 3, 9, "a"c)
+        Assert.Null(read(3, 9))
+        Type(grid, 3, 10, "7"c)
+        Assert.Equal(7.0, read(3, 10))
+        Type(grid, 3, 9, "x"c)
+        Assert.Equal("X", read(3, 9))
+        Assert.Null(read(3, 10))
+        Assert.Equal(System.Drawing.Color.Yellow, Forms.frmLearnerInfo2.cmdSave.BackColor)
+        Using d As New Dialogs(DialogResult.Yes)
+            BackToLearnerMenu(Forms.frmLearnerInfo2.cmdMenu).cmdEnrolment.PerformClick()
+            Assert.Equal("You have NOT saved your data. Are you sure you want to exit without saving?", d.Last)
+        End Using
+        Type(Forms.frmLearnerInfo2.gridEnrolment, 4, 11, "7"c)
+        Assert.Equal("X", read(4, 9))
+        Assert.Null(read(4, 11))
+        Assert.Equal(3.0, read(2, 10))
+    End Sub
+
+    <Fact>
+    Public Sub PagesRefuseToSaveWithoutControlTotals()
+        Using d As New Dialogs
+            LearnerMenu().cmdRace.PerformClick()
+            Assert.Equal("You cannot continue as you have not entered your control totals in Question 2.3", d.Last)
+            Assert.False(Forms.frmLearnerInfo2_1.cmdSave.Enabled)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LevelsWithoutControlTotalsAreLocked()
+        BackToLearnerMenu(ControlTotals().cmdMenu).cmdAgeMale.PerformClick()
+        Dim grid = Forms.frmLearnerInfo3.gridAge
+        Type(grid, 3, 7, "4"c)
+        Type(grid, 2, 7, "4"c)
+        Dim level1 As Object = Nothing, level2 As Object = Nothing
+        grid.GetText(2, 7, level1)
+        grid.GetText(3, 7, level2)
+        Assert.Equal(4.0, level1)
+        Assert.Null(level2)
+        grid.Col = 3
+        grid.Row = 7
+        Assert.Equal(System.Drawing.Color.FromArgb(223, 223, 223), grid.BackColor)
+    End Sub
+
+    <Fact>
+    Public Sub DisabilityDefinitionsListTheNumberedDisabilities()
+        BackToLearnerMenu(ControlTotals().cmdMenu).cmdSNEMale.PerformClick()
+        Dim last As Object = Nothing
+        Using closer As New Timer With {.Interval = 20}
+            AddHandler closer.Tick, Sub()
+                                        If Forms.frmLearnerInfo8.Visible Then
+                                            Forms.frmLearnerInfo8.gridmajors.GetText(2, 17, last)
+                                            Forms.frmLearnerInfo8.cmdPrevious.PerformClick()
+                                        End If
+                                    End Sub
+            closer.Start()
+            Forms.frmSNELearners.cmdDefinitions.PerformClick()
+        End Using
+        Assert.Equal("Disability 17", last)
+        Assert.Same(Forms.frmSNELearners, Shown())
+    End Sub
+End Class
