@@ -191,7 +191,6 @@ Friend Class frmUsers
       Dim n As System.Windows.Forms.TreeNode
       tvUsers.Nodes.Clear()
       OpenCon()
-      tvUsers.ImageList = frmImages.ImageList1
       rs = New Recordset
       rs.Open("select UserName,userpassword,usercode from GlobalSec order by username", cn)
       Do Until rs.EOF

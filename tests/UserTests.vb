@@ -1,0 +1,281 @@
+' Users and EMIS numbers (J75-J81): the Users and Update EMIS number screens of Administrative Functions.
+Imports ObviRel
+
+Public Class UserTests
+    Implements IDisposable
+
+    Private ReadOnly Forms As Global.ObviRel.My.MyProject.MyForms = Global.ObviRel.My.MyProject.Forms
+
+    ''' <summary>Starts as the program does: Select Database on the given database and Western Cape, then the login.</summary>
+    Private Sub Start(path As String, user As String, password As String)
+        Dim start = Forms.frmSelectDatabase
+        start.Show()
+        start.txtPath.Text = path
+        start.cboProvCD.SelectedIndex = 0
+        start.cmdStart.PerformClick()
+        LogIn(user, password)
+    End Sub
+
+    Private Sub LogIn(user As String, password As String)
+        Forms.frmPasswordExisting.txtUser.Text = user
+        Forms.frmPasswordExisting.txtUserPassword.Text = password
+        Forms.frmPasswordExisting.cmdOk.PerformClick()
+    End Sub
+
+    ''' <summary>Main menu → Administrative Functions → User Management.</summary>
+    Private Function OpenUsers(Optional path As String = Nothing, Optional user As String = "Administrator", Optional password As String = "admin") As frmUsers
+        Start(If(path, FreshDatabase()), user, password)
+        Forms.frmSelectSchool.cmdAdministration.PerformClick()
+        Forms.frmDataCaptured.cmdSecurity.PerformClick()
+        Return Forms.frmUsers
+    End Function
+
+    ''' <summary>Runs the action on the form titled so, once it is open: the way to answer a modal dialog.</summary>
+    Private Shared Sub WhenOpen(title As String, action As Action(Of Form))
+        Dim poll As New Timer With {.Interval = 20}
+        AddHandler poll.Tick, Sub()
+                                  Dim open = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Text = title AndAlso f.Visible)
+                                  If open Is Nothing Then Return
+                                  poll.Stop()
+                                  action(open)
+                              End Sub
+        poll.Start()
+    End Sub
+
+    ''' <summary>Adds a user through Add New User, typing the name and password into Maintain User.</summary>
+    Private Shared Sub AddUser(users As frmUsers, name As String, password As String)
+        WhenOpen("Maintain User", Sub(f)
+                                      Dim dialog = DirectCast(f, frmMaintainUsers)
+                                      dialog.txtUserName.Text = name
+                                      dialog.txtPassword.Text = password
+                                      dialog.cmdSave.PerformClick()
+                                  End Sub)
+        users.cmdAdd.PerformClick()
+    End Sub
+
+    Private Shared Sub SelectUser(users As frmUsers, name As String)
+        users.tvUsers.SelectedNode = users.tvUsers.Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = name)
+    End Sub
+
+    Private Shared Sub Tick(users As frmUsers, ParamArray rights() As String)
+        For Each n As TreeNode In users.tvwrights.Nodes
+            n.Checked = rights.Contains(n.Name)
+        Next
+    End Sub
+
+    ''' <summary>Runs SQL on the test database with the sqlite3 tool and gives its output.</summary>
+    Private Shared Function Sql(statement As String) As String
+        Dim info As New ProcessStartInfo("sqlite3", """" & ModDatabaseConnection.vDBpath & """ """ & statement & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Using sqlite = Process.Start(info)
+            Sql = sqlite.StandardOutput.ReadToEnd().Trim()
+            sqlite.WaitForExit()
+        End Using
+    End Function
+
+    ''' <summary>A GlobalSec row with the password stored encoded, as the program keeps it.</summary>
+    Private Shared Sub SeedUser(code As Integer, name As String, password As String, admin As Integer, user As Integer, capture As Integer)
+        Dim key = code
+        Encode_Decode_Password(password, key)
+        Sql($"insert into GlobalSec values ({code}, '{name}', '{password}', {admin}, {user}, {capture})")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        closeApplicationFlag = False
+        For Each f In Application.OpenForms.Cast(Of Form).Reverse().ToList()
+            f.Dispose()
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub J75_UsersListsUsersAndTicksTheRightsOfTheOneClicked()
+        Using New Dialogs()
+            Dim users = OpenUsers()
+            Assert.Equal({"Administrator"}, users.tvUsers.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+            SelectUser(users, "Administrator")
+            Assert.Equal("Administrator", users.txtSel.Text)
+            Assert.Equal({True, True, True, False}, users.tvwrights.Nodes.Cast(Of TreeNode).Select(Function(n) n.Checked))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub J76_SaveRightsRefusesBothCapturesThenSavesKeepingAdministration()
+        Using d As New Dialogs()
+            Dim users = OpenUsers()
+            SelectUser(users, "Administrator")
+            Tick(users, "Admin", "User", "SingleCapture", "DoubleCapture")
+            users.cmdSave.PerformClick()
+            Tick(users, "User", "DoubleCapture")
+            users.cmdSave.PerformClick()
+            Assert.Equal({"Only one capture ID can be activated at a time.Please make your selection before saving.", "The administrator must have system administration rights.", "Your data has been saved."}, d.Messages)
+            Assert.Equal("1|1|2", Sql("select SystemAdmin, SystemUser, CaptureID from GlobalSec"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub J77_AddedUserLogsInOnceItsRightsAreSet()
+        Using d As New Dialogs()
+            Dim users = OpenUsers()
+            AddUser(users, "clerk", "Clerk@2021")
+            SelectUser(users, "clerk")
+            Tick(users, "User", "DoubleCapture")
+            users.cmdSave.PerformClick()
+            users.cmdDone.PerformClick()
+            Forms.frmSelectSchool.cmdprevious.PerformClick()
+            LogIn("clerk", "Clerk@2021")
+            Assert.Equal({"Your data has been saved."}, d.Messages)
+            Assert.Equal("clerk", g_user)
+            Assert.Equal(2, g_usercode)
+            Assert.Equal(2, gcaptureCD)
+            Assert.True(Forms.frmSelectSchool.Visible)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub J78_EditUserAsksThePasswordThenChangesIt()
+        Using d As New Dialogs("wrong", DialogResult.OK, "admin")
+            Dim users = OpenUsers()
+            SelectUser(users, "Administrator")
+            users.cmdEdit.PerformClick()
+            Assert.Equal({"Security", "This is not the correct password."}, d.Messages)
+            WhenOpen("Maintain User", Sub(f)
+                                          Dim dialog = DirectCast(f, frmMaintainUsers)
+                                          Assert.Equal("Administrator", dialog.txtUserName.Text)
+                                          dialog.txtPassword.Text = "N3w?pass"
+                                          dialog.cmdSave.PerformClick()
+                                      End Sub)
+            users.cmdEdit.PerformClick()
+            Forms.frmSelectSchool.cmdprevious.PerformClick()
+            LogIn("Administrator", "admin")
+            Assert.Equal("You have entered an incorrect Password. Please enter a correct Password.", d.Last)
+            LogIn("Administrator", "N3w?pass")
+            Assert.True(Forms.frmSelectSchool.Visible)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub J79_DeleteUserSparesTheAdministratorAndDeletesOnlyWhenConfirmed()
+        Using d As New Dialogs(DialogResult.OK, DialogResult.No, DialogResult.Yes)
+            Dim users = OpenUsers()
+            AddUser(users, "temp", "temp")
+            SelectUser(users, "Administrator")
+            users.cmdDelete.PerformClick()
+            SelectUser(users, "temp")
+            users.cmdDelete.PerformClick()
+            SelectUser(users, "temp")
+            users.cmdDelete.PerformClick()
+            Assert.Equal({"You cannot delete the administrator.", "Are you sure you want to delete User: temp?", "Are you sure you want to delete User: temp?"}, d.Messages)
+            Assert.Equal({"Administrator"}, users.tvUsers.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+            Assert.Equal("Administrator", Sql("select username from GlobalSec"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub J80_DoneStaysOpenUntilTheNewUserHasRights()
+        Using d As New Dialogs()
+            Dim users = OpenUsers()
+            AddUser(users, "clerk", "clerk")
+            users.cmdDone.PerformClick()
+            Assert.Equal("Maintain user dialog box cannot be closed. A user must be a ""System User"" or ""System Administrator"" and have ""Capturing rights"". Please complete the user rights and click on done to continue.", d.Last)
+            Assert.True(users.Visible)
+            SelectUser(users, "clerk")
+            Tick(users, "Admin", "SingleCapture")
+            users.cmdSave.PerformClick()
+            users.cmdDone.PerformClick()
+            Assert.False(users.Visible)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PasswordIsEncodedWithTheUsercodeAndDecodedByEncodingAgain()
+        Dim password = "admin", key = 1
+        Encode_Decode_Password(password, key)
+        Assert.Equal("GOQvf", password)
+        Assert.NotEqual(1, key)
+        key = 1
+        Encode_Decode_Password(password, key)
+        Assert.Equal("admin", password)
+        Dim other = "admin", key2 = 2
+        Encode_Decode_Password(other, key2)
+        Assert.Equal("TZNcy", other)
+        Dim kept = "a-b c!", key3 = 7
+        Encode_Decode_Password(kept, key3)
+        Assert.Equal({"-"c, " "c, "!"c}, {kept(1), kept(3), kept(5)})
+    End Sub
+
+    <Fact>
+    Public Sub RightsAreSavedByOrdinalEachBoxInItsOwnColumn()
+        Dim path = FreshDatabase()
+        SeedUser(2, "clerk", "clerk", 0, 0, 1)
+        Using New Dialogs()
+            Dim users = OpenUsers(path)
+            SelectUser(users, "clerk")
+            Tick(users, "User", "DoubleCapture")
+            users.cmdSave.PerformClick()
+            Assert.Equal("0|1|2", Sql("select SystemAdmin, SystemUser, CaptureID from GlobalSec where UserCode = 2"))
+            Tick(users, "Admin")
+            users.cmdSave.PerformClick()
+            Assert.Equal("1|0|2", Sql("select SystemAdmin, SystemUser, CaptureID from GlobalSec where UserCode = 2"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DeleteSparesTheNationalUserAndTheUserLoggedIn()
+        Dim path = FreshDatabase()
+        SeedUser(2, "National", "national", 1, 1, 1)
+        SeedUser(3, "clerk", "clerk", 0, 1, 1)
+        Using d As New Dialogs()
+            Dim users = OpenUsers(path, "clerk", "clerk")
+            SelectUser(users, "National")
+            users.cmdDelete.PerformClick()
+            SelectUser(users, "clerk")
+            users.cmdDelete.PerformClick()
+            Assert.Equal({"You cannot delete the National User.", "You cannot delete the user that is currently logged in:"}, d.Messages)
+            Assert.Equal("3", Sql("select count(*) from GlobalSec"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DoneAsksRightsOfTheLastUserReadOnly()
+        Dim path = FreshDatabase()
+        SeedUser(2, "norights", "norights", 0, 0, 0)
+        SeedUser(3, "clerk", "clerk", 0, 1, 1)
+        Using d As New Dialogs()
+            Dim users = OpenUsers(path)
+            users.cmdDone.PerformClick()
+            Assert.Empty(d.Messages)
+            Assert.False(users.Visible)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MaintainUserRefusesAnEmptyNameOrPasswordAndANameInUse()
+        Using d As New Dialogs()
+            Dim users = OpenUsers()
+            WhenOpen("Maintain User", Sub(f)
+                                          Dim dialog = DirectCast(f, frmMaintainUsers)
+                                          dialog.cmdSave.PerformClick()
+                                          dialog.txtUserName.Text = "administrator"
+                                          dialog.cmdSave.PerformClick()
+                                          dialog.txtPassword.Text = "pw"
+                                          dialog.cmdSave.PerformClick()
+                                          dialog.cmdCancel.PerformClick()
+                                      End Sub)
+            users.cmdAdd.PerformClick()
+            Assert.Equal({"Please enter the user's name.", "Please enter the user's password.", "There is already a user called administrator. Please enter another name."}, d.Messages)
+            Assert.Equal("1", Sql("select count(*) from GlobalSec"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AddAfterAnEditAddsANewUser()
+        Using New Dialogs("admin")
+            Dim users = OpenUsers()
+            SelectUser(users, "Administrator")
+            WhenOpen("Maintain User", Sub(f) DirectCast(f, frmMaintainUsers).cmdCancel.PerformClick())
+            users.cmdEdit.PerformClick()
+            AddUser(users, "clerk", "clerk")
+            Assert.Equal("1|Administrator" & vbLf & "2|clerk", Sql("select UserCode, UserName from GlobalSec order by UserCode"))
+        End Using
+    End Sub
+
+End Class
