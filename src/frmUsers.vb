@@ -54,6 +54,8 @@ Friend Class frmUsers
           .SaveID = CStr(CInt(vuser))
           .ShowDialog()
         End With
+        LoadRights()
+        LoadUsers()
       Else
         UserMessage("This is not the correct password.")
       End If

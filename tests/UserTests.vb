@@ -132,18 +132,23 @@ Public Class UserTests
 
     <Fact>
     Public Sub J78_EditUserAsksThePasswordThenChangesIt()
-        Using d As New Dialogs("wrong", DialogResult.OK, "admin")
+        Using d As New Dialogs("wrong", DialogResult.OK, "admin", "N3w?pass")
             Dim users = OpenUsers()
             SelectUser(users, "Administrator")
             users.cmdEdit.PerformClick()
             Assert.Equal({"Security", "This is not the correct password."}, d.Messages)
-            WhenOpen("Maintain User", Sub(f)
-                                          Dim dialog = DirectCast(f, frmMaintainUsers)
-                                          Assert.Equal("Administrator", dialog.txtUserName.Text)
-                                          dialog.txtPassword.Text = "N3w?pass"
-                                          dialog.cmdSave.PerformClick()
-                                      End Sub)
-            users.cmdEdit.PerformClick()
+            Dim shown As New List(Of String)
+            For Each typed In {"N3w?pass", Nothing}
+                WhenOpen("Maintain User", Sub(f)
+                                              Dim dialog = DirectCast(f, frmMaintainUsers)
+                                              shown.Add(dialog.txtUserName.Text)
+                                              dialog.txtPassword.Text = typed
+                                              If typed Is Nothing Then dialog.cmdCancel.PerformClick() Else dialog.cmdSave.PerformClick()
+                                          End Sub)
+                SelectUser(users, "Administrator")
+                users.cmdEdit.PerformClick()
+            Next
+            Assert.Equal({"Administrator", "Administrator"}, shown)
             Forms.frmSelectSchool.cmdprevious.PerformClick()
             LogIn("Administrator", "admin")
             Assert.Equal("You have entered an incorrect Password. Please enter a correct Password.", d.Last)
