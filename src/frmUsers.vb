@@ -175,12 +175,11 @@ Friend Class frmUsers
 	End Sub
 
   Private Sub cmdDone_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDone.Click
-    ' The dialog stays open until CheckRights passes. The connection is closed only on this path.
+    ' The dialog stays open until CheckRights passes.
     If CheckRights() = False Then
             UserMessage("Maintain user dialog box cannot be closed. A user must be a ""System User"" or ""System Administrator"" and have ""Capturing rights"". Please complete the user rights and click on done to continue.")
       Exit Sub
     Else
-      CloseCon()
       Me.Close()
     End If
 

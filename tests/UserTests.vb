@@ -4,6 +4,7 @@ Imports ObviRel
 Public Class UserTests
     Implements IDisposable
 
+    Private ReadOnly polls As New List(Of Timer)
     Private ReadOnly Forms As Global.ObviRel.My.MyProject.MyForms = Global.ObviRel.My.MyProject.Forms
 
     ''' <summary>Starts as the program does: Select Database on the given database and Western Cape, then the login.</summary>
@@ -31,8 +32,9 @@ Public Class UserTests
     End Function
 
     ''' <summary>Runs the action on the form titled so, once it is open: the way to answer a modal dialog.</summary>
-    Private Shared Sub WhenOpen(title As String, action As Action(Of Form))
+    Private Sub WhenOpen(title As String, action As Action(Of Form))
         Dim poll As New Timer With {.Interval = 20}
+        polls.Add(poll)
         AddHandler poll.Tick, Sub()
                                   Dim open = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Text = title AndAlso f.Visible)
                                   If open Is Nothing Then Return
@@ -43,7 +45,7 @@ Public Class UserTests
     End Sub
 
     ''' <summary>Adds a user through Add New User, typing the name and password into Maintain User.</summary>
-    Private Shared Sub AddUser(users As frmUsers, name As String, password As String)
+    Private Sub AddUser(users As frmUsers, name As String, password As String)
         WhenOpen("Maintain User", Sub(f)
                                       Dim dialog = DirectCast(f, frmMaintainUsers)
                                       dialog.txtUserName.Text = name
@@ -80,10 +82,12 @@ Public Class UserTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        polls.ForEach(Sub(p) p.Dispose())
         closeApplicationFlag = False
         For Each f In Application.OpenForms.Cast(Of Form).Reverse().ToList()
             f.Dispose()
         Next
+        closeApplicationFlag = True
     End Sub
 
     <Fact>
@@ -191,6 +195,37 @@ Public Class UserTests
     End Sub
 
     <Fact>
+    Public Sub J81_UpdateEmisMovesTheCentresGeneralStaffAndLearnerRows()
+        Dim path = FreshDatabase()
+        Sql("insert into tbl_General_Information (NatEMIS, ProvinceCD, Centres_Name, CentreType) values (100000001, 1, 'Centre One', 1);" &
+            "insert into tbl_StaffCount (NatEMIS, StaffCategoryCD, GenderCD, DataYear, Quantity, CaptureCD) values (100000001, 1, 1, 2021, 4, 1);" &
+            "insert into tbl_Educator_Information (NatEmis, DataYear, IDNumber, CaptureCD) values (100000001, 2021, '7001015009087', 1);" &
+            "insert into tbl_Learner_Enrolled (NatEMIS, CaptureCD, ProvinceCD, LevelCD, GenderCD, Quantity, DataYear) values (100000001, 1, 1, 1, 1, 12, 2021);" &
+            "insert into tbl_Satellite_Information (MainCentreNumber, ProvinceCD, Satellite_Name) values (100000001, 1, 'Site');")
+        Using d As New Dialogs()
+            ' Maintain Users and Done first: the screen behind it must still reach the database.
+            OpenUsers(path).cmdDone.PerformClick()
+            Dim admin = Forms.frmDataCaptured
+            admin.gridschools.SetActiveCell(1, 1)
+            WhenOpen("Update EMIS number", Sub(f)
+                                               Dim dialog = DirectCast(f, frmEmisNumber)
+                                               dialog.txtNewEMIS.Text = "100000009"
+                                               dialog.cmdSave.PerformClick()
+                                               If dialog.Visible Then dialog.cmdCancel.PerformClick()
+                                           End Sub)
+            admin.cmdChangeEMIS.PerformClick()
+            Assert.Empty(d.Messages)
+            Assert.Equal("0|1|1|1|1|1", Sql("select (select count(*) from tbl_General_Information where NatEMIS = 100000001)," &
+                "(select count(*) from tbl_General_Information where NatEMIS = 100000009), (select count(*) from tbl_StaffCount where NatEMIS = 100000009)," &
+                "(select count(*) from tbl_Educator_Information where NatEmis = 100000009), (select count(*) from tbl_Learner_Enrolled where NatEMIS = 100000009)," &
+                "(select count(*) from tbl_Satellite_Information where MainCentreNumber = 100000009)"))
+            Dim shown As Object = Nothing
+            admin.gridschools.GetText(1, 1, shown)
+            Assert.Equal(100000009.0, CDbl(shown))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PasswordIsEncodedWithTheUsercodeAndDecodedByEncodingAgain()
         Dim password = "admin", key = 1
         Encode_Decode_Password(password, key)
@@ -283,4 +318,27 @@ Public Class UserTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub UpdateEmisRefusesANumberAnyCentreHasAndMovesNothing()
+        Dim path = FreshDatabase()
+        Sql("insert into tbl_General_Information (NatEMIS, ProvinceCD, Centres_Name, CentreType) values (100000001, 1, 'Centre One', 1), (200000002, 2, 'Elsewhere', 1);" &
+            "insert into tbl_StaffCount (NatEMIS, Quantity) values (100000001, 4);")
+        Dim cleared As String = Nothing
+        Using d As New Dialogs()
+            Start(path, "Administrator", "admin")
+            Forms.frmSelectSchool.cmdAdministration.PerformClick()
+            Forms.frmDataCaptured.gridschools.SetActiveCell(1, 1)
+            WhenOpen("Update EMIS number", Sub(f)
+                                               Dim dialog = DirectCast(f, frmEmisNumber)
+                                               dialog.txtNewEMIS.Text = "200000002"
+                                               dialog.cmdSave.PerformClick()
+                                               cleared = dialog.txtNewEMIS.Text
+                                               dialog.cmdCancel.PerformClick()
+                                           End Sub)
+            Forms.frmDataCaptured.cmdChangeEMIS.PerformClick()
+            Assert.Equal({"You already have a centre with the EMIS number 200000002 and cannot use this number again. Please enter another valid EMIS number."}, d.Messages)
+            Assert.Equal("", cleared)
+            Assert.Equal("1|1", Sql("select (select count(*) from tbl_General_Information where NatEMIS = 100000001), (select count(*) from tbl_StaffCount where NatEMIS = 100000001)"))
+        End Using
+    End Sub
 End Class
