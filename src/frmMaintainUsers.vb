@@ -14,6 +14,7 @@ Partial Public Class frmMaintainUsers
     Private Sub frmMaintainUsers_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
         txtUserName.Text = UserName
         txtPassword.Text = ""
+        txtUserName.Select()
     End Sub
 
     ''' <summary>
