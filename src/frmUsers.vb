@@ -54,6 +54,8 @@ Friend Class frmUsers
           .SaveID = CStr(CInt(vuser))
           .ShowDialog()
         End With
+        LoadRights()
+        LoadUsers()
       Else
         UserMessage("This is not the correct password.")
       End If
@@ -173,12 +175,11 @@ Friend Class frmUsers
 	End Sub
 
   Private Sub cmdDone_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDone.Click
-    ' The dialog stays open until CheckRights passes. The connection is closed only on this path.
+    ' The dialog stays open until CheckRights passes.
     If CheckRights() = False Then
             UserMessage("Maintain user dialog box cannot be closed. A user must be a ""System User"" or ""System Administrator"" and have ""Capturing rights"". Please complete the user rights and click on done to continue.")
       Exit Sub
     Else
-      CloseCon()
       Me.Close()
     End If
 
@@ -191,7 +192,6 @@ Friend Class frmUsers
       Dim n As System.Windows.Forms.TreeNode
       tvUsers.Nodes.Clear()
       OpenCon()
-      tvUsers.ImageList = frmImages.ImageList1
       rs = New Recordset
       rs.Open("select UserName,userpassword,usercode from GlobalSec order by username", cn)
       Do Until rs.EOF
