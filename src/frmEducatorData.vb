@@ -424,7 +424,7 @@ Public Class frmEducatorData
             Dim VCitizenship
             VCitizenship = Nothing
             gridgeneral.GetText(5, 10, VCitizenship)
-            rs.Fields("citizenshipcountry").Value = safesql(VCitizenship.ToString)
+            rs.Fields("citizenshipcountry").Value = safesql(VCitizenship & "")
 
             Dim persalno
             persalno = Nothing
