@@ -46,7 +46,7 @@ Public Class frmInactiveEducators
     ''' </summary>
     Sub GetEducators()
         Try
-            gridEducator.ClearRange(1, 1, 3, 100, True)
+            gridEducator.ClearRange(1, 1, 5, 100, True)
             Dim initialText As Object
             Dim counter As Short
 
