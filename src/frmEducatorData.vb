@@ -106,7 +106,7 @@ Public Class frmEducatorData
                 ' before the next form opens.
                 .EducatorId = Vedid
                 Me.Close()
-                .ShowDialog()
+                .Show()
             End With
         End If
     End Sub

@@ -87,7 +87,7 @@ Public Class frmEducatorQualification
 
                 Me.Close()
 
-                .ShowDialog()
+                .Show()
             End With
         Else
             Exit Sub

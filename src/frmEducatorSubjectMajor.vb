@@ -43,7 +43,7 @@ Public Class frmEducatorSubjectMajor
             With frmEducatorQualification
                 .EducatorId = Vedid
                 Me.Dispose()
-                .ShowDialog()
+                .Show()
             End With
         End If
     End Sub
@@ -54,7 +54,7 @@ Public Class frmEducatorSubjectMajor
                 .FormMode = "Edit"
                 .EmisNumber = gEmisnumber
                 Me.Dispose()
-                .ShowDialog()
+                .Show()
             End With
         End If
     End Sub

@@ -112,7 +112,7 @@ Partial Public Class frmSelectEducator
                 With frmEducatorSubjectMajor
                     .EducatorId = vIDNumber
                     .EmisNumber = gEmisnumber
-                    .ShowDialog()
+                    .Show()
                 End With
             Else
                 strMsg = "Please select a Staff member to continue."
@@ -136,7 +136,7 @@ Partial Public Class frmSelectEducator
                 With frmEducatorQualification
                     .EducatorId = vIDNumber
                     .EmisNumber = gEmisnumber
-                    .ShowDialog()
+                    .Show()
                 End With
             Else
                 strMsg = "Please select a Staff member to continue."
