@@ -79,18 +79,6 @@ Public MustInherit Class Journey
         Return value
     End Function
 
-    ''' <summary>Runs act once form() is shown: for the modal pages, which hold the caller until they close.</summary>
-    Protected Shared Sub WhenShown(form As Func(Of Form), act As Action)
-        Dim wait As New Timer With {.Interval = 20}
-        AddHandler wait.Tick, Sub()
-                                  If form().Visible Then
-                                      wait.Dispose()
-                                      act()
-                                  End If
-                              End Sub
-        wait.Start()
-    End Sub
-
     Public Sub Dispose() Implements IDisposable.Dispose
         Global.ObviRel.modCentralRoutines.closeApplicationFlag = False
         For Each open As Form In Application.OpenForms.Cast(Of Form).ToList()
