@@ -43,6 +43,8 @@ Public Class SatelliteTests
         Shown(Sub() list.cmdDelete.PerformClick(), DialogResult.No)
         Assert.Equal({"This action will remove Hill Site from this centre. Are you sure you want to continue?"}, Shown(Sub() list.cmdDelete.PerformClick(), DialogResult.Yes))
         Assert.Equal({"0", Nothing}, {list.txtNumber.Text, Query("select SatelliteNumber from tbl_Satellite_Information")})
+        list.cmdPrevious.PerformClick()
+        Assert.True(Forms.frmSelectEducator.Visible)
     End Sub
 
     <Fact>

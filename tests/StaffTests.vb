@@ -63,24 +63,22 @@ Public Class StaffTests
         page.cmdPrevious.PerformClick()
         Assert.True(list.Visible)
         Assert.Equal({"TM  Dube", Id, "1"}, {Cell(list.gridEducator, 1, 1), Cell(list.gridEducator, 2, 1), list.txtNumber.Text})
+        list.cmdNext.PerformClick()
+        Assert.True(Forms.frmSelectSatellite.Visible)
     End Sub
-    ''' <summary>The staff list of the CLC, after a member added by ID and saved from the staff member page.</summary>
-    Private Function ListWithMember() As Global.ObviRel.frmSelectEducator
-        MainMenu(1).cmdMenu4.PerformClick()
+    ''' <summary>The staff member page of a new member, added by ID from the staff list of the centre.</summary>
+    Private Function NewMember(centreType As Integer) As Global.ObviRel.frmEducatorData
+        MainMenu(centreType).cmdMenu4.PerformClick()
         Shown(Sub() Forms.frmSelectEducator.cmdAddNew.PerformClick(), Id)
-        FillMember(Forms.frmEducatorData.gridgeneral)
+        Return Forms.frmEducatorData
+    End Function
+
+    ''' <summary>The staff list of the CLC after a member was added and saved.</summary>
+    Private Function ListWithMember() As Global.ObviRel.frmSelectEducator
+        FillMember(NewMember(1).gridgeneral)
         Shown(Sub() Forms.frmEducatorData.cmdSave.PerformClick())
         Forms.frmEducatorData.cmdPrevious.PerformClick()
         Return Forms.frmSelectEducator
-    End Function
-
-    Private Function NewMember(centreType As Integer) As Global.ObviRel.frmEducatorData
-        MainMenu(centreType)
-        Forms.frmEducatorData.EducatorId = Id
-        Forms.frmEducatorData.EmisNumber = Emis
-        Forms.frmEducatorData.FormMode = "New"
-        Forms.frmEducatorData.Show()
-        Return Forms.frmEducatorData
     End Function
 
     <Fact>
@@ -115,6 +113,7 @@ Public Class StaffTests
     Public Sub CetMemberIsManagementOrSupportAndHeadOfficeCategoriesAreChecked()
         Dim page = NewMember(3)
         Dim grid = page.gridgeneral
+        Assert.False(Forms.frmSelectEducator.cmdNext.Enabled)
         Assert.Equal("3.2 Staff member category [2=Management staff; 3=Support staff]", Cell(grid, 1, 4))
         FillMember(grid)
         Steps(page.cmdSave, grid, {"CET staff can only be Management or Support staff, please correct the category in 3.2. ", 9, 4, 2},
@@ -131,8 +130,7 @@ Public Class StaffTests
         Assert.Equal({"Dube", 2.0, "First aid"}, {Cell(grid, 8, 5), Cell(grid, 9, 3), Cell(grid, 2, 29)})
         grid.Col = 9 : grid.Row = 3
         Assert.True(grid.Lock)
-        Forms.frmEducatorData.cmdPrevious.PerformClick()
-        list.cmdSpecialisation.PerformClick()
+        Forms.frmEducatorData.cmdNext.PerformClick()
         Dim page = Forms.frmEducatorSubjectMajor
         Steps(page.cmdSave, page.gridQual, {"You must complete question 3.27 before you can save.", 3, 6, 1, 3, 7, 2, 3, 3, 9},
               {"Please Insert a value for qualification category from a range of 10 to 14 or 0 to continue", 3, 3, 12, 3, 10, "1", 3, 44, "1"})
@@ -148,6 +146,9 @@ Public Class StaffTests
         Assert.Equal({"1", "0", "1"}, {Cell(ticks, 3, 5), Cell(ticks, 3, 6), Cell(ticks, 3, 13)})
         Forms.frmEducatorQualification.cmdPrevious.PerformClick()
         Assert.Equal({12.0, "1", "1"}, {Cell(Forms.frmEducatorSubjectMajor.gridQual, 3, 3), Cell(Forms.frmEducatorSubjectMajor.gridQual, 3, 10), Cell(Forms.frmEducatorSubjectMajor.gridQual, 3, 44)})
+        Forms.frmEducatorSubjectMajor.cmdEducatorList.PerformClick()
+        list.cmdSpecialisation.PerformClick()
+        Assert.Equal(2.0, Cell(Forms.frmEducatorSubjectMajor.gridQual, 3, 7))
     End Sub
 
     <Fact>
