@@ -131,7 +131,7 @@ Partial Public Class frmSelectEducator
         gridEducator.GetText(2, i, vIDNumber)
         Dim strMsg As String
         If vIDNumber <> "" Then
-            If vIDNumber <> 0 Then
+            If vIDNumber <> "0" Then
                 CloseCon()
                 With frmEducatorQualification
                     .EducatorId = vIDNumber
