@@ -104,9 +104,13 @@ Public Class StaffTests
         Steps(page.cmdSave, grid, {"CLC staff can not be Management staff, please correct the category in 3.2. ", 9, 4, 1, 9, 3, 1},
               {"Lecture staff cannot be members of staff at Head Office, please correct 3.1. ", 9, 3, 2, 9, 19, 2},
               {"CLC staff can not be Principal or Deputy Principal, please correct the category in 3.20. ", 9, 19, 3})
+        page.EducatorId = "LS123456"
         Assert.Empty(Shown(Sub() page.cmdSave.PerformClick()))
-        Assert.Equal("2|Lesotho", Query("select Citizenship || '|' || CitizenshipCountry from tbl_Educator_Information"))
+        Assert.Equal("LS123456|2|Lesotho", Query("select IDNumber || '|' || Citizenship || '|' || CitizenshipCountry from tbl_Educator_Information"))
         Assert.Equal(Drawing.Color.White, grid.BackColor)
+        page.cmdPrevious.PerformClick()
+        Forms.frmSelectEducator.cmdQualifications.PerformClick()
+        Assert.True(Forms.frmEducatorQualification.Visible)
     End Sub
 
     <Fact>
