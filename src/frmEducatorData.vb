@@ -106,7 +106,7 @@ Public Class frmEducatorData
                 ' before the next form opens.
                 .EducatorId = Vedid
                 Me.Close()
-                .ShowDialog()
+                .Show()
             End With
         End If
     End Sub
@@ -424,7 +424,7 @@ Public Class frmEducatorData
             Dim VCitizenship
             VCitizenship = Nothing
             gridgeneral.GetText(5, 10, VCitizenship)
-            rs.Fields("citizenshipcountry").Value = safesql(VCitizenship.ToString)
+            rs.Fields("citizenshipcountry").Value = safesql(VCitizenship & "")
 
             Dim persalno
             persalno = Nothing

@@ -112,7 +112,7 @@ Partial Public Class frmSelectEducator
                 With frmEducatorSubjectMajor
                     .EducatorId = vIDNumber
                     .EmisNumber = gEmisnumber
-                    .ShowDialog()
+                    .Show()
                 End With
             Else
                 strMsg = "Please select a Staff member to continue."
@@ -131,12 +131,12 @@ Partial Public Class frmSelectEducator
         gridEducator.GetText(2, i, vIDNumber)
         Dim strMsg As String
         If vIDNumber <> "" Then
-            If vIDNumber <> 0 Then
+            If vIDNumber <> "0" Then
                 CloseCon()
                 With frmEducatorQualification
                     .EducatorId = vIDNumber
                     .EmisNumber = gEmisnumber
-                    .ShowDialog()
+                    .Show()
                 End With
             Else
                 strMsg = "Please select a Staff member to continue."
