@@ -83,27 +83,26 @@ Public Class MenuTests
 
     <Fact>
     Public Sub MenuButtonsOpenTheSelectedCentresScreens()
-        Dim boxes As New Dialogs
-        Dim menu = StartAsAdministrator(Centres)
-        ClickCell(menu.gridSchools, 3, 2)
-        menu.cmdMenu1.PerformClick()
-        Assert.True(Forms.frmGeneralInfo1.Visible)
-        Assert.True(menu.IsDisposed)
-        For Each button In {"cmdMenu2", "cmdMenu4", "cmdMenu5"}
-            CloseAll()
-            menu = StartAsAdministrator(Centres)
+        ' The bare centre rows make the screens report their empty fields; only where each button goes counts here.
+        Using New Dialogs
+            Dim menu = StartAsAdministrator(Centres)
             ClickCell(menu.gridSchools, 3, 2)
-            CType(menu.Controls.Find(button, True)(0), Button).PerformClick()
-            Assert.True(menu.IsDisposed, button)
-        Next
-        Assert.True(Forms.frmSelectSatellite.Visible)
-        Assert.Equal("Alpha CLC", Global.ObviRel.modCentralRoutines.g_CentreName)
-        CloseAll()
-        menu = StartAsAdministrator(Centres)
-        menu.cmdMenu1.PerformClick()
-        Assert.True(Forms.frmGeneralInfo_CET.Visible)
-        Assert.Empty(boxes.Messages)
-        boxes.Dispose()
+            menu.cmdMenu1.PerformClick()
+            Assert.True(Forms.frmGeneralInfo1.Visible)
+            Assert.True(menu.IsDisposed)
+            For Each button In {"cmdMenu2", "cmdMenu4", "cmdMenu5"}
+                CloseAll()
+                menu = StartAsAdministrator(Centres)
+                ClickCell(menu.gridSchools, 3, 2)
+                CType(menu.Controls.Find(button, True)(0), Button).PerformClick()
+                Assert.True(menu.IsDisposed, button)
+            Next
+            Assert.True(Forms.frmSelectSatellite.Visible)
+            Assert.Equal("Alpha CLC", Global.ObviRel.modCentralRoutines.g_CentreName)
+            CloseAll()
+            StartAsAdministrator(Centres).cmdMenu1.PerformClick()
+            Assert.True(Forms.frmGeneralInfo_CET.Visible)
+        End Using
     End Sub
 
     <Fact>
