@@ -8,20 +8,13 @@ Public Class LoginTests
     Private Const IncorrectDatabase = "You have either selected the incorrect database or this database no longer exists in that path. "
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Global.ObviRel.modCentralRoutines.closeApplicationFlag = False
-        For Each open As Form In Application.OpenForms.Cast(Of Form).ToList()
-            open.Dispose()
-        Next
-        Global.ObviRel.modCentralRoutines.closeApplicationFlag = True
+        CloseAll()
     End Sub
 
     ''' <summary>Select Database shown with this path and province, then Continue pressed.</summary>
     Private Function Continue_(path As String, province As Integer) As String
         Using boxes As New Dialogs
-            Forms.frmSelectDatabase.Show()
-            Forms.frmSelectDatabase.txtPath.Text = path
-            Forms.frmSelectDatabase.cboProvCD.SelectedIndex = province
-            Forms.frmSelectDatabase.cmdStart.PerformClick()
+            SelectDatabase(path, province)
             Return boxes.Last
         End Using
     End Function
@@ -31,9 +24,7 @@ Public Class LoginTests
         FreshDatabase()
         Using boxes As New Dialogs
             Forms.frmPasswordExisting.Show()
-            Forms.frmPasswordExisting.txtUser.Text = user
-            Forms.frmPasswordExisting.txtUserPassword.Text = password
-            Forms.frmPasswordExisting.cmdOk.PerformClick()
+            Session.LogIn(user, password)
             Return boxes.Last
         End Using
     End Function

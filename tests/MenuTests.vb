@@ -15,12 +15,6 @@ Public Class MenuTests
         CloseAll()
     End Sub
 
-    Private Shared Function Cell(grid As AxFPSpread.AxvaSpread, col As Integer, row As Integer) As Object
-        Dim value As Object = Nothing
-        grid.GetText(col, row, value)
-        Return value
-    End Function
-
     <Fact>
     Public Sub MenuListsTheProvincesCentresCetFirstAndSelectsTheFirst()
         Dim menu = StartAsAdministrator(Centres)
@@ -56,8 +50,7 @@ Public Class MenuTests
 
     <Fact>
     Public Sub ClickingACentreSelectsItAndSetsTheButtonsForItsType()
-        Dim menu = StartAsAdministrator(Centres)
-        ClickCell(menu.gridSchools, 3, 2)
+        Dim menu = StartOnCentre(2, Centres)
         Assert.Equal("Alpha CLC", menu.txtSchoolName.Text)
         Assert.Equal("Selected Centre", menu.GroupBox1.Text)
         Assert.Equal(700000001.0, Global.ObviRel.modCentralRoutines.gEmisnumber)
@@ -85,15 +78,13 @@ Public Class MenuTests
     Public Sub MenuButtonsOpenTheSelectedCentresScreens()
         ' The bare centre rows make the screens report their empty fields; only where each button goes counts here.
         Using New Dialogs
-            Dim menu = StartAsAdministrator(Centres)
-            ClickCell(menu.gridSchools, 3, 2)
+            Dim menu = StartOnCentre(2, Centres)
             menu.cmdMenu1.PerformClick()
             Assert.True(Forms.frmGeneralInfo1.Visible)
             Assert.True(menu.IsDisposed)
             For Each button In {"cmdMenu2", "cmdMenu4", "cmdMenu5"}
                 CloseAll()
-                menu = StartAsAdministrator(Centres)
-                ClickCell(menu.gridSchools, 3, 2)
+                menu = StartOnCentre(2, Centres)
                 CType(menu.Controls.Find(button, True)(0), Button).PerformClick()
                 Assert.True(menu.IsDisposed, button)
             Next
@@ -110,7 +101,7 @@ Public Class MenuTests
         Dim menu = StartAsAdministrator()
         Using boxes As New Dialogs
             menu.cmdMenu2.PerformClick()
-                Assert.Equal("Please select or add a new centre to continue.", boxes.Last)
+            Assert.Equal("Please select or add a new centre to continue.", boxes.Last)
         End Using
         Assert.False(Forms.frmStaff.Visible)
     End Sub

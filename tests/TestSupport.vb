@@ -68,6 +68,31 @@ End Module
 
 ''' <summary>The program started as a user starts it, and what a user does on its grids.</summary>
 Public Module Session
+    ''' <summary>Select Database shown with this path and the province at this place of its list (0 = Western Cape,
+    ''' 6 = Gauteng), then Continue pressed.</summary>
+    Public Sub SelectDatabase(path As String, province As Integer)
+        Dim forms = Global.ObviRel.My.MyProject.Forms
+        forms.frmSelectDatabase.Show()
+        forms.frmSelectDatabase.txtPath.Text = path
+        forms.frmSelectDatabase.cboProvCD.SelectedIndex = province
+        forms.frmSelectDatabase.cmdStart.PerformClick()
+    End Sub
+
+    ''' <summary>This name and password typed into the login, then OK pressed.</summary>
+    Public Sub LogIn(user As String, password As String)
+        Dim forms = Global.ObviRel.My.MyProject.Forms
+        forms.frmPasswordExisting.txtUser.Text = user
+        forms.frmPasswordExisting.txtUserPassword.Text = password
+        forms.frmPasswordExisting.cmdOk.PerformClick()
+    End Sub
+
+    ''' <summary>Select Database on the database at path for the province at this place of its list, Continue, and
+    ''' the login with this name and password.</summary>
+    Public Sub Start(path As String, province As Integer, user As String, password As String)
+        SelectDatabase(path, province)
+        LogIn(user, password)
+    End Sub
+
     ''' <summary>Select Database on a fresh survey database for Gauteng (province 7), Continue, and the login as
     ''' Administrator; gives the main menu. The rows are put into the database first.</summary>
     Public Function StartAsAdministrator(ParamArray rows() As String) As Global.ObviRel.frmSelectSchool
@@ -79,15 +104,16 @@ Public Module Session
             db.Execute(row)
         Next
         db.Close()
-        Dim forms = Global.ObviRel.My.MyProject.Forms
-        forms.frmSelectDatabase.Show()
-        forms.frmSelectDatabase.txtPath.Text = path
-        forms.frmSelectDatabase.cboProvCD.SelectedIndex = 6
-        forms.frmSelectDatabase.cmdStart.PerformClick()
-        forms.frmPasswordExisting.txtUser.Text = "Administrator"
-        forms.frmPasswordExisting.txtUserPassword.Text = "admin"
-        forms.frmPasswordExisting.cmdOk.PerformClick()
-        Return forms.frmSelectSchool
+        Start(path, 6, "Administrator", "admin")
+        Return Global.ObviRel.My.MyProject.Forms.frmSelectSchool
+    End Function
+
+    ''' <summary>StartAsAdministrator with the rows, then a click on the name of the centre in this row of the main
+    ''' menu's list; gives the main menu.</summary>
+    Public Function StartOnCentre(centreRow As Integer, ParamArray rows() As String) As Global.ObviRel.frmSelectSchool
+        Dim menu = StartAsAdministrator(rows)
+        ClickCell(menu.gridSchools, 3, centreRow)
+        Return menu
     End Function
 
     ''' <summary>Closes every form the test left open, without ending the test run.</summary>
@@ -113,9 +139,42 @@ Public Module Session
 
     ''' <summary>A user typing text into a cell, which the grid reports as the user's edit.</summary>
     Public Sub TypeInto(grid As AxFPSpread.AxvaSpread, col As Integer, row As Integer, text As String)
-        grid.SetActiveCell(col, row)
-        Inside(grid, "OnKeyPress", New KeyPressEventArgs(text(0)))
+        Key(grid, col, row, text(0))
         Dim editor As TextBox = grid.GetType().GetField("_editor", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(grid)
         editor.Text = text
     End Sub
+
+    ''' <summary>The user moves to a cell and types one key there.</summary>
+    Public Sub Key(grid As AxFPSpread.AxvaSpread, col As Integer, row As Integer, typed As Char)
+        grid.SetActiveCell(col, row)
+        Inside(grid, "OnKeyPress", New KeyPressEventArgs(typed))
+    End Sub
+
+    ''' <summary>Writes (col, row, value) triples into the grid.</summary>
+    Public Sub Fill(grid As AxFPSpread.AxvaSpread, ParamArray cells() As Object)
+        For i = 0 To cells.Length - 1 Step 3
+            grid.SetText(CInt(cells(i)), CInt(cells(i + 1)), cells(i + 2))
+        Next
+    End Sub
+
+    ''' <summary>The value the grid gives for a cell.</summary>
+    Public Function Cell(grid As AxFPSpread.AxvaSpread, col As Integer, row As Integer) As Object
+        Dim value As Object = Nothing
+        grid.GetText(col, row, value)
+        Return value
+    End Function
+
+    ''' <summary>Runs SQL with ? parameters on the survey database, on a connection of its own; gives the first value
+    ''' of the first row, if any.</summary>
+    Public Function Query(sql As String, ParamArray values() As Object) As Object
+        Dim cn As New ADODB.Connection
+        cn.Properties("Data Source").Value = Global.ObviRel.ModDatabaseConnection.vDBpath
+        cn.Open()
+        Try
+            Dim rs = New ADODB.Command With {.ActiveConnection = cn, .CommandText = sql}.Execute(Nothing, values)
+            Return If(rs.EOF, Nothing, rs.Fields(0).Value)
+        Finally
+            cn.Close()
+        End Try
+    End Function
 End Module

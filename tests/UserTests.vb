@@ -7,25 +7,10 @@ Public Class UserTests
     Private ReadOnly polls As New List(Of Timer)
     Private ReadOnly Forms As Global.ObviRel.My.MyProject.MyForms = Global.ObviRel.My.MyProject.Forms
 
-    ''' <summary>Starts as the program does: Select Database on the given database and Western Cape, then the login.</summary>
-    Private Sub Start(path As String, user As String, password As String)
-        Dim start = Forms.frmSelectDatabase
-        start.Show()
-        start.txtPath.Text = path
-        start.cboProvCD.SelectedIndex = 0
-        start.cmdStart.PerformClick()
-        LogIn(user, password)
-    End Sub
-
-    Private Sub LogIn(user As String, password As String)
-        Forms.frmPasswordExisting.txtUser.Text = user
-        Forms.frmPasswordExisting.txtUserPassword.Text = password
-        Forms.frmPasswordExisting.cmdOk.PerformClick()
-    End Sub
-
-    ''' <summary>Main menu → Administrative Functions → User Management.</summary>
+    ''' <summary>Started on the database (a fresh one unless given) for Western Cape and logged in; then main menu →
+    ''' Administrative Functions → User Management.</summary>
     Private Function OpenUsers(Optional path As String = Nothing, Optional user As String = "Administrator", Optional password As String = "admin") As frmUsers
-        Start(If(path, FreshDatabase()), user, password)
+        Start(If(path, FreshDatabase()), 0, user, password)
         Forms.frmSelectSchool.cmdAdministration.PerformClick()
         Forms.frmDataCaptured.cmdSecurity.PerformClick()
         Return Forms.frmUsers
@@ -55,6 +40,28 @@ Public Class UserTests
         users.cmdAdd.PerformClick()
     End Sub
 
+    ''' <summary>Update EMIS number for the first centre of the administration screen: the number typed and saved,
+    ''' then Cancel if the dialog is still open; gives what its number box held then (Nothing once it closed).</summary>
+    Private Function UpdateEmis(admin As frmDataCaptured, number As String) As String
+        Dim left As String = Nothing
+        admin.gridschools.SetActiveCell(1, 1)
+        WhenOpen("Update EMIS number", Sub(f)
+                                           Dim dialog = DirectCast(f, frmEmisNumber)
+                                           dialog.txtNewEMIS.Text = number
+                                           dialog.cmdSave.PerformClick()
+                                           If dialog.Visible Then
+                                               left = dialog.txtNewEMIS.Text
+                                               dialog.cmdCancel.PerformClick()
+                                           End If
+                                       End Sub)
+        admin.cmdChangeEMIS.PerformClick()
+        Return left
+    End Function
+
+    Private Shared Function UserNames(users As frmUsers) As IEnumerable(Of String)
+        Return users.tvUsers.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text)
+    End Function
+
     Private Shared Sub SelectUser(users As frmUsers, name As String)
         users.tvUsers.SelectedNode = users.tvUsers.Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = name)
     End Sub
@@ -83,18 +90,14 @@ Public Class UserTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         polls.ForEach(Sub(p) p.Dispose())
-        closeApplicationFlag = False
-        For Each f In Application.OpenForms.Cast(Of Form).Reverse().ToList()
-            f.Dispose()
-        Next
-        closeApplicationFlag = True
+        CloseAll()
     End Sub
 
     <Fact>
     Public Sub J75_UsersListsUsersAndTicksTheRightsOfTheOneClicked()
         Using New Dialogs()
             Dim users = OpenUsers()
-            Assert.Equal({"Administrator"}, users.tvUsers.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+            Assert.Equal({"Administrator"}, UserNames(users))
             SelectUser(users, "Administrator")
             Assert.Equal("Administrator", users.txtSel.Text)
             Assert.Equal({True, True, True, False}, users.tvwrights.Nodes.Cast(Of TreeNode).Select(Function(n) n.Checked))
@@ -173,7 +176,7 @@ Public Class UserTests
             SelectUser(users, "temp")
             users.cmdDelete.PerformClick()
             Assert.Equal({"You cannot delete the administrator.", "Are you sure you want to delete User: temp?", "Are you sure you want to delete User: temp?"}, d.Messages)
-            Assert.Equal({"Administrator"}, users.tvUsers.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+            Assert.Equal({"Administrator"}, UserNames(users))
             Assert.Equal("Administrator", Sql("select username from GlobalSec"))
         End Using
     End Sub
@@ -206,14 +209,7 @@ Public Class UserTests
             ' Maintain Users and Done first: the screen behind it must still reach the database.
             OpenUsers(path).cmdDone.PerformClick()
             Dim admin = Forms.frmDataCaptured
-            admin.gridschools.SetActiveCell(1, 1)
-            WhenOpen("Update EMIS number", Sub(f)
-                                               Dim dialog = DirectCast(f, frmEmisNumber)
-                                               dialog.txtNewEMIS.Text = "100000009"
-                                               dialog.cmdSave.PerformClick()
-                                               If dialog.Visible Then dialog.cmdCancel.PerformClick()
-                                           End Sub)
-            admin.cmdChangeEMIS.PerformClick()
+            UpdateEmis(admin, "100000009")
             Assert.Empty(d.Messages)
             Assert.Equal("0|1|1|1|1|1", Sql("select (select count(*) from tbl_General_Information where NatEMIS = 100000001)," &
                 "(select count(*) from tbl_General_Information where NatEMIS = 100000009), (select count(*) from tbl_StaffCount where NatEMIS = 100000009)," &
@@ -323,19 +319,10 @@ Public Class UserTests
         Dim path = FreshDatabase()
         Sql("insert into tbl_General_Information (NatEMIS, ProvinceCD, Centres_Name, CentreType) values (100000001, 1, 'Centre One', 1), (200000002, 2, 'Elsewhere', 1);" &
             "insert into tbl_StaffCount (NatEMIS, Quantity) values (100000001, 4);")
-        Dim cleared As String = Nothing
         Using d As New Dialogs()
-            Start(path, "Administrator", "admin")
+            Start(path, 0, "Administrator", "admin")
             Forms.frmSelectSchool.cmdAdministration.PerformClick()
-            Forms.frmDataCaptured.gridschools.SetActiveCell(1, 1)
-            WhenOpen("Update EMIS number", Sub(f)
-                                               Dim dialog = DirectCast(f, frmEmisNumber)
-                                               dialog.txtNewEMIS.Text = "200000002"
-                                               dialog.cmdSave.PerformClick()
-                                               cleared = dialog.txtNewEMIS.Text
-                                               dialog.cmdCancel.PerformClick()
-                                           End Sub)
-            Forms.frmDataCaptured.cmdChangeEMIS.PerformClick()
+            Dim cleared = UpdateEmis(Forms.frmDataCaptured, "200000002")
             Assert.Equal({"You already have a centre with the EMIS number 200000002 and cannot use this number again. Please enter another valid EMIS number."}, d.Messages)
             Assert.Equal("", cleared)
             Assert.Equal("1|1", Sql("select (select count(*) from tbl_General_Information where NatEMIS = 100000001), (select count(*) from tbl_StaffCount where NatEMIS = 100000001)"))
