@@ -1,6 +1,5 @@
 ' Jobs J100-J102: Annexure B, students by country of origin, reached from the main menu; and page 3's audit against
 ' the 2.3 and 2.4.1 figures, which the tests put straight into the database.
-Imports System.Reflection
 Imports AxFPSpread
 Imports ObviRel.My.MyProject
 
@@ -12,27 +11,16 @@ Public Class AnnexureTests
     Private Const Totals = "The TOTALS in Annexure A MUST EQUAL the total number of students reported on in Table 2.4"
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Global.ObviRel.modCentralRoutines.closeApplicationFlag = False
-        For Each open As Form In Application.OpenForms.Cast(Of Form).ToList()
-            open.Dispose()
-        Next
-        Global.ObviRel.modCentralRoutines.closeApplicationFlag = True
+        CloseAll()
     End Sub
 
-    Private Shared Sub Sql(text As String, ParamArray values() As Object)
-        OpenCon()
-        Dim cmd As New ADODB.Command With {.ActiveConnection = cn, .CommandText = text}
-        cmd.Execute(Nothing, values)
-        CloseCon()
-    End Sub
+    Private Shared Function Enrolled(year As Integer, gender As Integer, quantity As Integer) As String
+        Return $"INSERT INTO tbl_Learner_Enrolled(NatEMIS, CaptureCD, ProvinceCD, LevelCD, GenderCD, Quantity, DataYear) VALUES ({Centre}, 1, 7, 1, {gender}, {quantity}, {year})"
+    End Function
 
-    Private Shared Sub Enrolled(year As Integer, gender As Integer, quantity As Integer)
-        Sql("INSERT INTO tbl_Learner_Enrolled(NatEMIS, CaptureCD, ProvinceCD, LevelCD, GenderCD, Quantity, DataYear) VALUES (?, ?, ?, ?, ?, ?, ?)", Centre, 1, 7, 1, gender, quantity, year)
-    End Sub
-
-    Private Shared Sub Country(code As Integer, quantity As Integer)
-        Sql("INSERT INTO tbl_AnnexureA(NatEmis, ProvinceCD, CaptureCD, CountryCD, DataYear, Quantity) VALUES (?, ?, ?, ?, ?, ?)", Centre, 7, 1, code, 2021, quantity)
-    End Sub
+    Private Shared Function Country(code As Integer, quantity As Integer) As String
+        Return $"INSERT INTO tbl_AnnexureA(NatEmis, ProvinceCD, CaptureCD, CountryCD, DataYear, Quantity) VALUES ({Centre}, 7, 1, {code}, 2021, {quantity})"
+    End Function
 
     ''' <summary>The stored Annexure B figures as "code=quantity", in code order.</summary>
     Private Shared Function Stored() As String
@@ -48,65 +36,29 @@ Public Class AnnexureTests
         Return String.Join(" ", found)
     End Function
 
-    Private Shared Function Cell(grid As AxvaSpread, col As Integer, row As Integer) As Object
-        Dim value As Object = Nothing
-        grid.GetText(col, row, value)
-        Return value
-    End Function
-
-    Private Shared Sub Raise(target As Control, method As String, e As EventArgs)
-        GetType(Control).GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, {e})
-    End Sub
-
-    ''' <summary>The user types text into a cell: the first key opens the cell's editor, which takes the rest.</summary>
-    Private Shared Sub Type(grid As AxvaSpread, col As Integer, row As Integer, text As String)
-        grid.SetActiveCell(col, row)
-        Raise(grid, "OnKeyPress", New KeyPressEventArgs(text(0)))
-        grid.Controls.OfType(Of TextBox)().First().Text = text
-    End Sub
-
     ''' <summary>On the main menu, a click on the first centre, then Annexure B.</summary>
     Private Shared Function ChooseAnnexureB() As Global.ObviRel.frmAnnexure
-        Dim list = Forms.frmSelectSchool.gridSchools
-        Dim click As New MouseEventArgs(MouseButtons.Left, 1, 20, (list.Font.Height + 5) * 3 \ 2, 0)
-        Raise(list, "OnMouseDown", click)
-        Raise(list, "OnMouseClick", click)
+        ClickCell(Forms.frmSelectSchool.gridSchools, 3, 1)
         Forms.frmSelectSchool.Button2.PerformClick()
         Return Forms.frmAnnexure
     End Function
 
-    ''' <summary>A new survey database with a CLC centre whose 2.3 holds 30 men and 20 women and whose 2.4.1 holds 40
-    ''' South Africans.</summary>
-    Private Shared Function NewCentre() As String
-        Dim path = FreshDatabase()
-        Sql("INSERT INTO tbl_General_Information(NatEMIS, ProvinceCD, Centres_Name, CentreType) VALUES (?, ?, ?, ?)", Centre, 7, "Thuto CLC", 1)
-        Enrolled(2021, 1, 30)
-        Enrolled(2021, 2, 20)
-        For Each gender In {1, 2}
-            Sql("INSERT INTO tbl_Learner_Enrolled_Citizenship(NatEMIS, ProvinceCD, CaptureCD, GenderCD, LevelCD, Quantity, DataYear, CitezenshipCD) VALUES (?, ?, ?, ?, ?, ?, ?, ?)", Centre, 7, 1, gender, 1, 20, 2021, 1)
-        Next
-        Return path
+    Private Shared Function SouthAfricanCitizens(gender As Integer) As String
+        Return $"INSERT INTO tbl_Learner_Enrolled_Citizenship(NatEMIS, ProvinceCD, CaptureCD, GenderCD, LevelCD, Quantity, DataYear, CitezenshipCD) VALUES ({Centre}, 7, 1, {gender}, 1, 20, 2021, 1)"
     End Function
 
-    ''' <summary>From the start to Annexure B's first page.</summary>
-    Private Shared Function OpenAnnexureB(Optional path As String = Nothing) As Global.ObviRel.frmAnnexure
-        If path Is Nothing Then path = NewCentre()
-        Forms.frmSelectDatabase.Show()
-        Forms.frmSelectDatabase.txtPath.Text = path
-        Forms.frmSelectDatabase.cboProvCD.SelectedIndex = 6
-        Forms.frmSelectDatabase.cmdStart.PerformClick()
-        Forms.frmPasswordExisting.txtUser.Text = "Administrator"
-        Forms.frmPasswordExisting.txtUserPassword.Text = "admin"
-        Forms.frmPasswordExisting.cmdOk.PerformClick()
+    ''' <summary>From the start to Annexure B's first page, on a new survey database with these rows and a CLC centre
+    ''' whose 2.3 holds 30 men and 20 women and whose 2.4.1 holds 40 South Africans.</summary>
+    Private Shared Function OpenAnnexureB(ParamArray more() As String) As Global.ObviRel.frmAnnexure
+        Dim rows = {$"INSERT INTO tbl_General_Information(NatEMIS, ProvinceCD, Centres_Name, CentreType) VALUES ({Centre}, 7, 'Thuto CLC', 1)",
+                    Enrolled(2021, 1, 30), Enrolled(2021, 2, 20), SouthAfricanCitizens(1), SouthAfricanCitizens(2)}
+        StartAsAdministrator(rows.Concat(more).ToArray())
         Return ChooseAnnexureB()
     End Function
 
     ''' <summary>Page 3, with 4 students of AFG and 6 of GNQ saved on pages 1 and 2.</summary>
     Private Shared Function OpenPage3() As Global.ObviRel.frmAnnexure3
-        Dim path = NewCentre()
-        Country(1, 4)
-        Country(61, 6)
-        OpenAnnexureB(path).cmdNext.PerformClick()
+        OpenAnnexureB(Country(1, 4), Country(61, 6)).cmdNext.PerformClick()
         Forms.frmAnnexure2.cmdNext.PerformClick()
         Return Forms.frmAnnexure3
     End Function
@@ -117,8 +69,8 @@ Public Class AnnexureTests
             Dim page1 = OpenAnnexureB()
             Assert.EndsWith("(Emis Number = 700100001,  CaptureID = 1) - Annexure B (AFG - GNB)", page1.Text)
             Assert.Equal("AFG", Cell(page1.grid, 1, 4))
-            Type(page1.grid, 2, 4, "12")
-            Type(page1.grid, 5, 33, "7")
+            TypeInto(page1.grid, 2, 4, "12")
+            TypeInto(page1.grid, 5, 33, "7")
             Assert.Equal(Drawing.Color.Yellow, page1.cmdSave.BackColor)
             page1.cmdSave.PerformClick()
             Assert.Equal("1=12 60=7", Stored())
@@ -139,8 +91,8 @@ Public Class AnnexureTests
             OpenAnnexureB().cmdNext.PerformClick()
             Dim page2 = Forms.frmAnnexure2
             Assert.EndsWith(" - Annexure B (GNQ - PER)", page2.Text)
-            Type(page2.grid, 2, 4, "3")
-            Type(page2.grid, 5, 33, "2")
+            TypeInto(page2.grid, 2, 4, "3")
+            TypeInto(page2.grid, 5, 33, "2")
             page2.cmdSave.PerformClick()
             Assert.Equal("61=3 120=2", Stored())
             page2.cmdPrintPage.PerformClick()
@@ -159,7 +111,7 @@ Public Class AnnexureTests
             Dim page3 = OpenPage3()
             Assert.EndsWith(" - Annexure B (PHL - ZWE)", page3.Text)
             Assert.Equal(10.0, Cell(page3.grid, 5, 28))
-            Type(page3.grid, 5, 25, "40")
+            TypeInto(page3.grid, 5, 25, "40")
             Assert.Equal(50.0, Cell(page3.grid, 5, 28))
             page3.cmdSave.PerformClick()
             Assert.Equal("1=4 61=6 167=40", Stored())
@@ -187,12 +139,12 @@ Public Class AnnexureTests
     Public Sub GrandTotalMustEqualEvery23FigureOfTheCentreWhateverItsYear()
         Using d As New Dialogs
             Dim page3 = OpenPage3()
-            Enrolled(2020, 1, 5)
-            Type(page3.grid, 5, 25, "40")
+            Query(Enrolled(2020, 1, 5))
+            TypeInto(page3.grid, 5, 25, "40")
             page3.cmdSave.PerformClick()
             Assert.Equal({Totals}, d.Messages)
             Assert.Equal("1=4 61=6", Stored())
-            Type(page3.grid, 2, 4, "5")
+            TypeInto(page3.grid, 2, 4, "5")
             page3.cmdSave.PerformClick()
             Assert.Equal("1=4 61=6 121=5 167=40", Stored())
             Assert.Equal(1, d.Messages.Count)

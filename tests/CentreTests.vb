@@ -4,7 +4,7 @@ Imports AxFPSpread
 Imports ObviRel.My.MyProject
 
 ''' <summary>The way to the centre screens as a user goes: a fresh survey database, Select Database, the login as
-''' Administrator, the main menu; with helpers to type into grids and read the database.</summary>
+''' Administrator, the main menu; with helpers for the messages a save shows.</summary>
 Public MustInherit Class Journey
     Implements IDisposable
 
@@ -13,34 +13,10 @@ Public MustInherit Class Journey
     ''' <summary>The main menu, logged in on a fresh Gauteng database that holds the general information of centre
     ''' Emis (CentreType 1 = CLC, 3 = CET) unless centreType is 0.</summary>
     Protected Function MainMenu(Optional centreType As Integer = 0) As Global.ObviRel.frmSelectSchool
-        Dim path = FreshDatabase()
-        If centreType > 0 Then
-            Query("insert into tbl_General_Information(NatEMIS, ProvinceCD, Centres_Name, CentreType, AccommodationType) values (?, 7, 'Hill Centre', ?, 1)", Emis, centreType)
-        End If
         Using New Dialogs
-            Forms.frmSelectDatabase.Show()
-            Forms.frmSelectDatabase.txtPath.Text = path
-            Forms.frmSelectDatabase.cboProvCD.SelectedIndex = 6
-            Forms.frmSelectDatabase.cmdStart.PerformClick()
-            Forms.frmPasswordExisting.txtUser.Text = "Administrator"
-            Forms.frmPasswordExisting.txtUserPassword.Text = "admin"
-            Forms.frmPasswordExisting.cmdOk.PerformClick()
+            If centreType = 0 Then Return StartAsAdministrator()
+            Return StartAsAdministrator($"insert into tbl_General_Information(NatEMIS, ProvinceCD, Centres_Name, CentreType, AccommodationType) values ({Emis}, 7, 'Hill Centre', {centreType}, 1)")
         End Using
-        Return Forms.frmSelectSchool
-    End Function
-
-    ''' <summary>Runs SQL with ? parameters on a connection of its own; gives the first value of the first row.</summary>
-    Protected Shared Function Query(sql As String, ParamArray values() As Object) As Object
-        Dim cn As New ADODB.Connection
-        cn.Properties("Data Source").Value = Global.ObviRel.ModDatabaseConnection.vDBpath
-        cn.Open()
-        Try
-            Dim rs = New ADODB.Command With {.ActiveConnection = cn, .CommandText = sql}.Execute(Nothing, values)
-            If rs.EOF Then Return Nothing
-            Return rs.Fields(0).Value
-        Finally
-            cn.Close()
-        End Try
     End Function
 
     ''' <summary>The messages shown while the action runs, answered with the replies in turn.</summary>
@@ -51,13 +27,6 @@ Public MustInherit Class Journey
         End Using
     End Function
 
-    ''' <summary>Writes (col, row, value) triples into the grid.</summary>
-    Protected Shared Sub Fill(grid As AxvaSpread, ParamArray cells() As Object)
-        For i = 0 To cells.Length - 1 Step 3
-            grid.SetText(CInt(cells(i)), CInt(cells(i + 1)), cells(i + 2))
-        Next
-    End Sub
-
     ''' <summary>Presses save once per step and expects the step's message alone, then writes the step's (col, row,
     ''' value) triples.</summary>
     Protected Shared Sub Steps(save As Button, grid As AxvaSpread, ParamArray all As Object()())
@@ -67,24 +36,8 @@ Public MustInherit Class Journey
         Next
     End Sub
 
-    ''' <summary>The user moves to a cell and types one key there.</summary>
-    Protected Shared Sub Key(grid As AxvaSpread, col As Integer, row As Integer, typed As Char)
-        grid.SetActiveCell(col, row)
-        GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {New KeyPressEventArgs(typed)})
-    End Sub
-
-    Protected Shared Function Cell(grid As AxvaSpread, col As Integer, row As Integer) As Object
-        Dim value As Object = Nothing
-        grid.GetText(col, row, value)
-        Return value
-    End Function
-
     Public Sub Dispose() Implements IDisposable.Dispose
-        Global.ObviRel.modCentralRoutines.closeApplicationFlag = False
-        For Each open As Form In Application.OpenForms.Cast(Of Form).ToList()
-            open.Dispose()
-        Next
-        Global.ObviRel.modCentralRoutines.closeApplicationFlag = True
+        CloseAll()
     End Sub
 End Class
 

@@ -1,6 +1,5 @@
 ' Issue 7, jobs J83-J99: the student section reached from the main menu, the learner menu, the learner pages
 ' through the forms, and the audits their saves rest on.
-Imports System.Reflection
 Imports AxFPSpread
 Imports ObviRel.My.MyProject
 
@@ -10,54 +9,18 @@ Public Class LearnerTests
     Private Const Emis = 101000001.0
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Global.ObviRel.modCentralRoutines.closeApplicationFlag = False
-        For Each open As Form In Application.OpenForms.Cast(Of Form).ToList()
-            open.Dispose()
-        Next
-        Global.ObviRel.modCentralRoutines.closeApplicationFlag = True
+        CloseAll()
     End Sub
-
-    ''' <summary>Runs SQL on the survey database with values for its ? marks; gives the first value read, if any.</summary>
-    Private Shared Function Db(sql As String, ParamArray values() As Object) As Object
-        Dim cn As New ADODB.Connection
-        cn.Properties("Data Source").Value = Global.ObviRel.ModDatabaseConnection.vDBpath
-        cn.Open()
-        Try
-            Dim rs = New ADODB.Command With {.ActiveConnection = cn, .CommandText = sql}.Execute(Nothing, values)
-            Return If(rs.EOF, Nothing, rs.Fields(0).Value)
-        Finally
-            cn.Close()
-        End Try
-    End Function
 
     ''' <summary>From the start to the learner menu: a fresh database holding one CLC centre, Select Database, the
     ''' login as Administrator, and Student Information on the main menu.</summary>
     Private Shared Function LearnerMenu() As Global.ObviRel.frmLearnerMenu
         Dim path = FreshDatabase()
-        Db("insert into tbl_General_Information(NatEMIS, ProvinceCD, Centres_Name, CentreType) values (?, 1, 'Test centre', 1)", Emis)
-        Forms.frmSelectDatabase.Show()
-        Forms.frmSelectDatabase.txtPath.Text = path
-        Forms.frmSelectDatabase.cboProvCD.SelectedIndex = 0
-        Forms.frmSelectDatabase.cmdStart.PerformClick()
-        Forms.frmPasswordExisting.txtUser.Text = "Administrator"
-        Forms.frmPasswordExisting.txtUserPassword.Text = "admin"
-        Forms.frmPasswordExisting.cmdOk.PerformClick()
+        Query("insert into tbl_General_Information(NatEMIS, ProvinceCD, Centres_Name, CentreType) values (?, 1, 'Test centre', 1)", Emis)
+        Start(path, 0, "Administrator", "admin")
         Forms.frmSelectSchool.cmdMenu3.PerformClick()
         Return Forms.frmLearnerMenu
     End Function
-
-    ''' <summary>A key the user types on cell (col,row) of the grid.</summary>
-    Private Shared Sub Type(grid As AxvaSpread, col As Integer, row As Integer, key As Char)
-        grid.SetActiveCell(col, row)
-        GetType(Control).GetMethod("OnKeyPress", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New KeyPressEventArgs(key)})
-    End Sub
-
-    ''' <summary>Sets cells as the user types them, given in threes: col, row, value.</summary>
-    Private Shared Sub Fill(grid As AxvaSpread, ParamArray cells() As Object)
-        For i = 0 To cells.Length - 1 Step 3
-            grid.SetText(CInt(cells(i)), CInt(cells(i + 1)), cells(i + 2))
-        Next
-    End Sub
 
     ''' <summary>The 2.3 control totals and 2.4 citizenship entered on the first learner page and saved: level 1 has 3
     ''' male and 2 female students, level 9 has 1 and 1, level 10 has 1 and 0, levels 2 to 8 are not applicable; all
@@ -66,7 +29,7 @@ Public Class LearnerTests
         LearnerMenu().cmdEnrolment.PerformClick()
         Dim page = Forms.frmLearnerInfo2
         For c = 3 To 9
-            Type(page.gridEnrolment, c, 9, "x"c)
+            Key(page.gridEnrolment, c, 9, "x"c)
         Next
         Fill(page.gridEnrolment, 2, 10, 3, 2, 11, 2, 10, 10, 1, 10, 11, 1, 11, 10, 1, 11, 11, 0)
         Fill(page.gridEnrolment, 4, 18, 3, 4, 19, 2, 12, 18, 1, 12, 19, 1, 13, 18, 1, 13, 19, 0)
@@ -90,20 +53,20 @@ Public Class LearnerTests
             page.cmdSave.PerformClick()
             Assert.Equal("You must enter headcount data or mark the grade/level as Not Applicable for LANMERO Sub-Level 2 before you can save.", d.Last)
             For c = 3 To 11
-                Type(page.gridEnrolment, c, 9, "x"c)
+                Key(page.gridEnrolment, c, 9, "x"c)
             Next
             Fill(page.gridEnrolment, 4, 18, 2)
             page.cmdSave.PerformClick()
             Assert.Equal("THE SUM OF THE TOTALS OF 2.4.1 AND 2.4.2 MUST EQUAL THE TOTALS FROM 2.3", d.Last)
-            Assert.Equal(0L, Db("select count(*) from tbl_Learner_Enrolled"))
+            Assert.Equal(0L, Query("select count(*) from tbl_Learner_Enrolled"))
             Fill(page.gridEnrolment, 4, 25, 1)
             page.cmdSave.PerformClick()
             Assert.Equal(2, d.Messages.Count)
             Assert.Equal(System.Drawing.SystemColors.Control, page.cmdSave.BackColor)
         End Using
-        Assert.Equal(5L, Db("select sum(Quantity) from tbl_Learner_Enrolled where NatEMIS = ?", Emis))
-        Assert.Equal(9L, Db("select count(*) from tbl_Levels_Offered where Answer = 2"))
-        Assert.Equal(1L, Db("select sum(Quantity) from tbl_Learner_Enrolled_Citizenship where CitezenshipCD = 2"))
+        Assert.Equal(5L, Query("select sum(Quantity) from tbl_Learner_Enrolled where NatEMIS = ?", Emis))
+        Assert.Equal(9L, Query("select count(*) from tbl_Levels_Offered where Answer = 2"))
+        Assert.Equal(1L, Query("select sum(Quantity) from tbl_Learner_Enrolled_Citizenship where CitezenshipCD = 2"))
     End Sub
 
     <Fact>
@@ -114,9 +77,7 @@ Public Class LearnerTests
         Assert.True(view.optLearnerEnrollment.Visible)
         Assert.Equal("1", view.txtLearnerEnrol.Text)
         view.optLearnerEnrollment.Checked = True
-        Dim total As Object = Nothing
-        view.gridschools.GetText(3, 1, total)
-        Assert.Equal(8.0, total)
+        Assert.Equal(8.0, Cell(view.gridschools, 3, 1))
     End Sub
 
     ''' <summary>Saves a page with figures that do not balance with 2.3 (its message, nothing written), then with the
@@ -126,15 +87,16 @@ Public Class LearnerTests
             Fill(grid, bad)
             save.PerformClick()
             Assert.Equal(message, d.Last)
-            Assert.Equal(0L, Db("select count(*) from " & table))
+            Assert.Equal(0L, Query("select count(*) from " & table))
             Fill(grid, rest)
             save.PerformClick()
             Assert.Equal(1, d.Messages.Count)
         End Using
-        Assert.Equal(total, CDbl(Db("select sum(Quantity) from " & table & " where NatEMIS = ?", Emis)))
+        Assert.Equal(total, CDbl(Query("select sum(Quantity) from " & table & " where NatEMIS = ?", Emis)))
     End Sub
 
     Private Const NotBalanced = "does not balance with the headcount total for this level entered in Question 2.3" & vbCrLf & "You cannot save your data unless your totals balance."
+    Private Const LevelsNotBalanced = "Your total does not balance with the headcount total for these levels entered in Question 2.3" & vbCrLf & "You cannot save your data unless your totals balance."
 
     <Fact>
     Public Sub RaceBalancesWithEachLevel()
@@ -160,7 +122,7 @@ Public Class LearnerTests
             females.cmdSave.PerformClick()
             Assert.Equal(1, d.Messages.Count)
         End Using
-        Assert.Equal(8.0, CDbl(Db("select sum(Quantity) from tbl_Learner_AgeEnrolment")))
+        Assert.Equal(8.0, CDbl(Query("select sum(Quantity) from tbl_Learner_AgeEnrolment")))
     End Sub
 
     <Fact>
@@ -176,13 +138,11 @@ Public Class LearnerTests
         BackToLearnerMenu(ControlTotals().cmdMenu).cmdQualification.PerformClick()
         Dim page = Forms.frmLearnerInfo7
         SavesOnlyWhenBalanced(page.cmdSave, page.gridQualification, "tbl_OccupationalQualifications", 2,
-                              "Your total does not balance with the headcount total for these levels entered in Question 2.3" & vbCrLf & "You cannot save your data unless your totals balance.",
+                              LevelsNotBalanced,
                               {2, 6, 123, 3, 6, "Welding", 4, 6, 4, 5, 6, 2, 6, 6, 1}, {6, 6, 2})
-        Assert.Equal(5L, Db("select NQF_Field from tbl_OccupationalQualifications"))
+        Assert.Equal(5L, Query("select NQF_Field from tbl_OccupationalQualifications"))
         BackToLearnerMenu(page.cmdMenu).cmdQualification.PerformClick()
-        Dim field As Object = Nothing
-        Forms.frmLearnerInfo7.gridQualification.GetText(4, 6, field)
-        Assert.Equal("5", field)
+        Assert.Equal("5", Cell(Forms.frmLearnerInfo7.gridQualification, 4, 6))
     End Sub
 
     <Fact>
@@ -190,15 +150,13 @@ Public Class LearnerTests
         BackToLearnerMenu(ControlTotals().cmdMenu).cmdProgram.PerformClick()
         Dim page = Forms.frmLearnerInfo7_2
         SavesOnlyWhenBalanced(page.cmdSave, page.gridProgram, "tbl_LearningProgramme", 1,
-                              "Your total does not balance with the headcount total for these levels entered in Question 2.3" & vbCrLf & "You cannot save your data unless your totals balance.",
+                              LevelsNotBalanced,
                               {2, 6, "Sewing", 5, 6, "Basic", 10, 6, 6, 12, 6, 2}, {12, 6, 1})
         Using d As New Dialogs
             BackToLearnerMenu(page.cmdMenu).cmdProgram.PerformClick()
             Assert.Empty(d.Messages)
         End Using
-        Dim name As Object = Nothing
-        Forms.frmLearnerInfo7_2.gridProgram.GetText(2, 6, name)
-        Assert.Equal("Sewing", name)
+        Assert.Equal("Sewing", Cell(Forms.frmLearnerInfo7_2.gridProgram, 2, 6))
     End Sub
 
     <Fact>
@@ -207,7 +165,7 @@ Public Class LearnerTests
         Dim page = Forms.frmLearnerInfo7_3
         SavesOnlyWhenBalanced(page.cmdSave, page.gridFirstTimeEnrolment, "tbl_Learner_EmploymentStatus", 8, "Your total for table 3.9 " & NotBalanced,
                               {2, 6, 1, 3, 13, 3, 3, 14, 2, 11, 15, 1, 11, 16, 1}, {12, 21, 1})
-        Assert.Equal(1L, Db("select sum(Quantity) from tbl_Learner_FirstTime_Enrolment"))
+        Assert.Equal(1L, Query("select sum(Quantity) from tbl_Learner_FirstTime_Enrolment"))
     End Sub
 
     <Fact>
@@ -216,7 +174,7 @@ Public Class LearnerTests
         Dim page = Forms.frmLearnerInfo10
         SavesOnlyWhenBalanced(page.cmdSave, page.gridPlacement, "tbl_Learner_Placement_Test", 2, "Please complete Question 3.14 to continue",
                               {4, 28, 1}, {3, 6, 2})
-        Assert.Equal(1L, Db("select sum(Quantity) from tbl_Learner_OrdinarySchools"))
+        Assert.Equal(1L, Query("select sum(Quantity) from tbl_Learner_OrdinarySchools"))
     End Sub
 
     <Theory>
@@ -232,7 +190,7 @@ Public Class LearnerTests
         Dim page = Application.OpenForms.Cast(Of Form).Last()
         CType(page.Controls.Find(grid, True)(0), AxvaSpread).SetText(col, row, 4)
         CType(page.Controls.Find("cmdSave", True)(0), Button).PerformClick()
-        Assert.Equal(4.0, CDbl(Db("select sum(Quantity) from " & table & " where NatEMIS = ?", Emis)))
+        Assert.Equal(4.0, CDbl(Query("select sum(Quantity) from " & table & " where NatEMIS = ?", Emis)))
     End Sub
 
     Private Shared ReadOnly Chain As String() = {"frmLearnerInfo2", "frmLearnerInfo2_1", "frmLearnerInfo3", "frmLearnerInfo4", "frmLearnerInfo5", "frmLearnerInfo5_2",
@@ -299,31 +257,27 @@ Public Class LearnerTests
         LearnerMenu().cmdEnrolment.PerformClick()
         Dim page = Forms.frmLearnerInfo2
         For c = 3 To 11
-            Type(page.gridEnrolment, c, 9, "x"c)
+            Key(page.gridEnrolment, c, 9, "x"c)
         Next
         Fill(page.gridEnrolment, 2, 10, 3, 2, 11, 2, 4, 18, 2, 5, 18, 1, 4, 19, 2)
         Using d As New Dialogs
             page.cmdSave.PerformClick()
             Assert.Equal("THE GRAND TOTALS OF 2.4 MUST EQUAL THE GRAND TOTALS FROM 2.3", d.Last)
         End Using
-        Assert.Equal(0L, Db("select count(*) from tbl_Learner_Enrolled_Citizenship"))
+        Assert.Equal(0L, Query("select count(*) from tbl_Learner_Enrolled_Citizenship"))
     End Sub
 
     <Fact>
     Public Sub NotApplicableMarkClearsAndLocksTheLevelAndComesBackOnReload()
         Dim grid = ControlTotals().gridEnrolment
-        Dim read = Function(col As Integer, row As Integer)
-                       Dim v As Object = Nothing
-                       Forms.frmLearnerInfo2.gridEnrolment.GetText(col, row, v)
-                       Return v
-                   End Function
-        Type(grid, 3, 10, "7"c)
+        Dim read = Function(col As Integer, row As Integer) Cell(Forms.frmLearnerInfo2.gridEnrolment, col, row)
+        Key(grid, 3, 10, "7"c)
         Assert.Null(read(3, 10))
-        Type(grid, 3, 9, "a"c)
+        Key(grid, 3, 9, "a"c)
         Assert.Null(read(3, 9))
-        Type(grid, 3, 10, "7"c)
+        Key(grid, 3, 10, "7"c)
         Assert.Equal(7.0, read(3, 10))
-        Type(grid, 3, 9, "x"c)
+        Key(grid, 3, 9, "x"c)
         Assert.Equal("X", read(3, 9))
         Assert.Null(read(3, 10))
         Assert.Equal(System.Drawing.Color.Yellow, Forms.frmLearnerInfo2.cmdSave.BackColor)
@@ -331,7 +285,7 @@ Public Class LearnerTests
             BackToLearnerMenu(Forms.frmLearnerInfo2.cmdMenu).cmdEnrolment.PerformClick()
             Assert.Equal("You have NOT saved your data. Are you sure you want to exit without saving?", d.Last)
         End Using
-        Type(Forms.frmLearnerInfo2.gridEnrolment, 4, 11, "7"c)
+        Key(Forms.frmLearnerInfo2.gridEnrolment, 4, 11, "7"c)
         Assert.Equal("X", read(4, 9))
         Assert.Null(read(4, 11))
         Assert.Equal(3.0, read(2, 10))
@@ -350,13 +304,10 @@ Public Class LearnerTests
     Public Sub LevelsWithoutControlTotalsAreLocked()
         BackToLearnerMenu(ControlTotals().cmdMenu).cmdAgeMale.PerformClick()
         Dim grid = Forms.frmLearnerInfo3.gridAge
-        Type(grid, 3, 7, "4"c)
-        Type(grid, 2, 7, "4"c)
-        Dim level1 As Object = Nothing, level2 As Object = Nothing
-        grid.GetText(2, 7, level1)
-        grid.GetText(3, 7, level2)
-        Assert.Equal(4.0, level1)
-        Assert.Null(level2)
+        Key(grid, 3, 7, "4"c)
+        Key(grid, 2, 7, "4"c)
+        Assert.Equal(4.0, Cell(grid, 2, 7))
+        Assert.Null(Cell(grid, 3, 7))
         grid.Col = 3
         grid.Row = 7
         Assert.Equal(System.Drawing.Color.FromArgb(223, 223, 223), grid.BackColor)

@@ -15,6 +15,14 @@ Public Class MenuTests
         CloseAll()
     End Sub
 
+    ''' <summary>StartAsAdministrator with the centres, then a click on the name of the centre in this row of the main
+    ''' menu's list; gives the main menu.</summary>
+    Private Shared Function StartOnCentre(centreRow As Integer) As Global.ObviRel.frmSelectSchool
+        Dim menu = StartAsAdministrator(Centres)
+        ClickCell(menu.gridSchools, 3, centreRow)
+        Return menu
+    End Function
+
     <Fact>
     Public Sub MenuListsTheProvincesCentresCetFirstAndSelectsTheFirst()
         Dim menu = StartAsAdministrator(Centres)
@@ -50,7 +58,7 @@ Public Class MenuTests
 
     <Fact>
     Public Sub ClickingACentreSelectsItAndSetsTheButtonsForItsType()
-        Dim menu = StartOnCentre(2, Centres)
+        Dim menu = StartOnCentre(2)
         Assert.Equal("Alpha CLC", menu.txtSchoolName.Text)
         Assert.Equal("Selected Centre", menu.GroupBox1.Text)
         Assert.Equal(700000001.0, Global.ObviRel.modCentralRoutines.gEmisnumber)
@@ -78,13 +86,13 @@ Public Class MenuTests
     Public Sub MenuButtonsOpenTheSelectedCentresScreens()
         ' The bare centre rows make the screens report their empty fields; only where each button goes counts here.
         Using New Dialogs
-            Dim menu = StartOnCentre(2, Centres)
+            Dim menu = StartOnCentre(2)
             menu.cmdMenu1.PerformClick()
             Assert.True(Forms.frmGeneralInfo1.Visible)
             Assert.True(menu.IsDisposed)
             For Each button In {"cmdMenu2", "cmdMenu4", "cmdMenu5"}
                 CloseAll()
-                menu = StartOnCentre(2, Centres)
+                menu = StartOnCentre(2)
                 CType(menu.Controls.Find(button, True)(0), Button).PerformClick()
                 Assert.True(menu.IsDisposed, button)
             Next

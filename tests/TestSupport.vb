@@ -108,14 +108,6 @@ Public Module Session
         Return Global.ObviRel.My.MyProject.Forms.frmSelectSchool
     End Function
 
-    ''' <summary>StartAsAdministrator with the rows, then a click on the name of the centre in this row of the main
-    ''' menu's list; gives the main menu.</summary>
-    Public Function StartOnCentre(centreRow As Integer, ParamArray rows() As String) As Global.ObviRel.frmSelectSchool
-        Dim menu = StartAsAdministrator(rows)
-        ClickCell(menu.gridSchools, 3, centreRow)
-        Return menu
-    End Function
-
     ''' <summary>Closes every form the test left open, without ending the test run.</summary>
     Public Sub CloseAll()
         Global.ObviRel.modCentralRoutines.closeApplicationFlag = False
