@@ -1,6 +1,5 @@
 ' The grid control's rules that the program's jobs rest on.
 Imports System.Drawing
-Imports System.Reflection
 Imports AxFPSpread
 
 Public Class GridTests
@@ -15,11 +14,6 @@ Public Class GridTests
         g.GetText(col, row, v)
         Return v
     End Function
-
-    ' A key the user types on the active cell.
-    Private Shared Sub Type(g As AxvaSpread, key As Char)
-        GetType(Control).GetMethod("OnKeyPress", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(g, {New KeyPressEventArgs(key)})
-    End Sub
 
     <Fact>
     Public Sub GetTextGivesNothingDoubleStringOrCheckText()
@@ -86,12 +80,10 @@ Public Class GridTests
                                      g.SetText(2, 2, "7")
                                  End Sub
         Assert.Equal(1, g.ActiveRow)
-        g.SetActiveCell(1, 2)
-        Type(g, "4"c)
+        Key(g, 1, 2, "4"c)
         g.SetText(1, 1, 5)
         g.ClearRange(1, 1, 1, 1, True)
-        g.SetActiveCell(3, 1)
-        Type(g, "9"c)
+        Key(g, 3, 1, "9"c)
         Assert.Equal(1, seen.Count)
         Assert.Equal(New Object() {1, 2, 4.0}, seen(0))
         Assert.Equal(7.0, Read(g, 2, 2))

@@ -137,8 +137,7 @@ Public Class LearnerTests
     Public Sub OccupationalQualificationsBalanceWithLevel9AndKeepTheirNqfField()
         BackToLearnerMenu(ControlTotals().cmdMenu).cmdQualification.PerformClick()
         Dim page = Forms.frmLearnerInfo7
-        SavesOnlyWhenBalanced(page.cmdSave, page.gridQualification, "tbl_OccupationalQualifications", 2,
-                              LevelsNotBalanced,
+        SavesOnlyWhenBalanced(page.cmdSave, page.gridQualification, "tbl_OccupationalQualifications", 2, LevelsNotBalanced,
                               {2, 6, 123, 3, 6, "Welding", 4, 6, 4, 5, 6, 2, 6, 6, 1}, {6, 6, 2})
         Assert.Equal(5L, Query("select NQF_Field from tbl_OccupationalQualifications"))
         BackToLearnerMenu(page.cmdMenu).cmdQualification.PerformClick()
@@ -149,8 +148,7 @@ Public Class LearnerTests
     Public Sub SkillsProgrammesBalanceWithLevel10()
         BackToLearnerMenu(ControlTotals().cmdMenu).cmdProgram.PerformClick()
         Dim page = Forms.frmLearnerInfo7_2
-        SavesOnlyWhenBalanced(page.cmdSave, page.gridProgram, "tbl_LearningProgramme", 1,
-                              LevelsNotBalanced,
+        SavesOnlyWhenBalanced(page.cmdSave, page.gridProgram, "tbl_LearningProgramme", 1, LevelsNotBalanced,
                               {2, 6, "Sewing", 5, 6, "Basic", 10, 6, 6, 12, 6, 2}, {12, 6, 1})
         Using d As New Dialogs
             BackToLearnerMenu(page.cmdMenu).cmdProgram.PerformClick()
