@@ -15,10 +15,12 @@ Public Class MenuTests
         CloseAll()
     End Sub
 
-    Private Shared Function Cell(grid As AxFPSpread.AxvaSpread, col As Integer, row As Integer) As Object
-        Dim value As Object = Nothing
-        grid.GetText(col, row, value)
-        Return value
+    ''' <summary>StartAsAdministrator with the centres, then a click on the name of the centre in this row of the main
+    ''' menu's list; gives the main menu.</summary>
+    Private Shared Function StartOnCentre(centreRow As Integer) As Global.ObviRel.frmSelectSchool
+        Dim menu = StartAsAdministrator(Centres)
+        ClickCell(menu.gridSchools, 3, centreRow)
+        Return menu
     End Function
 
     <Fact>
@@ -56,8 +58,7 @@ Public Class MenuTests
 
     <Fact>
     Public Sub ClickingACentreSelectsItAndSetsTheButtonsForItsType()
-        Dim menu = StartAsAdministrator(Centres)
-        ClickCell(menu.gridSchools, 3, 2)
+        Dim menu = StartOnCentre(2)
         Assert.Equal("Alpha CLC", menu.txtSchoolName.Text)
         Assert.Equal("Selected Centre", menu.GroupBox1.Text)
         Assert.Equal(700000001.0, Global.ObviRel.modCentralRoutines.gEmisnumber)
@@ -85,15 +86,13 @@ Public Class MenuTests
     Public Sub MenuButtonsOpenTheSelectedCentresScreens()
         ' The bare centre rows make the screens report their empty fields; only where each button goes counts here.
         Using New Dialogs
-            Dim menu = StartAsAdministrator(Centres)
-            ClickCell(menu.gridSchools, 3, 2)
+            Dim menu = StartOnCentre(2)
             menu.cmdMenu1.PerformClick()
             Assert.True(Forms.frmGeneralInfo1.Visible)
             Assert.True(menu.IsDisposed)
             For Each button In {"cmdMenu2", "cmdMenu4", "cmdMenu5"}
                 CloseAll()
-                menu = StartAsAdministrator(Centres)
-                ClickCell(menu.gridSchools, 3, 2)
+                menu = StartOnCentre(2)
                 CType(menu.Controls.Find(button, True)(0), Button).PerformClick()
                 Assert.True(menu.IsDisposed, button)
             Next
@@ -110,7 +109,7 @@ Public Class MenuTests
         Dim menu = StartAsAdministrator()
         Using boxes As New Dialogs
             menu.cmdMenu2.PerformClick()
-                Assert.Equal("Please select or add a new centre to continue.", boxes.Last)
+            Assert.Equal("Please select or add a new centre to continue.", boxes.Last)
         End Using
         Assert.False(Forms.frmStaff.Visible)
     End Sub
