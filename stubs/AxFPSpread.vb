@@ -736,23 +736,26 @@ Namespace Global.AxFPSpread
                 AddHandler doc.PrintPage,
                     Sub(sender, e)
                         Dim area = e.MarginBounds
-                        If PrintHeader <> "" Then
-                            e.Graphics.DrawString(PrintHeader, Font, Brushes.Black, area.Location)
-                            area.Y += Font.Height * 2
-                            area.Height -= Font.Height * 2
-                        End If
+                        Dim top = If(PrintHeader <> "", Font.Height * 2, 0)
                         Dim scale = Math.Min(1.0F, CSng(area.Width / Math.Max(x, 1)))
                         Dim page As New List(Of Integer())
                         Dim y = 0
                         If colHeads Then page.Add({0, 0, headH}) : y = headH
-                        Do While nextRow < shown.Count AndAlso (y + rows(shown(nextRow)).Height) * scale <= area.Height
+                        Do While nextRow < shown.Count AndAlso (top + y + rows(shown(nextRow)).Height) * scale <= area.Height
                             page.Add({shown(nextRow), y, rows(shown(nextRow)).Height})
                             y += rows(shown(nextRow)).Height
                             nextRow += 1
                         Loop
-                        e.Graphics.TranslateTransform(area.X, area.Y)
-                        e.Graphics.ScaleTransform(scale, scale)
-                        DrawSheet(e.Graphics, cols, page, False)
+                        ' The page is drawn on a picture first: under Mono, text drawn straight on a printer page lands
+                        ' in the wrong place.
+                        Using picture As New Bitmap(Math.Max(x, 1) * 3, Math.Max(top + y, 1) * 3), g = Graphics.FromImage(picture)
+                            g.Clear(Color.White)
+                            g.ScaleTransform(3, 3)
+                            If PrintHeader <> "" Then g.DrawString(PrintHeader, Font, Brushes.Black, 0, 0)
+                            g.TranslateTransform(0, top)
+                            DrawSheet(g, cols, page, False)
+                            e.Graphics.DrawImage(picture, area.X, area.Y, x * scale, (top + y) * scale)
+                        End Using
                         e.HasMorePages = nextRow < shown.Count AndAlso page.Count > If(colHeads, 1, 0)
                     End Sub
                 Try
