@@ -1,6 +1,7 @@
 ' Replacement for the FarPoint Spread ActiveX grid (AxFPSpread.AxvaSpread; ActiveX is not to be had here): a
 ' control that keeps its cells, draws and edits them, and reads its layout, as text, from the string resource
-' "<grid name>.Layout" of its form (layout format: notes/grids.md part C, plus the kind "combo <a>|<b>|...").
+' "<grid name>.Layout" of its form (layout format: notes/grids.md part C, plus the kind "combo <a>|<b>|...",
+' less the row-header bar: "headers" takes none or cols).
 Imports System.ComponentModel
 Imports System.Drawing
 Imports System.Drawing.Printing
@@ -114,13 +115,13 @@ Namespace Global.AxFPSpread
         Public Property PrintMarginLeft As Integer
         Public Property PrintMarginTop As Integer
 
-        ' rows(0) is the column-header row; Cells(0) of each row is its row header. templates(k) is the format
+        ' rows(0) is the column-header row; Cells(0) of each row is never shown. templates(k) is the format
         ' of column k for rows added later; widths(k) its width in characters (0 = share the free width).
         Private ReadOnly rows As New List(Of SheetRow)
         Private ReadOnly templates As New List(Of Cell)
         Private ReadOnly widths As New List(Of Integer)
         Private maxCols As Integer
-        Private colHeads, rowHeads, isList, sortable As Boolean
+        Private colHeads, isList, sortable As Boolean
         Private curCol As Integer = 1
         Private curRow As Integer = 1
         Private selCol, selRow As Integer
@@ -130,7 +131,7 @@ Namespace Global.AxFPSpread
         ' What Measure works out: column widths, the visible rows, the header bars and the base row height.
         Private colW As Integer()
         Private ReadOnly shown As New List(Of Integer)
-        Private headW, headH, lineH As Integer
+        Private headH, lineH As Integer
 
         Private WithEvents editor As New CellEditor With {.BorderStyle = BorderStyle.None, .Visible = False}
         Private WithEvents chooser As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Visible = False}
@@ -192,8 +193,7 @@ Namespace Global.AxFPSpread
                         Case "size"
                             SizeSheet(CInt(words(1)), CInt(words(2)))
                         Case "headers"
-                            colHeads = words(1) = "cols" OrElse words(1) = "both"
-                            rowHeads = words(1) = "rows" OrElse words(1) = "both"
+                            colHeads = words(1) = "cols"
                         Case "list"
                             isList = True
                             sortable = words.Length > 1 AndAlso words(1) = "sort"
@@ -549,13 +549,12 @@ Namespace Global.AxFPSpread
             If Not dirty Then Return
             dirty = False
             lineH = Font.Height + 5
-            headW = If(rowHeads, TextRenderer.MeasureText(MaxRows.ToString(), Font).Width + 12, 0)
             shown.Clear()
             For r = 1 To MaxRows
                 If Not rows(r).Hidden Then shown.Add(r)
             Next
             Dim charW = CInt(Measurer.MeasureString("0000000000", Font).Width / 10)
-            Dim free = ClientSize.Width - headW - If(shown.Count * lineH > ClientSize.Height - lineH, vbar.Width, 0)
+            Dim free = ClientSize.Width - If(shown.Count * lineH > ClientSize.Height - lineH, vbar.Width, 0)
             Dim shares = 0
             ReDim colW(maxCols)
             For k = 1 To maxCols
@@ -583,7 +582,7 @@ Namespace Global.AxFPSpread
             If Not vbar.Visible Then vbar.Value = 0
             vbar.LargeChange = Math.Max(1, page \ lineH - 1)
             vbar.Maximum = Math.Max(0, shown.Count - 1)
-            hbar.Visible = colW.Sum() > ClientSize.Width - headW - If(vbar.Visible, vbar.Width, 0)
+            hbar.Visible = colW.Sum() > ClientSize.Width - If(vbar.Visible, vbar.Width, 0)
             hbar.LargeChange = 1
             hbar.Maximum = Math.Max(0, maxCols - 1)
             If Not hbar.Visible Then hbar.Value = 0
@@ -604,8 +603,7 @@ Namespace Global.AxFPSpread
         Private Function ScreenCols() As List(Of Integer())
             Measure()
             Dim list As New List(Of Integer())
-            If rowHeads Then list.Add({0, 0, headW})
-            Dim x = headW
+            Dim x = 0
             For k = hbar.Value + 1 To maxCols
                 If x >= ClientSize.Width Then Exit For
                 list.Add({k, x, colW(k)})
@@ -643,7 +641,7 @@ Namespace Global.AxFPSpread
             Loop
             If curCol > maxCols Then Return
             If curCol - 1 < hbar.Value Then hbar.Value = curCol - 1
-            Do While curCol - 1 > hbar.Value AndAlso headW + Enumerable.Range(hbar.Value + 1, curCol - hbar.Value).Sum(Function(k) colW(k)) > ClientSize.Width - If(vbar.Visible, vbar.Width, 0)
+            Do While curCol - 1 > hbar.Value AndAlso Enumerable.Range(hbar.Value + 1, curCol - hbar.Value).Sum(Function(k) colW(k)) > ClientSize.Width - If(vbar.Visible, vbar.Width, 0)
                 hbar.Value += 1
             Loop
         End Sub
@@ -655,9 +653,8 @@ Namespace Global.AxFPSpread
             DrawSheet(e.Graphics, ScreenCols(), ScreenRows(), True)
         End Sub
 
-        Private Function HeadText(col As Integer, row As Integer) As String
-            If row = 0 AndAlso col > 0 Then Return If(Display(col, 0) <> "", Display(col, 0), If(col > 26, ChrW(64 + (col - 1) \ 26), "") & ChrW(65 + (col - 1) Mod 26))
-            Return If(row > 0, row.ToString(), "")
+        Private Function HeadText(col As Integer) As String
+            Return If(Display(col, 0) <> "", Display(col, 0), If(col > 26, ChrW(64 + (col - 1) \ 26), "") & ChrW(65 + (col - 1) Mod 26))
         End Function
 
         Private Sub DrawSheet(g As Graphics, cols As List(Of Integer()), rws As List(Of Integer()), onScreen As Boolean)
@@ -665,15 +662,15 @@ Namespace Global.AxFPSpread
                 For Each c In cols
                     Dim box As New Rectangle(c(1), r(1), c(2), r(2))
                     Dim cell = At(c(0), r(0))
-                    Using fill As New SolidBrush(BackOf(cell, c(0), r(0), onScreen))
+                    Using fill As New SolidBrush(BackOf(cell, r(0), onScreen))
                         g.FillRectangle(fill, box)
                     End Using
                     g.DrawLine(Pens.Silver, box.Right - 1, box.Top, box.Right - 1, box.Bottom - 1)
                     g.DrawLine(Pens.Silver, box.Left, box.Bottom - 1, box.Right - 1, box.Bottom - 1)
-                    If c(0) > 0 AndAlso r(0) > 0 AndAlso cell.Kind = "check" Then
+                    If r(0) > 0 AndAlso cell.Kind = "check" Then
                         ControlPaint.DrawCheckBox(g, New Rectangle(box.X + (box.Width - 13) \ 2, box.Y + (box.Height - 13) \ 2, 13, 13), If(CStr(cell.Value) = "1", ButtonState.Checked, ButtonState.Normal) Or ButtonState.Flat)
                     End If
-                    If onScreen AndAlso c(0) > 0 AndAlso r(0) > 0 AndAlso cell.Kind = "combo" AndAlso Not cell.Locked Then
+                    If onScreen AndAlso r(0) > 0 AndAlso cell.Kind = "combo" AndAlso Not cell.Locked Then
                         ControlPaint.DrawComboButton(g, New Rectangle(box.Right - 15, box.Y + 1, 13, box.Height - 3), ButtonState.Flat)
                     End If
                 Next
@@ -683,22 +680,22 @@ Namespace Global.AxFPSpread
                     For i = 0 To cols.Count - 1
                         Dim c = cols(i)
                         Dim cell = At(c(0), r(0))
-                        Dim text = If(c(0) = 0 OrElse r(0) = 0, HeadText(c(0), r(0)), Display(c(0), r(0)))
+                        Dim text = If(r(0) = 0, HeadText(c(0)), Display(c(0), r(0)))
                         If text = "" OrElse (cell.Kind = "check" AndAlso r(0) > 0) Then Continue For
                         Dim box As New Rectangle(c(1), r(1), c(2), r(2))
-                        If cell.Kind = "label" AndAlso c(0) > 0 AndAlso r(0) > 0 Then
+                        If cell.Kind = "label" AndAlso r(0) > 0 Then
                             box.Width = Room(c(0), r(0), cols(cols.Count - 1)(0) + 1)
                             If box.Width > c(2) Then
-                                Using fill As New SolidBrush(BackOf(cell, c(0), r(0), onScreen))
+                                Using fill As New SolidBrush(BackOf(cell, r(0), onScreen))
                                     g.FillRectangle(fill, box.X, box.Y, box.Width - 1, box.Height - 1)
                                 End Using
                             End If
                         End If
-                        Dim align = If(c(0) = 0 OrElse r(0) = 0, 2, cell.Align)
+                        Dim align = If(r(0) = 0, 2, cell.Align)
                         If align < 0 Then align = If("int dec sum".Contains(cell.Kind), 1, If(cell.Kind = "mark", 2, 0))
                         format.Alignment = {StringAlignment.Near, StringAlignment.Far, StringAlignment.Center}(align)
                         format.FormatFlags = If(cell.Kind = "label" OrElse r(0) = 0, 0, StringFormatFlags.NoWrap)
-                        Dim ink = If(onScreen AndAlso isList AndAlso r(0) = curRow AndAlso c(0) > 0, SystemColors.HighlightText, ForeColor)
+                        Dim ink = If(onScreen AndAlso isList AndAlso r(0) = curRow, SystemColors.HighlightText, ForeColor)
                         Using brush As New SolidBrush(ink)
                             g.DrawString(text, Font, brush, New RectangleF(box.X + 2, box.Y + 1, box.Width - 5, box.Height - 2), format)
                         End Using
@@ -715,8 +712,8 @@ Namespace Global.AxFPSpread
             End If
         End Sub
 
-        Private Function BackOf(cell As Cell, col As Integer, row As Integer, onScreen As Boolean) As Color
-            If col = 0 OrElse row = 0 Then Return SystemColors.Control
+        Private Function BackOf(cell As Cell, row As Integer, onScreen As Boolean) As Color
+            If row = 0 Then Return SystemColors.Control
             If onScreen AndAlso isList AndAlso row = curRow Then Return SystemColors.Highlight
             Return cell.Back
         End Function
@@ -727,9 +724,9 @@ Namespace Global.AxFPSpread
             Measure()
             Dim cols As New List(Of Integer())
             Dim x = 0
-            For k = If(rowHeads, 0, 1) To maxCols
-                cols.Add({k, x, If(k = 0, headW, colW(k))})
-                x += cols(cols.Count - 1)(2)
+            For k = 1 To maxCols
+                cols.Add({k, x, colW(k)})
+                x += colW(k)
             Next
             Dim nextRow = 0
             Using doc As New PrintDocument
@@ -870,7 +867,7 @@ Namespace Global.AxFPSpread
             RaiseEvent MouseDownEvent(Me, New _DSpreadEvents_MouseDownEvent(CShort(CInt(e.Button) >> 20), CShort(CInt(ModifierKeys) >> 16), e.X, e.Y))
             Dim c = ScreenCols().Find(Function(k) e.X >= k(1) AndAlso e.X < k(1) + k(2))
             Dim r = ScreenRows().Find(Function(k) e.Y >= k(1) AndAlso e.Y < k(1) + k(2))
-            If c Is Nothing OrElse r Is Nothing OrElse c(0) = 0 Then Return
+            If c Is Nothing OrElse r Is Nothing Then Return
             If r(0) = 0 Then
                 If sortable Then Sort(c(0))
                 Return
