@@ -23,47 +23,16 @@ Namespace Global.FPSpread
 End Namespace
 
 Namespace Global.AxFPSpread
+    ' The event arguments: no handler of the program reads any of them.
     Public Class _DSpreadEvents_KeyPressEvent
-        Public keyAscii As Short
-        Public Sub New(keyAscii As Short)
-            Me.keyAscii = keyAscii
-        End Sub
     End Class
     Public Class _DSpreadEvents_KeyDownEvent
-        Public keyCode As Short
-        Public shift As Short
-        Public Sub New(keyCode As Short, shift As Short)
-            Me.keyCode = keyCode
-            Me.shift = shift
-        End Sub
     End Class
     Public Class _DSpreadEvents_EditChangeEvent
-        Public col As Integer
-        Public row As Integer
-        Public Sub New(col As Integer, row As Integer)
-            Me.col = col
-            Me.row = row
-        End Sub
     End Class
     Public Class _DSpreadEvents_MouseDownEvent
-        Public button As Short
-        Public shift As Short
-        Public x As Single
-        Public y As Single
-        Public Sub New(button As Short, shift As Short, x As Single, y As Single)
-            Me.button = button
-            Me.shift = shift
-            Me.x = x
-            Me.y = y
-        End Sub
     End Class
     Public Class _DSpreadEvents_ClickEvent
-        Public col As Integer
-        Public row As Integer
-        Public Sub New(col As Integer, row As Integer)
-            Me.col = col
-            Me.row = row
-        End Sub
     End Class
 
     ' One cell: its layout kind (label, text, int, dec, check, mark, sum, combo), value and format.
@@ -809,7 +778,7 @@ Namespace Global.AxFPSpread
         End Function
 
         Protected Overrides Sub OnKeyDown(e As KeyEventArgs)
-            RaiseEvent KeyDownEvent(Me, New _DSpreadEvents_KeyDownEvent(CShort(e.KeyCode), CShort(CInt(e.Modifiers) >> 16)))
+            RaiseEvent KeyDownEvent(Me, New _DSpreadEvents_KeyDownEvent())
             Select Case e.KeyCode
                 Case Keys.Up : StepRow(-1)
                 Case Keys.Down : StepRow(1)
@@ -823,7 +792,7 @@ Namespace Global.AxFPSpread
         End Sub
 
         Protected Overrides Sub OnKeyPress(e As KeyPressEventArgs)
-            RaiseEvent KeyPressEvent(Me, New _DSpreadEvents_KeyPressEvent(CShort(AscW(e.KeyChar))))
+            RaiseEvent KeyPressEvent(Me, New _DSpreadEvents_KeyPressEvent())
             Dim cell = At(curCol, curRow)
             If Not Editable(cell) OrElse Hidden(curRow) Then Return
             If cell.Kind = "check" Then
@@ -864,7 +833,7 @@ Namespace Global.AxFPSpread
         Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
             Focus()
             EndEdit()
-            RaiseEvent MouseDownEvent(Me, New _DSpreadEvents_MouseDownEvent(CShort(CInt(e.Button) >> 20), CShort(CInt(ModifierKeys) >> 16), e.X, e.Y))
+            RaiseEvent MouseDownEvent(Me, New _DSpreadEvents_MouseDownEvent())
             Dim c = ScreenCols().Find(Function(k) e.X >= k(1) AndAlso e.X < k(1) + k(2))
             Dim r = ScreenRows().Find(Function(k) e.Y >= k(1) AndAlso e.Y < k(1) + k(2))
             If c Is Nothing OrElse r Is Nothing Then Return
@@ -879,7 +848,7 @@ Namespace Global.AxFPSpread
         End Sub
 
         Protected Overrides Sub OnMouseClick(e As MouseEventArgs)
-            If CellBox(curCol, curRow).Contains(e.Location) Then RaiseEvent ClickEvent(Me, New _DSpreadEvents_ClickEvent(curCol, curRow))
+            If CellBox(curCol, curRow).Contains(e.Location) Then RaiseEvent ClickEvent(Me, New _DSpreadEvents_ClickEvent())
         End Sub
 
         Protected Overrides Sub OnMouseDoubleClick(e As MouseEventArgs)
@@ -1006,7 +975,7 @@ Namespace Global.AxFPSpread
             Dim d As Double
             Store(cell, If(cell.Kind <> "int" AndAlso cell.Kind <> "dec" OrElse Double.TryParse(editor.Text, NumberStyles.Float, CultureInfo.InvariantCulture, d), editor.Text, Nothing))
             Changed()
-            RaiseEvent EditChange(Me, New _DSpreadEvents_EditChangeEvent(editCol, editRow))
+            RaiseEvent EditChange(Me, New _DSpreadEvents_EditChangeEvent())
         End Sub
 
         Private Sub editor_KeyDown(sender As Object, e As KeyEventArgs) Handles editor.KeyDown, chooser.KeyDown
@@ -1017,19 +986,19 @@ Namespace Global.AxFPSpread
                     OnKeyDown(e)
                     e.SuppressKeyPress = True
                 Case Else
-                    RaiseEvent KeyDownEvent(Me, New _DSpreadEvents_KeyDownEvent(CShort(e.KeyCode), CShort(CInt(e.Modifiers) >> 16)))
+                    RaiseEvent KeyDownEvent(Me, New _DSpreadEvents_KeyDownEvent())
             End Select
         End Sub
 
         Private Sub editor_KeyPress(sender As Object, e As KeyPressEventArgs) Handles editor.KeyPress
-            RaiseEvent KeyPressEvent(Me, New _DSpreadEvents_KeyPressEvent(CShort(AscW(e.KeyChar))))
+            RaiseEvent KeyPressEvent(Me, New _DSpreadEvents_KeyPressEvent())
         End Sub
 
         Private Sub chooser_SelectedIndexChanged(sender As Object, e As EventArgs) Handles chooser.SelectedIndexChanged
             If quiet OrElse Not editing Then Return
             Store(At(editCol, editRow), chooser.SelectedItem)
             Changed()
-            RaiseEvent EditChange(Me, New _DSpreadEvents_EditChangeEvent(editCol, editRow))
+            RaiseEvent EditChange(Me, New _DSpreadEvents_EditChangeEvent())
         End Sub
 
         Private Sub editor_Leave(sender As Object, e As EventArgs) Handles editor.Leave, chooser.Leave
