@@ -87,9 +87,10 @@ Public Class frmLearnerInfo10
 
         ' check is total has been entered
         Dim Total As Object = Nothing
-        ' Column 7, row 3 totals the placement figures. Saving stops while it is blank or 0.
+        ' Column 7, row 3 totals the placement figures and stays blank until one is entered (0
+        ' counts). Saving stops only when it returns nothing.
         gridPlacement.GetText(7, 3, Total)
-        If Total Is Nothing OrElse Val(Total) = 0 Then
+        If Total Is Nothing Then
             If Val(Total) = 0 Then
                 UserMessage("Please complete Question 3.14 to continue")
                 Exit Sub
@@ -327,6 +328,7 @@ Public Class frmLearnerInfo10
         If closeApplicationFlag = True Then
             ' The flag is set on load and cleared by save and the navigation buttons; closing ends
             ' the application only while it is still set.
+            closeApplicationFlag = False
             Application.Exit()
         End If
     End Sub

@@ -310,6 +310,7 @@ Friend Class frmLearnerInfo11_2
     Private Sub frmLearnerInfo11_2_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         ' Only a close not started by a button (flag still True) shuts down the whole application.
         If closeApplicationFlag = True Then
+            closeApplicationFlag = False
             System.Windows.Forms.Application.Exit()
         End If
     End Sub

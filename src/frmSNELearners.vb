@@ -163,6 +163,7 @@ Public Class frmSNELearners
     End Sub
 
     Private Sub GetColumns()
+        Array.Clear(vtotal, 0, vtotal.Length)
         Dim rs As ADODB.Recordset = New ADODB.Recordset
         rs.Open("SELECT tbl_Learner_Enrolled.NatEmis, Sum(tbl_Learner_Enrolled.Quantity) AS Total, tbl_Learner_Enrolled.LevelCD FROM tbl_Learner_Enrolled where natemis = " & gEmisnumber & " and CaptureCD = " & gCaptureCD & " and DataYear =" & gYear & " GROUP BY tbl_Learner_Enrolled.NatEmis,  tbl_Learner_Enrolled.LevelCD", cn)
         Dim i As Short

@@ -179,6 +179,7 @@ Public Class frmSNELearners2
         End Try
     End Sub
     Private Sub GetColumns()
+        Array.Clear(vtotal, 0, vtotal.Length)
         ''Gets and sets the columns on the grid
 
         Dim rs1 As New ADODB.Recordset

@@ -93,6 +93,7 @@ Partial Class frmSatelliteInfo1
         '
         'cmdNext
         '
+        Me.cmdNext.Enabled = False
         Me.cmdNext.Location = New System.Drawing.Point(6, 60)
         Me.cmdNext.Name = "cmdNext"
         Me.cmdNext.Size = New System.Drawing.Size(124, 23)

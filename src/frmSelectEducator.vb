@@ -350,7 +350,7 @@ Partial Public Class frmSelectEducator
     Private Sub frmSelectEducator_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         ' The flag is True unless a navigation handler cleared it. While it is True, closing this
         ' window ends the whole application instead of handing over to another form.
-        If closeApplicationFlag Then Application.Exit()
+        If closeApplicationFlag Then closeApplicationFlag = False : Application.Exit()
     End Sub
 
 End Class

@@ -286,6 +286,7 @@ Public Class frmSelectSatellite
         ' This quits the application unless a navigation handler cleared closeApplicationFlag
         ' first.
         If closeApplicationFlag = True Then
+            closeApplicationFlag = False
             Application.Exit()
         End If
     End Sub

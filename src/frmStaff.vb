@@ -373,6 +373,7 @@ Public Class frmStaff
 
         ' Only a close not started by one of this page's buttons ends the application.
         If closeApplicationFlag = True Then
+            closeApplicationFlag = False
             Application.Exit()
         End If
 

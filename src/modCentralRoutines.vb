@@ -61,6 +61,7 @@ Module modCentralRoutines
     Public vtotal(11) As Short
 
     Public Sub GetLevelTotals(ByRef frm As System.Windows.Forms.Form)
+        Array.Clear(vtotal, 0, vtotal.Length)
         Dim Rs As New Adodb.Recordset
         Rs.Open("SELECT tbl_Learner_Enrolled.NatEmis,  Sum(tbl_Learner_Enrolled.Quantity) AS Total, tbl_Learner_Enrolled.LevelCD FROM tbl_Learner_Enrolled where natemis = " & gEmisnumber & " and CaptureCD = " & gcaptureCD & " and DataYear =" & gYear & " GROUP BY tbl_Learner_Enrolled.NatEmis,  tbl_Learner_Enrolled.LevelCD", cn)
         If Rs.EOF Then

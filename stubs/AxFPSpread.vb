@@ -48,6 +48,7 @@ Namespace Global.AxFPSpread
         Public Items As String()
         Public SumCols As String
         Public SumRows As String
+        Public BlankSum As Boolean
 
         Public Function Copy() As Cell
             Return CType(MemberwiseClone(), Cell)
@@ -191,6 +192,7 @@ Namespace Global.AxFPSpread
         End Sub
 
         ' cells c<cols> r<rows> <kind>[:arg] [sum axes | combo items] [lock] [bg=...] [align=l|c|r]
+        ' (sum:blank gives nothing, not 0, until a summed cell holds a number)
         Private Sub ReadCells(words As String())
             Dim axis As Func(Of Integer, Boolean) = Function(n) n < words.Length AndAlso Regex.IsMatch(words(n), "^[cr][\d*]")
             Dim colSpec = "*", rowSpec = "*", i = 1
@@ -205,6 +207,8 @@ Namespace Global.AxFPSpread
                 Dim range = Regex.Match(kind(1), "^(-?\d+)-(-?\d+)$")
                 If proto.Kind = "dec" Then
                     proto.Places = CInt(kind(1))
+                ElseIf proto.Kind = "sum" Then
+                    proto.BlankSum = kind(1) = "blank"
                 ElseIf range.Success Then
                     proto.Min = CDbl(range.Groups(1).Value)
                     proto.Max = CDbl(range.Groups(2).Value)
@@ -300,13 +304,14 @@ Namespace Global.AxFPSpread
             If cell Is Nothing Then Return Nothing
             If cell.Kind = "check" Then Return If(CStr(cell.Value) = "1", "1", "0")
             If cell.Kind <> "sum" Then Return cell.Value
-            Dim total As Double
+            Dim total As Double, counted As Boolean
             For Each r In If(cell.SumRows Is Nothing, {row}.ToList(), Numbers(cell.SumRows, MaxRows))
                 For Each k In If(cell.SumCols Is Nothing, {col}.ToList(), Numbers(cell.SumCols, maxCols))
                     Dim v = If(r = row AndAlso k = col, Nothing, Data(At(k, r), k, r))
-                    If TypeOf v Is Double Then total += CDbl(v)
+                    If TypeOf v Is Double Then total += CDbl(v) : counted = True
                 Next
             Next
+            If cell.BlankSum AndAlso Not counted Then Return Nothing
             Return total
         End Function
 

@@ -167,11 +167,11 @@ Public Class LearnerTests
     End Sub
 
     <Fact>
-    Public Sub PlacementSavesOnceItsFiguresAreEntered()
+    Public Sub PlacementSavesOnceItsFiguresAreEnteredZerosToo()
         BackToLearnerMenu(ControlTotals().cmdMenu).cmdPlacement.PerformClick()
         Dim page = Forms.frmLearnerInfo10
-        SavesOnlyWhenBalanced(page.cmdSave, page.gridPlacement, "tbl_Learner_Placement_Test", 2, "Please complete Question 3.14 to continue",
-                              {4, 28, 1}, {3, 6, 2})
+        SavesOnlyWhenBalanced(page.cmdSave, page.gridPlacement, "tbl_Learner_Placement_Test", 0, "Please complete Question 3.14 to continue",
+                              {4, 28, 1}, {3, 6, 0})
         Assert.Equal(1L, Query("select sum(Quantity) from tbl_Learner_OrdinarySchools"))
     End Sub
 
@@ -309,6 +309,37 @@ Public Class LearnerTests
         grid.Col = 3
         grid.Row = 7
         Assert.Equal(System.Drawing.Color.FromArgb(223, 223, 223), grid.BackColor)
+    End Sub
+
+    ''' <summary>The centre in this row of the main menu, Student Information, the page of this button, and a 4 typed
+    ''' into its grid's cell; gives what the cell holds then, and goes back with the page's Menu.</summary>
+    Private Shared Function Typed(centreRow As Integer, button As String, grid As String, col As Integer, row As Integer) As Object
+        ClickCell(Forms.frmSelectSchool.gridSchools, 3, centreRow)
+        Forms.frmSelectSchool.cmdMenu3.PerformClick()
+        Dim page = Press(Forms.frmLearnerMenu, button)
+        Dim sheet = CType(page.Controls.Find(grid, True)(0), AxvaSpread)
+        Key(sheet, col, row, "4"c)
+        Typed = Cell(sheet, col, row)
+        Press(page, "cmdMenu")
+    End Function
+
+    <Fact>
+    Public Sub LevelsOpenOnlyForTheCentresOwnControlTotalsWhenCentresFollowEachOther()
+        ' Centre A has 2.3 totals for all ten levels, centre B for level 1 only: level 2 takes figures for A alone.
+        Dim path = FreshDatabase()
+        Query("insert into tbl_General_Information(NatEMIS, ProvinceCD, Centres_Name, CentreType) values (1, 1, 'A', 1), (2, 1, 'B', 1)")
+        For level = 1 To 10
+            Query("insert into tbl_Learner_Enrolled values (1, 1, 1, ?, 1, 4, 2021)", level)
+        Next
+        Query("insert into tbl_Learner_Enrolled values (2, 1, 1, 1, 1, 4, 2021)")
+        Start(path, 0, "Administrator", "admin")
+        Using New Dialogs
+            For Each centre In {1, 2}
+                Dim expected = If(centre = 1, CObj(4.0), Nothing)
+                Assert.Equal(expected, Typed(centre, "cmdSNEMale", "gridSNE", 3, 5))
+                Assert.Equal(expected, Typed(centre, "cmdRace", "gridRace", 4, 6))
+            Next
+        End Using
     End Sub
 
     <Fact>

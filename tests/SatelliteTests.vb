@@ -20,9 +20,11 @@ Public Class SatelliteTests
         Shown(Sub() list.cmdAddNew.PerformClick(), "Hill Site")
         Dim page = Forms.frmSatelliteInfo1
         Assert.Equal({"Hill Centre", "Hill Site", "Gauteng"}, {Cell(page.gridCentre, 5, 4), Cell(page.gridCentre, 5, 5), Cell(page.gridCentre, 6, 9)})
+        Assert.False(page.cmdNext.Enabled)
         Key(page.gridCentre, 6, 7, "x"c)
         Fill(page.gridCentre, 11, 10, 1, 5, 24, "Mamelodi", 8, 24, "0122", 5, 30, "main@example.org", 5, 35, "hill@example.org")
         Assert.Empty(Shown(Sub() page.cmdSave.PerformClick()))
+        Assert.True(page.cmdNext.Enabled)
         Assert.Equal("Hill Site|2|1|Mamelodi|hill@example.org", Query("select Satellite_Name || '|' || AccommodationCD || '|' || BuildingOwnershipCD || '|' || Physical_Town || '|' || Email from tbl_Satellite_Information where MainCentreNumber = ?", Emis))
         page.cmdNext.PerformClick()
         Dim two = Forms.frmSatelliteInfo2

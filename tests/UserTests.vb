@@ -222,6 +222,22 @@ Public Class UserTests
     End Sub
 
     <Fact>
+    Public Sub J81_CancelEndsTheDialogAndToolAdministrationAnswersAgain()
+        Dim path = FreshDatabase()
+        Sql("insert into tbl_General_Information (NatEMIS, ProvinceCD, Centres_Name, CentreType) values (100000001, 1, 'Centre One', 1)")
+        Start(path, 0, "Administrator", "admin")
+        Forms.frmSelectSchool.cmdAdministration.PerformClick()
+        Dim admin = Forms.frmDataCaptured
+        admin.gridschools.SetActiveCell(1, 1)
+        WhenOpen("Update EMIS number", Sub(f) DirectCast(f, frmEmisNumber).cmdCancel.PerformClick())
+        admin.cmdChangeEMIS.PerformClick()
+        Assert.True(admin.Enabled)
+        admin.cmdMenu.PerformClick()
+        Assert.True(admin.IsDisposed)
+        Assert.Equal(100000001.0, Query("select NatEMIS from tbl_General_Information"))
+    End Sub
+
+    <Fact>
     Public Sub PasswordIsEncodedWithTheUsercodeAndDecodedByEncodingAgain()
         Dim password = "admin", key = 1
         Encode_Decode_Password(password, key)
