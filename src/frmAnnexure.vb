@@ -115,7 +115,7 @@ Public Class frmAnnexure
         Dim iMFRow As Integer
 
         stGet = "SELECT * from tbl_AnnexureA Where NatEMIS = " & gEmisnumber & " and CaptureCD = " & CStr(gcaptureCD) _
-                & " and DataYear =" & CStr(gYear) & "and CountryCD < 61 and ProvinceCD =" & CStr(gProvCD)
+                & " and DataYear =" & CStr(gYear) & " and CountryCD < 61 and ProvinceCD =" & CStr(gProvCD)
         OpenCon()
         rsGet.Open(stGet, cn)
 

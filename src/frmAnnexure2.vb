@@ -81,7 +81,7 @@ Public Class frmAnnexure2
         Dim strsql As String
         Dim nrow As Integer
         Dim rstAnnexure As ADODB.Recordset = New ADODB.Recordset
-        strsql = "SELECT * from tbl_AnnexureA Where NatEMIS = " & gEmisnumber & " and CaptureCD = " & gcaptureCD & " and CountryCD > 60 and CountryCD < 121 and DataYear =" & gYear & "and ProvinceCD =" & gProvCD
+        strsql = "SELECT * from tbl_AnnexureA Where NatEMIS = " & gEmisnumber & " and CaptureCD = " & gcaptureCD & " and CountryCD > 60 and CountryCD < 121 and DataYear =" & gYear & " and ProvinceCD =" & gProvCD
         OpenCon()
         rstAnnexure.Open(strsql, cn)
         Do Until rstAnnexure.EOF = True

@@ -207,9 +207,8 @@ nextrec:
 
 		cmdSave.BackColor = System.Drawing.Color.Yellow
 
-		' These variables are Short, so a total above 32767 raises an overflow.
-		Dim grid_total_males As Short
-		Dim GrandTotal As Short
+		Dim grid_total_males As Integer
+		Dim GrandTotal As Integer
 		Dim row_m_local As Byte
 		Dim row_local_totals As Byte
 

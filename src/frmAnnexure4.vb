@@ -89,8 +89,8 @@ Public Class frmAnnexure4
 
     Private Sub grid_EditChange(ByVal sender As System.Object, ByVal e As AxFPSpread._DSpreadEvents_EditChangeEvent) Handles grid.EditChange
         Dim changeVal As String
-        Dim quantity As Short = 0
-        Dim expr1000 As Short = 0
+        Dim quantity As Integer = 0
+        Dim expr1000 As Integer = 0
         Dim totals As String
         Dim totalRS As ADODB.Recordset
 
@@ -103,7 +103,7 @@ Public Class frmAnnexure4
         For colIndex = 4 To 7
             grid.GetText(2, colIndex, totaltxt)
             If IsNumeric(totaltxt) Then
-                quantity += CType(totaltxt, Short)
+                quantity += CType(totaltxt, Integer)
             End If
         Next
 
@@ -122,7 +122,7 @@ Public Class frmAnnexure4
             If Not IsDBNull(totalRS.Fields("Expr1000").Value) Then
                 ' The unnamed sum column is read as Expr1000, and only the first row is used
                 ' because the aggregate returns one row.
-                expr1000 = CType(totalRS.Fields("Expr1000").Value.ToString, Short)
+                expr1000 = CType(totalRS.Fields("Expr1000").Value.ToString, Integer)
             Else
                 expr1000 = 0
             End If
@@ -151,7 +151,7 @@ Public Class frmAnnexure4
 
         sSQL = "SELECT * from tbl_AnnexureA " & _
 "Where NatEMIS = " & gEmisnumber & " and CaptureCD = " & gcaptureCD & " and CountryCD > 180 and " & _
-"DataYear =" & gYear & "and ProvinceCD =" & gProvCD
+"DataYear =" & gYear & " and ProvinceCD =" & gProvCD
 
         ' Unlike the edit-time total, this sum has no CountryCD filter, so it covers this page's
         ' saved rows too.
@@ -220,7 +220,8 @@ Public Class frmAnnexure4
         vStr = Nothing
 
         grid.GetText(5, 7, vStr)
-        total = vStr
+        ' A blank total cell counts as 0.
+        total = Val(vStr)
         'audit checks
         'Totals on annexure B in Table 2.3 
         If total <> (Grand_total_females + Grand_total_males) Then

@@ -13,8 +13,8 @@ Public Class frmDataCaptured
     ''' </summary>
     Dim rs As ADODB.Recordset
     ''' <summary>
-    ''' This becomes the sheet name in the Excel export. Only the staff and enrolment option
-    ''' handlers set it.
+    ''' This becomes the sheet name in the Excel export. Each option handler sets it when its
+    ''' option is selected.
     ''' </summary>
     Dim reportString As String
 
@@ -57,9 +57,10 @@ Public Class frmDataCaptured
                 .ShowDialog()
             End With
             ' The dialog is modal, so this runs only after it closes. The global is cleared so
-            ' later screens do not act on this centre. The grid always returns to the general
-            ' list, whichever option is selected.
+            ' later screens do not act on this centre. The grid returns to the general list, and
+            ' the general option is selected with it.
             gEmisnumber = 0
+            optGen.Checked = True
             Call Getgeneral()
         Else
             Call UserMessage("Please select a centre to update the EMIS number")
@@ -196,6 +197,7 @@ Public Class frmDataCaptured
         strTable = ""
         Call DeleteRec(datarecord, Reccount, strTable)
         ' The grid is reloaded and gEmisnumber cleared only after every delete has run.
+        optGen.Checked = True
         Call Getgeneral()
         gEmisnumber = 0
         Exit Sub
@@ -386,10 +388,14 @@ Err_getLearnerEnrolData:
         gridschools.SetText(1, 0, "Emisnumber")
         gridschools.SetText(2, 0, "ECD Centre Name")
         gridschools.SetText(3, 0, "Total educators")
-        ' The inner join leaves out staff whose centre has no general-information row. Grouping
-        ' also by CaptureCD gives a centre one row per capture code, so the same centre can appear
-        ' more than once. There is no province or year filter here.
-        rs.Open(" SELECT distinct  tbl_General_Information.Centres_Name, tbl_Educator_information.NatEmis, tbl_Educator_information.CaptureCD, Count(tbl_Educator_information.IDNumber) AS CountOfIDNumber  FROM tbl_Educator_information INNER JOIN tbl_General_Information ON tbl_Educator_information.NatEmis = tbl_General_Information.NatEmis GROUP BY tbl_General_Information.Centres_Name, tbl_Educator_information.NatEmis, tbl_Educator_information.CaptureCD;", cn, ADODB.CursorTypeEnum.adOpenStatic)
+        ' The inner join leaves out staff whose centre has no general-information row. Only the
+        ' centres of this province and the staff of this year are counted, one row per centre.
+        Dim cmd As New ADODB.Command
+        cmd.ActiveConnection = cn
+        cmd.CommandText = " SELECT distinct  tbl_General_Information.Centres_Name, tbl_Educator_information.NatEmis, Count(tbl_Educator_information.IDNumber) AS CountOfIDNumber  FROM tbl_Educator_information INNER JOIN tbl_General_Information ON tbl_Educator_information.NatEmis = tbl_General_Information.NatEmis WHERE tbl_General_Information.provincecd = ? AND tbl_Educator_information.DataYear = ? GROUP BY tbl_General_Information.Centres_Name, tbl_Educator_information.NatEmis;"
+        cmd.Parameters.Append(cmd.CreateParameter("provincecd", ADODB.DataTypeEnum.adSmallInt, ADODB.ParameterDirectionEnum.adParamInput, , gProvCD))
+        cmd.Parameters.Append(cmd.CreateParameter("DataYear", ADODB.DataTypeEnum.adSmallInt, ADODB.ParameterDirectionEnum.adParamInput, , gYear))
+        rs.Open(cmd, , ADODB.CursorTypeEnum.adOpenStatic)
         If rs.EOF = False Then
             gridschools.MaxRows = rs.RecordCount
             gridschools.Col = 1
@@ -427,9 +433,10 @@ Err_getEducatorData:
 
     ''' <summary>
     ''' Unlike the other option handlers, this does not check Checked. It reloads the general list
-    ''' both when selected and when deselected, and it does not set reportString.
+    ''' both when selected and when deselected; only a selection names the export sheet.
     ''' </summary>
     Private Sub optGen_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles optGen.CheckedChanged
+        If sender.Checked Then reportString = "General Data"
         rs = New ADODB.Recordset
         On Error GoTo Err_Getgeneral
         gridschools.MaxRows = 0

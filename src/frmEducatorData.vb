@@ -880,7 +880,7 @@ Public Class frmEducatorData
                 gridgeneral.GetText(8, i, provider)
                 If hours Is Nothing Then
                     hours = 0
-                ElseIf hours = (TypeOf hours Is Double) Then
+                ElseIf Not IsNumeric(hours) Then
                     hours = 0
                 End If
                 If Not own Is Nothing Then
@@ -935,7 +935,8 @@ Public Class frmEducatorData
     End Sub
 
     ''' <summary>
-    ''' Fills training rows from row 29 downward in the order the recordset returns them.
+    ''' Fills training rows from row 29 downward in the order the recordset returns them; only the
+    ''' rows of this centre and capture, which Savetraining replaces.
     ''' </summary>
     Private Sub GetTraining(ByRef Vedid As String)
 
@@ -943,7 +944,9 @@ Public Class frmEducatorData
         Dim i As Int16
 
         Try
-            Dim cmdSelect As ADODB.Command = CreateCommand("Select * from tbl_educator_training where IDNumber = ? and datayear = " & gYear)
+            Dim cmdSelect As ADODB.Command = CreateCommand("Select * from tbl_educator_training where NatEMIS = ? and CaptureCD = ? and IDNumber = ? and datayear = " & gYear)
+            AddNumberParameter(cmdSelect, gEmisnumber)
+            AddNumberParameter(cmdSelect, gcaptureCD)
             AddTextParameter(cmdSelect, Vedid)
             rs.Open(cmdSelect)
             i = 29

@@ -126,7 +126,7 @@ Public Class frmEducatorQualification
         Try
 
             rs = New ADODB.Recordset
-            rs.Open("select * from tbl_Educator_qualificationtypes where IDnumber = '" & Replace(Vedid, "'", "''") & "' and datayear = " & gYear, cn, ADODB.CursorTypeEnum.adOpenUnspecified, ADODB.LockTypeEnum.adLockUnspecified)
+            rs.Open("select * from tbl_Educator_qualificationtypes where IDnumber = '" & Replace(Vedid, "'", "''") & "' and qualificationCD > 32 and datayear = " & gYear, cn, ADODB.CursorTypeEnum.adOpenUnspecified, ADODB.LockTypeEnum.adLockUnspecified)
 
             Do While Not rs.EOF
                 Select Case rs.Fields("qualificationCD").Value

@@ -83,7 +83,7 @@ Public Class frmEducatorSubjectMajor
             Dim rsinfo As New ADODB.Recordset
             ' Single quotes are doubled so an ID containing a quote stays inside the SQL string
             ' literal.
-            rs.Open("select * from tbl_Educator_qualificationtypes where IDnumber = '" & Replace(Vedid, "'", "''") & "' and datayear = " & gYear, cn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+            rs.Open("select * from tbl_Educator_qualificationtypes where IDnumber = '" & Replace(Vedid, "'", "''") & "' and qualificationCD < 33 and datayear = " & gYear, cn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             While Not rs.EOF
                 ' Each code maps to a fixed grid row, and the offset grows by one at each group
                 ' boundary, leaving rows 14, 28 and 34 unused. Codes 1-4 go to rows 10-13, 5-17 to
@@ -123,7 +123,8 @@ Public Class frmEducatorSubjectMajor
         Try
             ' Only codes below 33 for this year are removed, so rows with other codes survive. The
             ' inserts below then rebuild the set from the grid, so saving twice does not duplicate
-            ' rows.
+            ' rows. The delete is undone when the save stops before the end.
+            cn.BeginTrans()
             cn.Execute("Delete from  tbl_Educator_qualificationtypes where IDnumber = '" & Replace(Vedid, "'", "''") & "' and qualificationCD < 33 and datayear = " & gYear)
             Dim i As Short
             Dim k As Object
@@ -135,8 +136,9 @@ Public Class frmEducatorSubjectMajor
             Call Me.gridQual.GetText(3, 3, qualificationtype)
             If Not qualificationtype Is Nothing Then
                 ' The category must be 0 or lie between 10 and 14. An out-of-range value clears
-                ' the cell and ends the save before anything is inserted.
+                ' the cell and ends the save, keeping the stored rows.
                 If (qualificationtype < 10 Or qualificationtype > 14) And qualificationtype <> 0 Then
+                    cn.RollbackTrans()
                     MsgBox("Please Insert a value for qualification category from a range of 10 to 14 or 0 to continue")
                     Me.gridQual.SetText(3, 3, "")
                     Exit Sub
@@ -164,7 +166,7 @@ Public Class frmEducatorSubjectMajor
             Call gridQual.GetText(3, 3, val1)
             Call gridQual.GetText(3, 6, val2)
             Call gridQual.GetText(3, 7, val3)
-            If qualificationtype IsNot Nothing Then
+            If val1 IsNot Nothing Then
                 Dim cmdUpdate As New ADODB.Command
                 cmdUpdate.ActiveConnection = cn
                 cmdUpdate.CommandText = "update tbl_educator_information set QualificationCategory = ?, 
@@ -177,12 +179,13 @@ Public Class frmEducatorSubjectMajor
                 cmdUpdate.Parameters.Append(cmdUpdate.CreateParameter("NaturalScienceQualified", ADODB.DataTypeEnum.adDouble, ADODB.ParameterDirectionEnum.adParamInput, , Double.Parse(CStr(val3), Globalization.CultureInfo.InvariantCulture)))
                 cmdUpdate.Execute()
             End If
-
+            cn.CommitTrans()
 
             ' A yellow Save button marks unsaved edits, so restoring the system colour marks the
             ' grid as saved.
             cmdSave.BackColor = SystemColors.Control
         Catch ex As System.Exception
+            cn.RollbackTrans()
             MessageBox.Show(ex.ToString, "FormEducatorSubjectMajor", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
@@ -195,7 +198,7 @@ Public Class frmEducatorSubjectMajor
         Call Me.gridQual.GetText(3, 7, answer2)
         ' Rows 6 and 7 hold the two answers to question 3.27. Both must be filled in and non-zero
         ' before anything is saved.
-        If ((answer1 Is Nothing Or answer2 Is Nothing) Or answer1 = 0) Or answer2 = 0 Then
+        If ((answer1 Is Nothing Or answer2 Is Nothing) Or Val(answer1) = 0) Or Val(answer2) = 0 Then
             strMsg = "You must complete question 3.27 before you can save."
             UserMessage(strMsg)
             Exit Sub

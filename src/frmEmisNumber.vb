@@ -19,14 +19,16 @@ Partial Public Class frmEmisNumber
                 vTable = "You already have a centre with the EMIS number " & txtNewEMIS.Text & " and cannot use this number again. Please enter another valid EMIS number."
                 UserMessage(vTable)
                 txtNewEMIS.Text = ""
+                rstemis.Close()
                 Exit Sub
             End If
             rstemis.Close()
 
+            ' The tables are renumbered in one transaction, so an error at any table leaves every
+            ' table on the original number.
+            cn.BeginTrans()
             'Begin with all the tables
             vTable = "DataLogTable"
-            ' Each table is updated by its own statement with no enclosing transaction, so an
-            ' error stops at that table and leaves the earlier ones already renumbered.
             Call UpdateTable(vTable)
             vTable = "tbl_General_Information"
             Call UpdateTable(vTable)
@@ -88,6 +90,7 @@ Partial Public Class frmEmisNumber
             Call UpdateTable(vTable)
             vTable = "tbl_Satellite_Information"
             Call UpdateTable(vTable)
+            cn.CommitTrans()
             ' The captured-data view is refreshed only after every table has been rewritten.
             frmDataCaptured.Getgeneral()
             gEmisnumber = 0
@@ -95,6 +98,8 @@ Partial Public Class frmEmisNumber
 
 
         Catch ex As Exception
+            ' vTable holds a table name only once the transaction has begun.
+            If vTable IsNot Nothing Then cn.RollbackTrans()
             ErrorMessage("frmEMISNumber", Err.Description, "Update EMIS number routine", Err.Number)
 
         End Try

@@ -16,9 +16,8 @@ Public Class frmGeneralInfo1
 		
 	Private Sub frmGeneralInfo1_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
 
-        ' While this flag is True, FormClosed ends the application. Save, Next and Menu set it
-        ' False, and nothing sets it back to True. After any of them has been clicked, closing the
-        ' window no longer exits.
+        ' While this flag is True, FormClosed ends the application. Next and Menu set it False
+        ' before they leave the page.
         closeApplicationFlag = True
 
         ' Centres the form on the primary screen's working area. For example, a working width of
@@ -102,8 +101,6 @@ Public Class frmGeneralInfo1
 
     Private Sub cmdSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSave.Click
         Dim getval As Object
-        ' The flag is cleared even when the name check below stops the save.
-        closeApplicationFlag = False
         'check to make sure the centre name is input
         getval = Nothing
         gridCentre.GetText(3, 4, getval)
@@ -502,6 +499,7 @@ Public Class frmGeneralInfo1
                     AddParameter(cmd, ADODB.DataTypeEnum.adVarWChar, MGR)
                     cmd.Execute()
                 End If
+                rs.Close()
                 'log data save
                 g_CentreName = cName
                 ' g_CentreName and the log entry change only after the write has run without an
@@ -515,6 +513,7 @@ Public Class frmGeneralInfo1
         Catch ex As Exception
             ' When Execute fails, Save stays yellow and Next keeps its previous state, so the page
             ' still shows unsaved work.
+            CloseCon()
             ErrorMessage(Me.Name, Err.Description, "SaveGeneralInfo Routine", Err.Number)
         End Try
     End Sub
@@ -536,7 +535,7 @@ Public Class frmGeneralInfo1
         'Used to retrieve data and populate the grid if data exists
 
         Dim sql As String
-        Dim tmpString As String
+        Dim tmpString As Object
         Dim dtaccommodation As Short
 
         Try

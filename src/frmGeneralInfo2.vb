@@ -17,7 +17,7 @@ Public Class frmGeneralInfo2
 	Private Sub frmGeneralInfo2_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
 		
 		' While this flag stays True, closing the window ends the whole program. Every button
-		' handler except Print clears it before leaving the page.
+		' that leaves the page clears it first.
 		closeApplicationFlag = True
 		
 		' For example, a working area 1280 wide and a form 1003 wide give (1280 - 1003) / 2 =
@@ -206,8 +206,6 @@ Public Class frmGeneralInfo2
 
     Private Sub cmdSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSave.Click
 
-        closeApplicationFlag = False
-
         Try
             Dim Answer1 As Object
             Dim Answer2 As Object
@@ -390,7 +388,7 @@ Public Class frmGeneralInfo2
                 UserMessage("You must complete all questions in Question 1.36 to continue")
                 cmdSave.BackColor = Color.Yellow
                 Exit Sub
-            ElseIf (Answer19 <= 15.999999 Or Answer19 >= 34) Then
+            ElseIf (Answer19 <= 15.999999 Or Answer19 > 33) Then
                 UserMessage("Longitude value must be between 16 and 33")
                 cmdSave.BackColor = Color.Yellow
                 Exit Sub
@@ -438,6 +436,7 @@ Public Class frmGeneralInfo2
             cn.Execute(strsql)
 
         Catch ex As Exception
+            cmdSave.BackColor = Color.Yellow
             ErrorMessage("frmGeneralInfo2", Err.Description, "Save Data Routine", Err.Number)
             Exit Sub
         End Try
@@ -484,8 +483,8 @@ Public Class frmGeneralInfo2
 
     Private Sub frmGeneralInfo2_FormClosed(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
         CloseCon()
-        ' Cleared by every button handler except Print, so after Save or any page move, closing
-        ' the window leaves the program running.
+        ' Cleared by every button that leaves the page, so after a page move the program keeps
+        ' running.
         If closeApplicationFlag Then
             Application.Exit()
         End If
@@ -630,7 +629,7 @@ Public Class frmGeneralInfo2
 		Catch ex As Exception
 
             ErrorMessage("frmGeneralInfo1", Err.Description, "SaveGeneralInfo Routine", Err.Number)
-            Exit Sub
+            Throw
             
         End Try
         

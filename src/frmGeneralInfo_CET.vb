@@ -91,7 +91,6 @@ Public Class frmGeneralInfo_CET
     Private Sub cmdSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSave.Click
         Dim SchoolName As Object ' Defined as object so that it is evaluated at 
         ' runtime and not compiletime - Text is for display only.
-        closeApplicationFlag = False ' user will not be prompted before application closes
 
         ' Check for missing data
         gridCentre.GetText(3, 4, SchoolName)
@@ -110,8 +109,7 @@ Public Class frmGeneralInfo_CET
             Dim AccomTypeCode As Short
             Dim CentreType As Short
             Dim Building_Own As Short
-            ' Region and Circuit are never read from the grid, so every save writes empty strings
-            ' to them even though GetGeneralInfo displays stored values.
+            ' Region and Circuit are written back as GetGeneralInfo shows them.
             Dim Region As String = ""
             Dim District As String = ""
             Dim Circuit As String = ""
@@ -134,8 +132,7 @@ Public Class frmGeneralInfo_CET
             Dim cm_name As String
             Dim Municipality As String
             Dim Email As String
-            ' Nothing assigns InternetConnectCode, so both UPDATE and INSERT write 0 for
-            ' InternetAccess, whatever GetGeneralInfo showed in (5,38).
+            ' Both UPDATE and INSERT write InternetAccess from (5,38), where GetGeneralInfo shows it.
             Dim InternetConnectCode As Integer
             Dim SiteLongitude As Object
             Dim SiteLatitude As Object
@@ -167,6 +164,17 @@ Public Class frmGeneralInfo_CET
             gridCentre.GetText(3, 15, vdata)
             If vdata Is Nothing Then vdata = ""
             District = safesql(CStr(vdata))
+            vdata = Nothing
+            gridCentre.GetText(3, 12, vdata)
+            If vdata Is Nothing Then vdata = ""
+            Region = safesql(CStr(vdata))
+            vdata = Nothing
+            gridCentre.GetText(3, 16, vdata)
+            If vdata Is Nothing Then vdata = ""
+            Circuit = safesql(CStr(vdata))
+            vdata = Nothing
+            gridCentre.GetText(5, 38, vdata)
+            InternetConnectCode = Val(vdata)
             vdata = Nothing
             gridCentre.GetText(3, 18, vdata)
             If vdata Is Nothing Then vdata = ""
@@ -273,9 +281,9 @@ Public Class frmGeneralInfo_CET
                     cmdSave.BackColor = Color.Yellow
                     Exit Sub
                 End If
-                ' Rejects values up to 15.999999 and from 34 upward, so 16.0 and 33.99 pass while
-                ' 15.5 and 34.0 fail, although the message says 16 to 33.
-                If SiteLongitude <= 15.999999 Or SiteLongitude >= 34 Then
+                ' Rejects values up to 15.999999 and above 33, so 16.0 and 33.0 pass while 15.5 and
+                ' 33.5 fail.
+                If SiteLongitude <= 15.999999 Or SiteLongitude > 33 Then
                     UserMessage("Longitude value must be between 16 and 33")
                     cmdSave.BackColor = Color.Yellow
                     Exit Sub
@@ -304,7 +312,7 @@ Public Class frmGeneralInfo_CET
                     sqlstring_log = "UPDATE tbl_General_Information" & _
                      " SET NatEmis = " & Val(CStr(gEmisnumber)) & ", ProvinceCD = " & Val(CStr(gProvCD)) & _
                     ", Centres_Name = '" & CentreName & "', HostCentre_EmisNo = " & HostSchool_EmisNumber & ", Accommodationtype = " & AccomTypeCode & _
-                    ", Centretype =" & CentreType & ", BuildingOwnership = " & Building_Own & ", Region = '" & Region & "', District = '" & District & "', Circuit = '" & Circuit & "', ClosestTown = '" & ClosestTown & "', Distance = " & Distance & _
+                    ", Centretype =" & CentreType & ", BuildingOwnership = " & Building_Own & ", Region = '" & Region & "', District = '" & District & "', Circuit = '" & Circuit & "', ClosestTown = '" & ClosestTown & "', Distance = " & Distance.ToString(System.Globalization.CultureInfo.InvariantCulture) & _
                     ", Physical_Street = '" & physicalStreet & "', Physical_Building = '" & physicalBuilding & "', Physical_Streetnumber = '" & physicalStreetNumber & "', Physical_Town = '" & physicalTown & "', Physical_Code = '" & physicalAreaCode & "', Postal_Office = '" & postal_office & "', Postal_Bag = '" & postal_bag & "', Postal_Box = '" & Box & _
                     "', Postal_Town = '" & postalTown & "', Postal_Code = '" & postalAreaCode & "', Telephone_Number = '" & TeleNumber & "', TeleFax_Number = '" & TeleFaxNumber & "', Telephone_HomeNumber = '" & TeleHomeNumber & "', CellPhone = '" & CellNumber & _
                      "', Municipality = '" & Municipality & "', Email = '" & Email & "', yearupdated = '" & gYear.ToString & "', CentreManager = '" & cm_name & "', InternetAccess = " & InternetConnectCode & ", Longitude = " & LongitudeText & ", Latitude = " & LatitudeText & " Where NateMIS = " & gEmisnumber
@@ -316,7 +324,7 @@ Public Class frmGeneralInfo_CET
                     ' The column order here must match the value order built on the next three
                     ' lines, where Region, District and Circuit come straight after Distance.
                     sqlstring_log = sqlstring_log & ",ClosestTown,Distance, Region, District, Circuit, Physical_building, Physical_streetnumber, Physical_Street,Physical_Town, Physical_Code,Postal_Box, Postal_Bag,Postal_office,Postal_town, Postal_Code, Telephone_Number,TeleFax_Number,  Telephone_HomeNumber, CellPhone, Email, Municipality,YearUpdated, CentreManager, InternetAccess, Longitude, Latitude)"
-                    sqlstring_log = sqlstring_log & " Values ( " & gEmisnumber & "," & gProvCD & ",'" & CentreName & "'," & HostSchool_EmisNumber & "," & AccomTypeCode & "," & CentreType & "," & Building_Own & ",'" & ClosestTown & "'," & Distance & ",'" & Region & "','" & District & "','"
+                    sqlstring_log = sqlstring_log & " Values ( " & gEmisnumber & "," & gProvCD & ",'" & CentreName & "'," & HostSchool_EmisNumber & "," & AccomTypeCode & "," & CentreType & "," & Building_Own & ",'" & ClosestTown & "'," & Distance.ToString(System.Globalization.CultureInfo.InvariantCulture) & ",'" & Region & "','" & District & "','"
                     sqlstring_log = sqlstring_log & Circuit & "','" & physicalBuilding & "','" & physicalStreetNumber & "','" & physicalStreet & "','" & physicalTown & "','" & physicalAreaCode & "','" & Box & "','" & postal_bag & "','" & postal_office & "','" & postalTown & "','" & postalAreaCode & "','" & TeleNumber & "','"
                     sqlstring_log = sqlstring_log & TeleFaxNumber & "','" & TeleHomeNumber & "','" & CellNumber & "','" & Email & "','" & Municipality & "','" & gYear.ToString & "','" & cm_name & "', " & InternetConnectCode & ", " & LongitudeText & ", " & LatitudeText & ")"
                     cn.Execute(sqlstring_log)
@@ -342,7 +350,7 @@ Public Class frmGeneralInfo_CET
         Try
 
             Dim strsql As String
-            Dim accomtype As String
+            Dim accomtype As Object
             ' These two cells are filled before the lookup, so they show even for a centre with no
             ' saved row.
             gridCentre.SetText(5, 6, "1")

@@ -88,7 +88,7 @@ Public Class frmInactiveEducators
             ' Only grid rows 1 to 100 are scanned, the same span GetEducators clears.
             Do While counter <= 100
                 Checked = Nothing
-                gridEducator.GetText(1, 1, Checked)
+                gridEducator.GetText(1, counter, Checked)
                 vIDNumber = Nothing
                 gridEducator.GetText(2, counter, vIDNumber)
                 ' Until a row has been restored, each row is checked here: an empty ID ends the
@@ -142,13 +142,17 @@ Public Class frmInactiveEducators
         Dim Checked As Object
         Dim counter, rowcounter As Short
         Dim Msg As String
+        Dim asked As Boolean
         Try
             counter = 1
             Do While counter <= 100
                 Checked = Nothing
                 gridEducator.GetText(2, counter, Checked)
                 vIDNumber = Checked
-                If vIDNumber <> "" Then
+                ' The two confirmations are asked once, at the first listed row.
+                If vIDNumber <> "" And asked Then
+                ElseIf vIDNumber <> "" Then
+                    asked = True
                     Msg = "This action will delete all selected Staff members. Are you sure you want to continue?"
                     If UserQuestion(Msg) = False Then
                         rowcounter = rowcounter + 1

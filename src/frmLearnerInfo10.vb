@@ -82,9 +82,6 @@ Public Class frmLearnerInfo10
 
     Private Sub cmdSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSave.Click
 
-        ' set  flag indicating user is currently in data capture form
-        closeApplicationFlag = False
-
         ' check is total has been entered
         Dim Total As Object = Nothing
         ' Column 7, row 3 totals the placement figures and stays blank until one is entered (0
@@ -97,7 +94,9 @@ Public Class frmLearnerInfo10
             End If
         End If
 
-        ' save data on mainstream and placement tests grid
+        ' save data on mainstream and placement tests grid. The page is marked saved here, and a
+        ' part whose save fails marks it unsaved again.
+        cmdSave.BackColor = SystemColors.Control
         SavePlacement()
         ' Each save routine catches its own errors, so the ordinary-schools part is saved even
         ' when the placement save fails.
@@ -144,7 +143,8 @@ Public Class frmLearnerInfo10
         Dim Rows As Short
         Dim Level As Short
         Try
-            'delete the current data in the database
+            'delete the current data in the database; a failed insert undoes the delete
+            cn.BeginTrans()
             cn.Execute("Delete from tbl_Learner_Placement_Test Where NatEMIS = " & gEmisnumber & " and CaptureCD = " & gcaptureCD & " and DataYear =" & gYear)
 
             ' All rows for this institution, capture and year were just deleted, so the grid
@@ -164,10 +164,13 @@ Public Class frmLearnerInfo10
                     End If
                 Next Col
             Next Total
+            cn.CommitTrans()
             ' Logged only when every insert succeeded; an error jumps to the handler and the
-            ' remaining cells are not written.
+            ' rows stored before are kept.
             SaveLogData(g_user, g_usercode, "tbl_Learner_Placement", gEmisnumber, Now)
         Catch ex As Exception
+            cn.RollbackTrans()
+            cmdSave.BackColor = Color.Yellow
             ErrorMessage("frmLearnerInfo10", Err.Description, "Save Placement Data Routine", Err.Number)
         End Try
     End Sub
@@ -228,11 +231,9 @@ Public Class frmLearnerInfo10
                     End If
                 Next Rows
             Next Grades
-            ' Clearing the yellow set on key press marks the grid as saved; reached only when
-            ' every insert succeeded.
-            cmdSave.BackColor = SystemColors.Control
             SaveLogData(g_user, g_usercode, "tbl_Learner_OrdinarySchools", gEmisnumber, Now)
         Catch ex As Exception
+            cmdSave.BackColor = Color.Yellow
             ErrorMessage("frmLearnerInfo10", Err.Description, "Save Ordinary Schools Data Routine", Err.Number)
         End Try
     End Sub
@@ -326,8 +327,8 @@ Public Class frmLearnerInfo10
     Private Sub frmLearnerInfo10_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         ' Confirm user wants to close
         If closeApplicationFlag = True Then
-            ' The flag is set on load and cleared by save and the navigation buttons; closing ends
-            ' the application only while it is still set.
+            ' The flag is set on load and cleared by the navigation buttons; closing ends the
+            ' application only while it is still set.
             closeApplicationFlag = False
             Application.Exit()
         End If

@@ -6,8 +6,8 @@ Friend Class frmLearnerInfo11_2
     Dim vtotal(9) As Short
 
     Private Sub frmLearnerInfo11_2_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
-        ' Stays True only while the form is closed from its own window; every navigation or save
-        ' button clears it, so disposing this form to open another does not end the application.
+        ' Stays True only while the form is closed from its own window; every navigation button
+        ' clears it, so disposing this form to open another does not end the application.
         closeApplicationFlag = True
         'centre the form on screen
         Me.Left = (System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Width - Me.Width) / 2
@@ -47,8 +47,6 @@ Friend Class frmLearnerInfo11_2
     End Sub
 
     Private Sub cmdSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSave.Click
-        closeApplicationFlag = False
-
         SaveRepeating()
     End Sub
 

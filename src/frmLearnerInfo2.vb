@@ -7,8 +7,8 @@ Public Class frmLearnerInfo2
     Dim rs As ADODB.Recordset
 
     Private Sub frmLearnerInfo2_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
-        ' Closing this window with its own close box ends the application. Every button clears
-        ' this flag first, so moving to another page does not.
+        ' Closing this window with its own close box ends the application. Every button that
+        ' leaves the page clears this flag first, so moving to another page does not.
         closeApplicationFlag = True
         ' Centres the form on the primary screen's working area. For a 1920-wide area and a form
         ' 1185 wide, (1920 - 1185) / 2 = 367.5, which rounds to 368.
@@ -37,9 +37,6 @@ Public Class frmLearnerInfo2
     End Sub
 
     Private Sub cmdSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSave.Click
-        ' Cleared here too, so closing the window after a save does not end the application.
-        closeApplicationFlag = False
-
         If Audit() = False Then
             UserMessage("THE SUM OF THE TOTALS OF 2.4.1 AND 2.4.2 MUST EQUAL THE TOTALS FROM 2.3")
             Exit Sub

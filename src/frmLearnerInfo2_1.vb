@@ -59,7 +59,6 @@ Public Class frmLearnerInfo2_1
     End Sub
 
 	Private Sub cmdSave_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdSave.Click
-        closeApplicationFlag = False
         Dim Answer As String
 
         ' Audit runs before SaveRace deletes anything, so unbalanced totals leave the stored rows
@@ -232,13 +231,14 @@ Public Class frmLearnerInfo2_1
                 nlevelcode = Val(rs.Fields("LevelCD").Value) + 2
 
                 nRow = (2 * Val(rs.Fields("RaceCD").Value)) + Val(rs.Fields("Gendercd").Value) + 3
-                If Not IsDBNull(rs.Fields("Quantity")) Or (rs.Fields("Quantity").Value.ToString.Trim <> "0") Then
+                If Not IsDBNull(rs.Fields("Quantity").Value) AndAlso (rs.Fields("Quantity").Value.ToString.Trim <> "0") Then
                     gridRace.SetText(nlevelcode, nRow, rs.Fields("Quantity").Value)
                 End If
 
                 rs.MoveNext()
 
             Loop
+            rs.Close()
 
         Catch ex As Exception
 

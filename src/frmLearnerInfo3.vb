@@ -44,7 +44,6 @@ Public Class frmLearnerInfo3
             modExtendedMsgBox.UserMessage(UserMessage)
             Exit Sub
         End If
-        closeApplicationFlag = False
         SaveAge()
     End Sub
     Private Sub cmdNext_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdNext.Click
@@ -115,7 +114,9 @@ Public Class frmLearnerInfo3
         Dim LevelCD As Short
         Try
             ' Saving replaces every male, non-LSEN row for this school, capture and year: the
-            ' delete runs first, so a cell cleared in the grid leaves no row behind.
+            ' delete runs first, so a cell cleared in the grid leaves no row behind. A failed
+            ' insert undoes the delete.
+            cn.BeginTrans()
             cn.Execute("Delete from tbl_Learner_AgeEnrolment Where LSEN_YN = 0 and GenderCD = 1 and NatEMIS = " & gEmisnumber & " and CaptureCD = " & gcaptureCD & " and DataYear =" & gYear)
             ' Grid rows 7 to 49 are age rows; row 50 holds the totals and is never stored. Row r
             ' is saved as Age r + 8, e.g. row 7 is age 15 and row 49 is age 57.
@@ -141,11 +142,13 @@ Public Class frmLearnerInfo3
                 Next LevelCD
 
             Next count
+            cn.CommitTrans()
             cmdSave.BackColor = SystemColors.Control
 
             SaveLogData(modCentralRoutines.g_user, modCentralRoutines.g_usercode, "tbl_Learner_AgeEnrolment", gEmisnumber, Now)
 
         Catch exc As Exception
+            cn.RollbackTrans()
             ErrorMessage("frmLearnerInfo3", Err.Description, "SaveAgeNotSNEMale Routine", Err.Number)
             Exit Sub
         End Try
@@ -166,7 +169,7 @@ Public Class frmLearnerInfo3
                 LevelCDFld = rs.Fields("LevelCD").Value + 1
                 Vage = rs.Fields("Age").Value - 8
 
-                If Not IsDBNull(rs.Fields("Quantity")) Then
+                If Not IsDBNull(rs.Fields("Quantity").Value) Then
                     ' Zero quantities are left blank in the grid, so a saved zero reloads as an
                     ' empty cell.
                     If (Val(rs.Fields("Quantity").Value)) <> 0 Then

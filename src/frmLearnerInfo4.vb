@@ -35,8 +35,6 @@ Public Class frmLearnerInfo4
 	
 	Private Sub cmdSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSave.Click
 
-        closeApplicationFlag = False
-
         If Audit() = False Then
             Dim UserMsg As String = "THE TOTALS FOR TABLE 3.2.2 MUST EQUAL THE TOTAL OF FEMALES IN ROW 2.3.2 IN TABLE 2.3"
             UserMessage(UserMsg)
@@ -124,7 +122,8 @@ Public Class frmLearnerInfo4
         Try
             ' Deletes every saved female (GenderCD 2), non-LSEN row for this school, capture and
             ' year, so the loop below rewrites the whole grid and a cleared cell leaves no row
-            ' behind.
+            ' behind. A failed insert undoes the delete.
+            cn.BeginTrans()
             cn.Execute("Delete from tbl_Learner_AgeEnrolment Where LSEN_YN = 0 and GenderCD = 2 and NatEMIS = " & gEmisnumber & " and CaptureCD = " & gcaptureCD & " and DataYear =" & gYear)
 
             Dim i As Short
@@ -158,11 +157,13 @@ Public Class frmLearnerInfo4
                 Next
 
             Next
+            cn.CommitTrans()
 
             cmdSave.BackColor = System.Drawing.SystemColors.Control
 
             SaveLogData(g_user, g_usercode, "tbl_Learner_AgeEnrolment", gEmisnumber, Now)
         Catch eventArgs As System.Exception
+            cn.RollbackTrans()
             ErrorMessage("frmLearnerInfo4", Err.Description, "Save Data Routine", Err.Number)
             Exit Sub
         End Try
@@ -178,7 +179,7 @@ Public Class frmLearnerInfo4
                 Dim LevelCD As Object = Trim(rs.Fields("LevelCD").Value)
                 Dim col As Short = rs.Fields("LevelCD").Value + 1
                 Dim row As Short = rs.Fields("Age").Value - 8
-                If Not IsDBNull(rs.Fields("Quantity")) Then
+                If Not IsDBNull(rs.Fields("Quantity").Value) Then
                     ' Val compared with Nothing is a test against zero, so zero quantities are not
                     ' placed and stay blank.
                     If Val(rs.Fields("Quantity").Value) <> Nothing Then

@@ -3,8 +3,8 @@ Public Class frmLearnerInfo5
     Dim vtotal(5) As Short
 
     Private Sub frmLearnerInfo5_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
-        ' While this stays True, closing the window ends the application. Every button sets it
-        ' False first, so disposing the form to move to another page does not exit.
+        ' While this stays True, closing the window ends the application. Every navigation button
+        ' sets it False first, so disposing the form to move to another page does not exit.
         closeApplicationFlag = True
         EnumerateYearAge(gridpromoted, 7, 1, 7)
 
@@ -36,7 +36,6 @@ Public Class frmLearnerInfo5
     End Sub
 
     Private Sub cmdSave_Click(sender As System.Object, e As System.EventArgs) Handles cmdSave.Click
-        closeApplicationFlag = False
         SavelearnersPromoted()
     End Sub
 
@@ -171,7 +170,7 @@ Public Class frmLearnerInfo5
                 levelNo = Trim(rs.Fields("LevelCD").Value)
                 PLevelNo = rs("LevelCD").Value + 1
                 ageRow = rs("Age").Value - 8
-                If Not IsDBNull(rs("Quantity")) Then
+                If Not IsDBNull(rs("Quantity").Value) Then
                     If Not Val(rs("Quantity").Value) = 0 Then
                         gridpromoted.SetText(PLevelNo, ageRow, rs("Quantity").Value)
                     End If

@@ -12,8 +12,8 @@ Public Class frmLearnerInfo5_2
     Dim vtotal(5) As Short 'To check if ENROL columns are not blank as we do not want to make available nonexistent columns
 
     Private Sub frmLearnerInfo5_2_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
-        ' Save and the navigation buttons clear this flag, so closing the window ends the
-        ' application only if none of them was used.
+        ' The navigation buttons clear this flag, so closing the window ends the application
+        ' only if none of them was used.
         closeApplicationFlag = True
 
         Call EnumerateYearAge(gridpromoted, 7, 1, 7)
@@ -48,7 +48,6 @@ Public Class frmLearnerInfo5_2
     End Sub
 
     Private Sub cmdSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSave.Click
-        closeApplicationFlag = False
         SavelearnersPromoted()
     End Sub
 

@@ -52,9 +52,10 @@ Public Class frmLearnerInfo6
 
 
     Private Sub cmdSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSave.Click
-        closeApplicationFlag = False
         ' Both language types are deleted before anything is inserted, so the inserts below
-        ' rebuild the full set instead of updating rows in place.
+        ' rebuild the full set instead of updating rows in place. SaveHomelanguage ends the
+        ' transaction, undoing the deletes when the totals do not balance.
+        cn.BeginTrans()
         DeleteRec("tbl_Learner_Language", 10, "") 'delete all homelanguage records
         DeleteRec("tbl_Learner_Language", 11, "") 'delete all LOLT records
         ' LOLT rows are inserted before the home-language totals are checked.
@@ -130,7 +131,7 @@ Public Class frmLearnerInfo6
                 Dim save_row As Short
                 save_row = rs.Fields("LevelCD").Value + 1 'field row
                 ' A null or zero quantity is skipped on load, so that cell stays blank.
-                If Not IsDBNull(rs.Fields("Quantity")) Or rs.Fields("Quantity").Value.ToString.Trim <> "0" Then
+                If Not IsDBNull(rs.Fields("Quantity").Value) AndAlso rs.Fields("Quantity").Value.ToString.Trim <> "0" Then
                     gridHomeLang.SetText(save_row, save_col, rs.Fields("Quantity").Value)
                 End If
                 rs.MoveNext()
@@ -224,6 +225,7 @@ Public Class frmLearnerInfo6
                     'moved total enforce from Studentinfo
                     If save_val <> vtotal(save_rowQ - 1) Then
                         save_level1 = "Your total in Column " & save_level & " does not balance with the headcount total for this level entered in Question 2.3" & vbCrLf & "You cannot save your data unless your totals balance."
+                        cn.RollbackTrans()
                         UserMessage(save_level1)
                         Exit Sub
                     End If
@@ -243,12 +245,14 @@ Public Class frmLearnerInfo6
                     save_rowQ = save_rowQ + 1
                 Loop
             Next save_colQ
+            cn.CommitTrans()
             ' This is reached only when every row balances, so the save button stays yellow after
             ' a rejected save.
             cmdSave.BackColor = System.Drawing.SystemColors.Control
             SaveLogData(g_user, g_usercode, "tbl_Learner_language", gEmisnumber, Now)
             Exit Sub
         Catch ex As Exception
+            cn.RollbackTrans()
             ErrorMessage("frmLearnerInfo6", Err.Description, "SaveNotSNEHomelanguage Routine", Err.Number)
             Exit Sub
         End Try

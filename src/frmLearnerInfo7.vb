@@ -4,8 +4,8 @@ Public Class frmLearnerInfo7
 
     Private Sub frmLearnerInfo7_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
 
-        ' Closing the window with this still True ends the whole application. The navigation and
-        ' save handlers clear it first, so disposing the form to change pages does not exit.
+        ' Closing the window with this still True ends the whole application. The navigation
+        ' handlers clear it first, so disposing the form to change pages does not exit.
         closeApplicationFlag = True
 
         'Populate the topbar with the school information
@@ -42,8 +42,6 @@ Public Class frmLearnerInfo7
     Private Sub cmdSave_Click(sender As System.Object, e As System.EventArgs) Handles cmdSave.Click
 
         Dim strTotal As String = Nothing
-
-        closeApplicationFlag = False
 
         gridQualification.GetText(6, 35, strTotal)
 
@@ -155,6 +153,8 @@ Public Class frmLearnerInfo7
         Try
 
             'Delete the data before it saves - when it saves duplicate records will not be stored. 
+            ' A row that fails its checks undoes the delete.
+            cn.BeginTrans()
             cn.Execute("Delete from tbl_OccupationalQualifications Where NatEMIS = " & gEmisnumber & " and CaptureCD = " & gcaptureCD & " and DataYear =" & gYear, RecordsAffected)
             'Save the data in the tbl_OccupationalQualifications table
 
@@ -197,6 +197,7 @@ Public Class frmLearnerInfo7
                 ElseIf (IsNothing(QuaId) Or IsNothing(QuaName)) And (Not IsNothing(NQF_Level) Or Not IsNothing(NQF_Field) Or Not IsNothing(Quantity)) Then
 
                     strMessage = "YOU ARE TRYING TO SAVE A RECORD WITH BLANKS IN THE NAME FIELD. PLEASE ENTER THE QUALIFICATION ID AND QUALIFICATION NAME BEFORE SAVING"
+                    cn.RollbackTrans()
                     UserMessage(strMessage)
                     Exit Sub
 
@@ -206,14 +207,17 @@ Public Class frmLearnerInfo7
 
                     ' Grid row 6 is reported as row 1, matching the 3.6.n labels.
                     strMessage = "YOU NEED TO ENTER A VALUE FOR NQF LEVEL IN ROW " & QuaId_Row - 5
+                    cn.RollbackTrans()
                     UserMessage(strMessage)
                     Exit Sub
                 ElseIf IsNothing(NQF_Field) Then
                     strMessage = "YOU NEED TO ENTER A VALUE FOR NQF FIELD IN ROW " & QuaId_Row - 5
+                    cn.RollbackTrans()
                     UserMessage(strMessage)
                     Exit Sub
                 ElseIf IsNothing(Quantity) Then
                     strMessage = "YOU NEED TO ENTER A VALUE FOR ENROLMENT TOTAL IN ROW " & QuaId_Row - 5
+                    cn.RollbackTrans()
                     UserMessage(strMessage)
                     Exit Sub
                 Else
@@ -225,6 +229,7 @@ Public Class frmLearnerInfo7
                 End If
 
             Next
+            cn.CommitTrans()
 
             'LOG ENTRY
             SaveLogData(g_user, g_usercode, "tbl_OccupationalQualifications", gEmisnumber, Now)
@@ -233,7 +238,7 @@ Public Class frmLearnerInfo7
             cmdSave.BackColor = System.Drawing.SystemColors.Control
 
         Catch ex As Exception
-
+            cn.RollbackTrans()
             ErrorMessage("frmLearnerInfo7", Err.Description, "SaveQualifications Routine", Err.Number)
 
         End Try

@@ -41,9 +41,6 @@ Public Class frmLearnerInfo7_2
     End Sub
     Private Sub cmdSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSave.Click
         Dim ltr_total As String
-        ' This is cleared before any save or navigation so that closing this form to open another
-        ' does not end the application through FormClosed.
-        closeApplicationFlag = False
 
         ' The enrolment total sits in column 12, row 35, just below the data rows. A blank cell
         ' counts as zero, so an empty sheet only saves when vtotal(10) is also zero.
@@ -152,7 +149,8 @@ Public Class frmLearnerInfo7_2
         Try
 
             ' Save replaces every row for this institution, capture and year, rather than updating
-            ' rows one by one.
+            ' rows one by one. A row that fails its checks undoes the delete.
+            cn.BeginTrans()
             cn.Execute("Delete from tbl_LearningProgramme Where NatEMIS = " & gEmisnumber & " and CaptureCD = " & gcaptureCD & " and DataYear =" & gYear)
             ' Rows 6 to 34 are the 29 data rows. Row 35 holds the total, and rows 1 and 2 hold the
             ' print heading.
@@ -208,10 +206,11 @@ Public Class frmLearnerInfo7_2
                     Continue For
                 End If
 
-                ' Numbers without both names stop the whole save at the first such row. Rows after
-                ' it are not written.
+                ' Numbers without both names stop the whole save at the first such row, and the
+                ' stored rows stay as they were.
                 If (IsNothing(ProgrameName) Or IsNothing(CourseName)) And (Not IsNothing(NQF_Level) Or Not IsNothing(NQF_Field) Or Not IsNothing(Duration) Or Not IsNothing(Credit) Or Not IsNothing(Quantity)) Then
                     ErrMsg = "YOU ARE TRYING TO SAVE A RECORD WITH BLANKS IN THE NAME FIELD. PLEASE ENTER THE PROGRAMME NAME AND COURSE NAME BEFORE SAVING"
+                    cn.RollbackTrans()
                     UserMessage(ErrMsg)
                     Exit Sub
                 End If
@@ -220,20 +219,27 @@ Public Class frmLearnerInfo7_2
                 ElseIf IsNothing(Duration) Then
                     ' Row - 5 gives the number the user sees, so grid row 6 is reported as row 1.
                     ErrMsg = "YOU NEED TO ENTER A VALUE FOR DURATION ON ROW " & Row - 5
+                    cn.RollbackTrans()
                     UserMessage(ErrMsg)
                     Exit Sub
                 ElseIf IsNothing(Quantity) Then
                     ErrMsg = "YOU NEED TO ENTER A VALUE FOR ENROLMENT TOTAL ON ROW " & Row - 5
+                    cn.RollbackTrans()
                     UserMessage(ErrMsg)
                     Exit Sub
                 Else
 
                     ' Single quotes in the names are doubled so they stay inside the SQL string
-                    ' literals.
-                    cn.Execute("INSERT INTO tbl_LearningProgramme(NatEMIS,ProvinceCD,CaptureCD,ProgramName,CourseName,DataYear,Credit,Quantity)" & "VALUES " & "(" & gEmisnumber & "," & gProvCD & "," & gcaptureCD & ",'" & CStr(ProgrameName).Replace("'", "''") & "'" & "," & "'" & CStr(CourseName).Replace("'", "''") & "'" & "," & gYear & "," & Duration & "," & Quantity & ")")
+                    ' literals. The duration goes to Credit and the credit to Cedit_bearing, the
+                    ' columns GetProgrames reads them from.
+                    Dim cmdInsert As New ADODB.Command
+                    cmdInsert.ActiveConnection = cn
+                    cmdInsert.CommandText = "INSERT INTO tbl_LearningProgramme(NatEMIS,ProvinceCD,CaptureCD,ProgramName,CourseName,DataYear,Credit,Quantity,NQF_Level,NQF_Field,Cedit_bearing)" & "VALUES " & "(" & gEmisnumber & "," & gProvCD & "," & gcaptureCD & ",'" & CStr(ProgrameName).Replace("'", "''") & "'" & "," & "'" & CStr(CourseName).Replace("'", "''") & "'" & "," & gYear & "," & Duration & "," & Quantity & ",?,?,?)"
+                    cmdInsert.Execute(Nothing, New Object() {Val(NQF_Level), Val(NQF_Field), Val(Credit)})
 
                 End If
             Next Row
+            cn.CommitTrans()
 
             ' The log entry is written only after every row has passed the checks.
             SaveLogData(g_user, g_usercode, "tbl_Learner_FirstTime_Enrolment", gEmisnumber, Now)
@@ -242,6 +248,7 @@ Public Class frmLearnerInfo7_2
             ' presses.
             cmdSave.BackColor = SystemColors.Control
         Catch ex As Exception
+            cn.RollbackTrans()
             ErrorMessage("frmLearnerInfo7_2", Err.Description, "SaveFirstTimeEnrolment Routine", Err.Number)
         End Try
     End Sub

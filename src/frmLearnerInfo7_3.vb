@@ -39,8 +39,6 @@ Public Class frmLearnerInfo7_3
             Call UserMessage(Message)
             Exit Sub
         End If
-        ' Cleared so that FormClosed does not exit the application after a save.
-        closeApplicationFlag = False
         ' Each save removes this school's rows for the capture and year before inserting, so
         ' saving twice does not duplicate rows.
         Call DeleteRec("tbl_Learner_FirstTime_Enrolment", 2, "")
@@ -264,6 +262,7 @@ Public Class frmLearnerInfo7_3
                 gridFirstTimeEnrolment.SetText(Nrow, Ncol, rs.Fields("Quantity").Value)
                 rs.MoveNext()
             Loop
+            rs.Close()
 
         Catch ex As Exception
             Call ErrorMessage("frmLearnerInfo7_3", Err.Description, "GetEmploymentStatus Routine", Err.Number)

@@ -60,7 +60,6 @@ Friend Class frmLearnerInfo9
 	
 	
 	Private Sub cmdSave_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdSave.Click
-        closeApplicationFlag = False
 		SaveLearningProgramme()
 
 	End Sub

@@ -7,8 +7,8 @@ Public Class frmLearnerInfo9_1
     Private Sub frmLearner9_1_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
 
 
-        ' While this stays True, FormClosed ends the whole application. Save and the navigation
-        ' buttons clear it before they run.
+        ' While this stays True, FormClosed ends the whole application. The navigation buttons
+        ' clear it before they run.
         closeApplicationFlag = True
         ' Centres the form on the primary screen's working area. For example, a width of 1920 and
         ' a form width of 933 give CInt(960 - 466.5) = 494.
@@ -58,7 +58,8 @@ Public Class frmLearnerInfo9_1
         Try
             ' Save replaces the whole section. Every row for this capture, institution and year is
             ' deleted, then one row is inserted per non-empty cell, so clearing a cell removes its
-            ' stored count.
+            ' stored count. A failed insert undoes the delete.
+            cn.BeginTrans()
             sql_Del = "Delete from tbl_Learner_FETPRogrammes where CaptureCD = " & CShort(gcaptureCD) & " and NatEMIS = " & gEmisnumber & " and DataYear =" & gYear
             cn.Execute(sql_Del, vx)
 
@@ -91,8 +92,6 @@ Public Class frmLearnerInfo9_1
                         'Insert statement
                         cmdInsert = New ADODB.Command
                         cmdInsert.ActiveConnection = cn
-                        ' The delete and the inserts are separate statements. If an insert fails,
-                        ' the section keeps only the rows inserted before it.
                         cmdInsert.CommandText = "INSERT INTO tbl_Learner_FETPRogrammes(NatEMIS,CaptureCD,ProvinceCD,ProgrammeCD,LevelCD,GenderCD,Quantity,DataYear)" & "VALUES (" & gEmisnumber & "," & CShort(gcaptureCD) & "," & CShort(gProvCD) & "," & CShort(progCD) & "," & CShort(LevCD) & "," & CShort(Gen) & ",?," & gYear & ")"
                         cmdInsert.Parameters.Append(cmdInsert.CreateParameter("Quantity", DataTypeEnum.adDouble, ParameterDirectionEnum.adParamInput, , Value))
                         cmdInsert.Execute(vx)
@@ -100,12 +99,13 @@ Public Class frmLearnerInfo9_1
                 Next i
 
             Next row
-
-            ' Resets the unsaved marker that the grid's KeyPressEvent sets to yellow.
-            cmdSave.BackColor = System.Drawing.SystemColors.Control
+            cn.CommitTrans()
 
             Call SaveLogData(g_user, g_usercode, "tbl_Learner_FETPRogrammes", gEmisnumber, Now)
         Catch ex As Exception
+            cn.RollbackTrans()
+            ' A failed section leaves the page marked unsaved.
+            cmdSave.BackColor = System.Drawing.Color.Yellow
             Call ErrorMessage("frmlearnerInfo9_1", Err.Description, "Save Data Routine", Err.Number)
         End Try
     End Sub
@@ -160,6 +160,7 @@ Public Class frmLearnerInfo9_1
     
         Try
 
+            cn.BeginTrans()
             sql_Del = "Delete from tbl_Learner_NSCProgrammes where CaptureCD = " & CShort(gcaptureCD) & " and NatEMIS = " & gEmisnumber & " and DataYear =" & gYear
             cn.Execute(sql_Del, vx)
 
@@ -190,12 +191,13 @@ Public Class frmLearnerInfo9_1
                     End If
                 Next Gen
             Next row
-
-            cmdSave.BackColor = System.Drawing.SystemColors.Control
+            cn.CommitTrans()
 
             Call SaveLogData(g_user, g_usercode, "tbl_Learner_NSCProgrammes", gEmisnumber, Now)
 
         Catch ex As Exception
+            cn.RollbackTrans()
+            cmdSave.BackColor = System.Drawing.Color.Yellow
             Call ErrorMessage("frmlearnerInfo9_1", Err.Description, "Save Data Routine", Err.Number)
         End Try
     End Sub
@@ -281,10 +283,10 @@ Public Class frmLearnerInfo9_1
     End Sub
 
     Private Sub cmdSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSave.Click
-        closeApplicationFlag = False
-
         ' Each save catches its own errors, so a failure in one section still lets the following
-        ' sections save.
+        ' sections save. The page is marked saved here, and a section that fails marks it unsaved
+        ' again.
+        cmdSave.BackColor = System.Drawing.SystemColors.Control
         Call SaveLearningProgramme()
         Call SaveFETProgrammes()
         Call SaveNSCProgrammes()
@@ -424,6 +426,7 @@ Public Class frmLearnerInfo9_1
 
         Try
 
+            cn.BeginTrans()
             sql_Del = "Delete from tbl_Learner_LearningProgramme where " & " CaptureCD = " & CShort(gcaptureCD) & " and NatEMIS = " & gEmisnumber & " and DataYear =" & gYear
             cn.Execute(sql_Del, vx)
 
@@ -464,8 +467,11 @@ Public Class frmLearnerInfo9_1
                     End If
                 Next col
             Next row
+            cn.CommitTrans()
             Call SaveLogData(g_user, g_usercode, "tbl_Learner_LearningProgramme", gEmisnumber, Now)
         Catch ex As Exception
+            cn.RollbackTrans()
+            cmdSave.BackColor = System.Drawing.Color.Yellow
             Call ErrorMessage("frmLearnerInfo9_1", Err.Description, "Save Data Routine", Err.Number)
         End Try
     End Sub
@@ -508,15 +514,15 @@ Public Class frmLearnerInfo9_1
     End Sub
 
     Private Sub gridLearningProgramme_KeyPressEvent(ByVal sender As Object, ByVal e As AxFPSpread._DSpreadEvents_KeyPressEvent) Handles gridLearningProgramme.KeyPressEvent
-        ' Yellow marks unsaved edits. Only SaveFETProgrammes and SaveNSCProgrammes set it back to
-        ' Control, and only after their inserts succeed.
+        ' Yellow marks unsaved edits. Save sets it back to Control, and a section whose save fails
+        ' sets it yellow again.
         cmdSave.BackColor = System.Drawing.Color.Yellow
     End Sub
 
     Private Sub frmLearner9_1_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         CloseCon()
-        ' Closing this form exits the application unless Save or a navigation button has cleared
-        ' the flag first.
+        ' Closing this form exits the application unless a navigation button has cleared the
+        ' flag first.
         If closeApplicationFlag = True Then
             Application.Exit()
         End If

@@ -10,7 +10,6 @@ Public Class frmPasswordExisting
         OpenCon()
         If SystemInformation.ComputerName = "WORKSTATION-01" Then
             txtUser.Text = "Administrator"
-            txtUserPassword.Text = "PASSWORD_PLACEHOLDER"
         End If
     End Sub
 

@@ -38,7 +38,6 @@ Public Class frmSNELearners
     End Sub
 
     Private Sub cmdSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSave.Click
-        closeApplicationFlag = False
         Call SaveSNE()
 
     End Sub

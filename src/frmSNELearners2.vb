@@ -5,8 +5,8 @@ Imports System.Windows.Forms
 
 Public Class frmSNELearners2
     Private Sub frmSNELearners2_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
-        ' Stays True only when the window is closed directly; every button below sets it False so
-        ' leaving through them does not end the application.
+        ' Stays True only when the window is closed directly; every navigation button below sets
+        ' it False so leaving through them does not end the application.
         closeApplicationFlag = True
         Me.Text = gYear.ToString() & " " & gInstType & " Annual Survey [STUDENT INFORMATION] - (Emis Number = " & gEmisnumber & ",  CaptureID = " & CStr(gcaptureCD) & ")"
         'open database connection
@@ -36,9 +36,6 @@ Public Class frmSNELearners2
     End Sub
 
     Private Sub cmdSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSave.Click
-        ' Save also clears the flag, so closing the window after a save does not exit the
-        ' application.
-        closeApplicationFlag = False
         SaveSNE()
 
     End Sub
@@ -48,6 +45,8 @@ Public Class frmSNELearners2
         'before allowing the user to leave the form
 
         If CheckSaveButton(cmdSave, Me) = True Then
+            ' Dispose raises no FormClosed, so the connection is closed here.
+            CloseCon()
             frmLearnerInfo9.Show()
 
             ' The flag is already False, so disposing here does not end the application.
@@ -61,6 +60,7 @@ Public Class frmSNELearners2
         'before allowing the user to leave the form
 
         If CheckSaveButton(cmdSave, Me) = True Then
+            CloseCon()
             frmSNELearners.Show()
 
             Me.Dispose()
@@ -73,6 +73,7 @@ Public Class frmSNELearners2
         'before allowing the user to leave the form
 
         If CheckSaveButton(cmdSave, Me) = True Then
+            CloseCon()
             frmSelectSchool.Show()
 
             Me.Dispose()

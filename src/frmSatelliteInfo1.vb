@@ -352,7 +352,7 @@ Public Class frmSatelliteInfo1
                    " BuildingOwnershipCD = " & Satelliteownershipstatus & "," & _
                    " District = '" & district & "'," & _
                    " NearestTown = '" & NearestlocalTown & "'," & _
-                   " NearestTownDist = " & NoOfAccomodation & "," & _
+                   " NearestTownDist = " & NoOfAccomodation.ToString(Globalization.CultureInfo.InvariantCulture) & "," & _
                    " Physical_Street = '" & physicalStreetName & "'," & _
                    " Physical_Building = '" & Physical_building & "'," & _
                    "Physical_Streetnumber = '" & Physical_streetnumber & "'," & _
@@ -387,16 +387,16 @@ Public Class frmSatelliteInfo1
                     "Email, Municipality,YearUpdated, SatelliteManager, MainCentreManager, MainCentreTelephone, MainCentreMngrTelephone, MainCentreMngrCellphone," & _
                     " MainCentreEmail)" & _
                  "Values (" & gEmisnumber & "," & gProvCD & ",'" & satellitename & "', " & accommodationcd & ", " & Satelliteownershipstatus & ",'" & _
-                 district & "','" & NearestlocalTown & "', " & NoOfAccomodation & ", '" & Physical_building & "','" & Physical_streetnumber & "','" & _
+                 district & "','" & NearestlocalTown & "', " & NoOfAccomodation.ToString(Globalization.CultureInfo.InvariantCulture) & ", '" & Physical_building & "','" & Physical_streetnumber & "','" & _
                  physicalStreetName & "','" & Physical_Town & "','" & Physical_postalcode & "','" & postal_box & "','" & postal_bag & "','" & _
                  Postal_office & "','" & postal_town & "','" & postal_code & "','" & txttelephoneNum & "','" & _
                  txtManagerTelephone & "','" & txtManagerCellphone & "','" & Telephone_extension & "','" & municipality & "','" & gYear.ToString & "','" & texttelephoneManager & "', '" & txtMainManager & "', '" & txtMainTelephone & "', '" & txtMainMngrTelephone & "', '" & txtMainMngrCellphone & "', '" & txtMainemail & "')")
                 'NOW GET THE AUTO GENERATED CENTREID
                 Dim rsCentre As New Recordset
                 ' The INSERT leaves the satellite number to the database, so the number is read
-                ' back by name and main centre number. When several rows match, the first row
-                ' returned is used.
-                rsCentre.Open("SELECT SatelliteNumber FROM tbl_Satellite_Information Where Satellite_Name = '" & Replace(vSatelliteName, "'", "''") & "' AND MainCentreNumber = " & gEmisnumber, cn)
+                ' back by the name just saved and main centre number. When several rows match, the
+                ' first row returned is used.
+                rsCentre.Open("SELECT SatelliteNumber FROM tbl_Satellite_Information Where Satellite_Name = '" & satellitename & "' AND MainCentreNumber = " & gEmisnumber, cn)
                 vSatelliteNumber = rsCentre!SatelliteNumber
                 rsCentre.Close()
             End If
@@ -433,7 +433,7 @@ Public Class frmSatelliteInfo1
                 ' The stored name replaces the one passed in, so later lookups use the name as
                 ' saved.
                 vSatelliteName = rs!Satellite_Name
-                Dim vtype As String = rs!AccommodationCD
+                Dim vtype As Object = rs!AccommodationCD.Value
                 If Not IsDBNull(vtype) Then
                     Dim vt As Short = vtype
                     ' Turns the stored accommodation code back into a tick. It must stay the exact

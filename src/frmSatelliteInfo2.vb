@@ -304,7 +304,7 @@ Public Class frmSatelliteInfo2
             End If
 
             'Check if datatype is correct
-            If (vLongitude <= 15.999999) Or (vLongitude >= 34.0) Then
+            If (vLongitude <= 15.999999) Or (vLongitude > 33.0) Then
                 msg = "Longitude value must be between 16 and 33."
                 Call UserMessage(msg)
                 cmdSave.BackColor = System.Drawing.Color.Yellow
@@ -371,6 +371,7 @@ Public Class frmSatelliteInfo2
             cmdSave.BackColor = SystemColors.Control
 
         Catch ex As Exception
+            cmdSave.BackColor = System.Drawing.Color.Yellow
             Call ErrorMessage("frmSatelliteInfo2", Err.Description, "Save Data Routine", Err.Number)
         End Try
     End Sub
@@ -616,7 +617,7 @@ Public Class frmSatelliteInfo2
 
         Catch ex As Exception
             Call ErrorMessage("frmSatelliteInfo1", Err.Description, "SaveSatelliteInfo Routine", Err.Number)
-            Exit Sub
+            Throw
         End Try
     End Sub
 

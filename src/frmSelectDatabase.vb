@@ -60,8 +60,8 @@ Public Class frmSelectDatabase
 
             cd1Open.Filter = "Database Files (*.mdb)|*.mdb"
             cd1Open.FilterIndex = 2
-            ' If the dialog is cancelled FileName is empty, which clears the path box and vDBpath.
-            cd1Open.ShowDialog()
+            ' A cancelled dialog leaves the path box and vDBpath as they were.
+            If cd1Open.ShowDialog() <> DialogResult.OK Then Exit Sub
             vDBpath = cd1Open.FileName
             txtPath.Text = cd1Open.FileName
             If txtPath.Text <> "" Then
@@ -114,6 +114,7 @@ Public Class frmSelectDatabase
             Me.Hide()
 
         Catch ex As Exception
+            Cursor = Cursors.Default
             ErrorMessage("frmSelectDatabase", Err.Description, "Load Network Database Routine", Err.Number)
         End Try
     End Sub
@@ -188,7 +189,7 @@ Public Class frmSelectDatabase
             CloseCon()
 
         Catch ex As Exception
-
+            CloseCon()
             Testdatabase = False
             cmdStart.BackColor = GetDefaultBackColor()
         End Try

@@ -282,7 +282,6 @@ Partial Public Class frmSelectEducator
         With frm_OBJ
             .FormSource = "SelectEducator"
             .Show()
-            Me.Dispose()
         End With
 	End Sub
 	

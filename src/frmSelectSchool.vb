@@ -367,11 +367,11 @@ Public Class frmSelectSchool
         gridSchools.GetText(2, CInt(vrow), vSchoolNumber)
         ' Either cell having a value is enough to treat the row as a selection.
         If Not IsNothing(vSchoolNumber) Or Not IsNothing(vschoolname) Then
-            txtSchoolName.Text = vschoolname.ToString
+            txtSchoolName.Text = CStr(vschoolname)
             'Set label to indicate that the focus is on a school and the student details must be completed before changing the school
             GroupBox1.Text = "Selected Centre"
             g_CentreName = vschoolname
-            gEmisnumber = vSchoolNumber
+            gEmisnumber = Val(vSchoolNumber)
             SetButtons(gEmisnumber)
         End If
     End Sub

@@ -14,8 +14,8 @@ Public Class frmStaff
     ''' </summary>
     Private Sub frmStaff_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
 
-        ' True makes closing this window end the application. Every button sets it to False first,
-        ' so its own Close or Dispose only switches pages.
+        ' True makes closing this window end the application. Every page-changing button sets it
+        ' to False first, so its own Close or Dispose only switches pages.
         closeApplicationFlag = True
         Me.Text = gYear.ToString & " " & gInstType & " Annual Survey [STAFF INFORMATION] - (Emis Number = " & gEmisnumber & ",  CaptureID = " & gcaptureCD & ")"
         'Display visible Titles
@@ -32,9 +32,6 @@ Public Class frmStaff
     End Sub
     Private Sub cmdSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdSave.Click
 
-        ' Because Save also sets the flag to False, closing the window after a save leaves the
-        ' application running.
-        closeApplicationFlag = False
         SaveStaffData()
 
     End Sub
@@ -179,9 +176,9 @@ Public Class frmStaff
                             counter = 2
                     End Select
                     gridStaff.GetText(s, c, recID)
-                    ' CInt(recID) <> Nothing compares against 0, so a cell holding 0 writes no
+                    ' Val(recID) <> Nothing compares against 0, so a cell holding 0 writes no
                     ' row.
-                    If recID Is Nothing Or CInt(recID) <> Nothing Then
+                    If recID Is Nothing Or Val(recID) <> Nothing Then
                         cn.Execute("Insert into tbl_StaffCount(NatEMIS,StaffcategoryCD,GenderCD,RemunerationCD,DurationCD,AppointmentnatureCD,datayear,quantity,captureCD)VALUES(" & _
                         gEmisnumber & "," & staffCategoryCD & "," & genderCD & "," & _
                         counter & "," & positionCD & "," & appointmentNatureCD & "," & _
@@ -224,7 +221,7 @@ Public Class frmStaff
                 End Select
 
                 gridStaff.GetText(4, c, recID)
-                If recID Is Nothing Or CInt(recID) <> Nothing Then
+                If recID Is Nothing Or Val(recID) <> Nothing Then
                     cn.Execute("Insert into tbl_StaffCount(NatEMIS,StaffcategoryCD,GenderCD,RemunerationCD,DurationCD,AppointmentnatureCD,datayear,quantity,captureCD)VALUES(" & _
                     gEmisnumber & "," & staffCategoryCD & "," & genderCD & "," & _
                     3 & "," & 0 & "," & 0 & "," & _

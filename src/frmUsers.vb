@@ -168,7 +168,7 @@ Friend Class frmUsers
       LoadRights()
       LoadUsers()
     Catch ex As Exception
-
+      ErrorMessage("frmUsers", Err.Description, "Delete user Button", Err.Number)
     End Try
 
 

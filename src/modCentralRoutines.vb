@@ -279,6 +279,7 @@ ErrorRout:
                 MaintainSecurity = False
             End If
         End With
+        rs.Close()
         Exit Function
 ErrorRout:
         ErrorMessage("ModCentral Routines", Err.Description, "TestForRecord Routine", Err.Number)
@@ -334,13 +335,17 @@ ErrorRout:
         result = New Adodb.RecordsetClass
         ModDatabaseConnection.OpenCon()
         result.Open(strSQL, ModDatabaseConnection.cn, Adodb.CursorTypeEnum.adOpenStatic)
-        While result.EOF = False
-            If result.Fields("CentreType").Value = 3 Then
-                Return True
-            Else
-                Return False
-            End If
-        End While
+        Try
+            While result.EOF = False
+                If result.Fields("CentreType").Value = 3 Then
+                    Return True
+                Else
+                    Return False
+                End If
+            End While
+        Finally
+            result.Close()
+        End Try
     End Function
 
 

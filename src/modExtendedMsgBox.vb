@@ -37,7 +37,12 @@ Module modExtendedMsgBox
     '--------------------------------------------------------
     ' APIs for setting up MsgBox API Hook
     '--------------------------------------------------------
-    Private Declare Function SetWindowsHookEx Lib "user32" Alias "SetWindowsHookExA" (ByVal idHook As Integer, ByVal lpfn As Integer, ByVal hmod As Integer, ByVal dwThreadID As Integer) As Integer
+    Private Delegate Function HookProc(ByVal CodeNo As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
+    ''' <summary>
+    ''' Held here so the delegate that Windows calls is not collected while the hook is installed.
+    ''' </summary>
+    Private pHookProc As HookProc = AddressOf MsgBoxHookProc
+    Private Declare Function SetWindowsHookEx Lib "user32" Alias "SetWindowsHookExA" (ByVal idHook As Integer, ByVal lpfn As HookProc, ByVal hmod As Integer, ByVal dwThreadID As Integer) As Integer
     Private Declare Function CallNextHookEx Lib "user32" (ByVal hHook As Integer, ByVal CodeNo As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
     Private Declare Function UnhookWindowsHookEx Lib "user32" (ByVal hHook As Integer) As Integer
     Private Declare Function GetClassName Lib "user32" Alias "GetClassNameA" (ByVal hwnd As Integer, ByVal lpClassName As String, ByVal nMaxCount As Integer) As Integer
@@ -47,7 +52,7 @@ Module modExtendedMsgBox
     '--------------------------------------------------------
     ' APIs for putting Icons on static Labels of MsgBoxes
     '--------------------------------------------------------
-    Private Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hwnd As Integer, ByVal wMsg As Integer, ByVal wParam As Integer, ByRef lParam As Object) As Integer
+    Private Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hwnd As Integer, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
 
     '--------------------------------------------------------
     ' APIs for loading animated Cursor Images
@@ -60,7 +65,7 @@ Module modExtendedMsgBox
     Private Declare Function IsWindow Lib "user32" Alias "IsWindow" (ByVal hwnd As Integer) As Integer
 
     Public Function XMsgBox(ByVal Message As String, Optional ByVal MBoxStyle As MsgBoxStyle = MsgBoxStyle.OkOnly, Optional ByVal Title As String = "", Optional ByVal hIcon As Integer = 0, Optional ByVal AniIcon As String = "") As MsgBoxResult
-        pHook = SetWindowsHookEx(WH_CBT, 0, VB6.GetHInstance.ToInt32, GetCurrentThreadId)
+        pHook = SetWindowsHookEx(WH_CBT, pHookProc, VB6.GetHInstance.ToInt32, GetCurrentThreadId)
         phIcon = hIcon
         pAniIcon = AniIcon
         ' A custom or animated icon needs the dialog's icon slot. Icon flags share one bit field

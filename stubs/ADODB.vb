@@ -131,6 +131,19 @@ Namespace Global.ADODB
             Return rs
         End Function
 
+        ''' <summary>A transaction on this connection, as SQLite's BEGIN, COMMIT and ROLLBACK; each fails where
+        ''' SQLite's does (a second BEGIN, or COMMIT and ROLLBACK with none begun).</summary>
+        Public Function BeginTrans() As Integer
+            Run(New Recordset, "BEGIN", Nothing)
+            Return 1
+        End Function
+        Public Sub CommitTrans()
+            Run(New Recordset, "COMMIT", Nothing)
+        End Sub
+        Public Sub RollbackTrans()
+            Run(New Recordset, "ROLLBACK", Nothing)
+        End Sub
+
         ''' <summary>Runs Jet SQL with values for its ? placeholders; the rows go into rs. Returns the rows changed.</summary>
         Friend Function Run(rs As Recordset, sql As String, values As IEnumerable) As Integer
             If db Is Nothing Then Throw New InvalidOperationException("Operation is not allowed when the object is closed.")

@@ -83,6 +83,39 @@ Public Class CentreTests
     End Sub
 
     <Fact>
+    Public Sub PageOneShowsACentreStoredWithoutAnAccommodationType()
+        Dim menu As Global.ObviRel.frmSelectSchool
+        Using New Dialogs
+            menu = StartAsAdministrator($"insert into tbl_General_Information(NatEMIS, ProvinceCD, Centres_Name, CentreType, BuildingOwnership, Physical_Town) values ({Emis}, 7, 'Hill Centre', 1, 2, 'Pretoria')")
+        End Using
+        Assert.Empty(Shown(Sub() menu.cmdMenu1.PerformClick()))
+        Dim page = Forms.frmGeneralInfo1
+        Assert.Equal({2.0, "Pretoria"}, {Cell(page.gridCentre, 3, 14), Cell(page.gridCentre, 3, 30)})
+        Assert.True(page.cmdNext.Enabled)
+    End Sub
+
+    ''' <summary>The page's Save pressed, its messages answered, then its close box; tells whether the program then
+    ''' asked to end.</summary>
+    Private Shared Function SavedThenClosedEndsTheProgram(page As Form) As Boolean
+        Shown(Sub() CType(page.Controls.Find("cmdSave", True)(0), Button).PerformClick())
+        Return ClosingEndsTheProgram(page)
+    End Function
+
+    <Fact>
+    Public Sub CloseBoxAfterASaveEndsTheProgramOnTheCentreAndStaffPages()
+        MainMenu(1).cmdMenu1.PerformClick()
+        Assert.True(SavedThenClosedEndsTheProgram(Forms.frmGeneralInfo1), "page 1")
+        CloseAll()
+        Assert.True(SavedThenClosedEndsTheProgram(PageTwo()), "page 2")
+        CloseAll()
+        MainMenu(3).cmdMenu1.PerformClick()
+        Assert.True(SavedThenClosedEndsTheProgram(Forms.frmGeneralInfo_CET), "CET page")
+        CloseAll()
+        MainMenu(1).cmdMenu2.PerformClick()
+        Assert.True(SavedThenClosedEndsTheProgram(Forms.frmStaff), "staff counts")
+    End Sub
+
+    <Fact>
     Public Sub AccommodationTakesOneMarkAndTypingMarksThePageUnsaved()
         MainMenu(1).cmdMenu1.PerformClick()
         Dim page = Forms.frmGeneralInfo1
@@ -164,5 +197,22 @@ Public Class CentreTests
         Assert.Equal("3|1|Ekurhuleni||28.3|-26.2", Query("select CentreType || '|' || AccommodationType || '|' || District || '|' || Circuit || '|' || Longitude || '|' || Latitude from tbl_General_Information"))
         page.cmdNext.PerformClick()
         Assert.True(Forms.frmStaff.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub CetSaveKeepsRegionCircuitAndInternetAndWritesAFractionalDistanceWhateverTheCulture()
+        Dim menu = MainMenu(3)
+        Query("update tbl_General_Information set Region = 'East', Circuit = 'C7', InternetAccess = 1")
+        menu.cmdMenu1.PerformClick()
+        Dim page = Forms.frmGeneralInfo_CET
+        Fill(page.gridCentre, 3, 14, 1, 3, 19, 2.5, 3, 30, "Benoni", 8, 30, "1501", 3, 42, 28.3, 3, 43, -26.2)
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.Empty(Shown(Sub() page.cmdSave.PerformClick()))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+        Assert.Equal("East|C7|1|2.5", Query("select Region || '|' || Circuit || '|' || InternetAccess || '|' || Distance from tbl_General_Information"))
     End Sub
 End Class

@@ -131,6 +131,13 @@ Public Class LearnerTests
         Dim page = Forms.frmLearnerInfo6
         SavesOnlyWhenBalanced(page.cmdSave, page.gridHomeLang, "tbl_Learner_Language", 8, "Your total in Column LANMERO Sub-Level 1 " & NotBalanced,
                               {2, 6, 4}, {2, 6, 5, 10, 7, 2, 11, 18, 1})
+        ' A save refused for its totals keeps the figures saved before.
+        Using d As New Dialogs
+            Fill(page.gridHomeLang, 2, 6, 4)
+            page.cmdSave.PerformClick()
+            Assert.Equal("Your total in Column LANMERO Sub-Level 1 " & NotBalanced, d.Last)
+        End Using
+        Assert.Equal(8.0, CDbl(Query("select sum(Quantity) from tbl_Learner_Language")))
     End Sub
 
     <Fact>
@@ -139,6 +146,12 @@ Public Class LearnerTests
         Dim page = Forms.frmLearnerInfo7
         SavesOnlyWhenBalanced(page.cmdSave, page.gridQualification, "tbl_OccupationalQualifications", 2, LevelsNotBalanced,
                               {2, 6, 123, 3, 6, "Welding", 4, 6, 4, 5, 6, 2, 6, 6, 1}, {6, 6, 2})
+        ' A save refused for a row without its ID keeps the rows saved before.
+        Using d As New Dialogs
+            Fill(page.gridQualification, 2, 6, Nothing)
+            page.cmdSave.PerformClick()
+            Assert.StartsWith("YOU ARE TRYING TO SAVE A RECORD WITH BLANKS IN THE NAME FIELD.", d.Last)
+        End Using
         Assert.Equal(5L, Query("select NQF_Field from tbl_OccupationalQualifications"))
         BackToLearnerMenu(page.cmdMenu).cmdQualification.PerformClick()
         Assert.Equal("5", Cell(Forms.frmLearnerInfo7.gridQualification, 4, 6))
@@ -149,12 +162,28 @@ Public Class LearnerTests
         BackToLearnerMenu(ControlTotals().cmdMenu).cmdProgram.PerformClick()
         Dim page = Forms.frmLearnerInfo7_2
         SavesOnlyWhenBalanced(page.cmdSave, page.gridProgram, "tbl_LearningProgramme", 1, LevelsNotBalanced,
-                              {2, 6, "Sewing", 5, 6, "Basic", 10, 6, 6, 12, 6, 2}, {12, 6, 1})
+                              {2, 6, "Sewing", 5, 6, "Basic", 10, 6, 6, 12, 6, 2}, {12, 6, 1, 8, 6, 4, 9, 6, 7, 11, 6, 3})
         Using d As New Dialogs
+            ' A save refused for a row without its duration keeps the rows saved before.
+            Fill(page.gridProgram, 10, 6, Nothing)
+            page.cmdSave.PerformClick()
+            Assert.Equal("YOU NEED TO ENTER A VALUE FOR DURATION ON ROW 1", d.Last)
             BackToLearnerMenu(page.cmdMenu).cmdProgram.PerformClick()
+            Assert.Single(d.Messages)
+        End Using
+        Dim grid = Forms.frmLearnerInfo7_2.gridProgram
+        Assert.Equal({"Sewing", 4.0, 7.0, 6.0, 3.0}, {Cell(grid, 2, 6), Cell(grid, 8, 6), Cell(grid, 9, 6), Cell(grid, 10, 6), Cell(grid, 11, 6)})
+    End Sub
+
+    <Fact>
+    Public Sub PromotedPageShowsTheSavedFiguresPastARowWithNoQuantity()
+        Dim menu = BackToLearnerMenu(ControlTotals().cmdMenu)
+        Query("insert into tbl_Learner_AgePromotion (NatEMIS, CaptureCD, ProvinceCD, Age, LevelCD, GenderCD, Quantity, DataYear) values (?, 1, 1, 15, 1, 1, null, 2021), (?, 1, 1, 16, 1, 1, 3, 2021)", Emis, Emis)
+        Using d As New Dialogs
+            menu.cmdPromotedMale.PerformClick()
             Assert.Empty(d.Messages)
         End Using
-        Assert.Equal("Sewing", Cell(Forms.frmLearnerInfo7_2.gridProgram, 2, 6))
+        Assert.Equal({Nothing, 3.0}, {Cell(Forms.frmLearnerInfo5.gridpromoted, 2, 7), Cell(Forms.frmLearnerInfo5.gridpromoted, 2, 8)})
     End Sub
 
     <Fact>
@@ -248,6 +277,26 @@ Public Class LearnerTests
             Forms.frmLearnerInfo11_2.cmdNext.PerformClick()
         End Using
         Assert.Contains("[STAFF LIST]", staffList)
+    End Sub
+
+    <Fact>
+    Public Sub EveryPagesCloseBoxEndsTheProgramAfterASave()
+        Dim menu = BackToLearnerMenu(ControlTotals().cmdMenu)
+        Dim stayed As New List(Of String)
+        Using New Dialogs
+            For i = 0 To Chain.Length - 1
+                Dim page = Press(menu, menu.GroupBox2.Controls.Cast(Of Button).OrderBy(Function(b) b.Top)(i).Name)
+                ' The two pages whose checks come first get figures that balance with 2.3.
+                If TypeOf page Is Global.ObviRel.frmLearnerInfo3 Then Fill(Forms.frmLearnerInfo3.gridAge, 2, 7, 3, 10, 10, 1, 11, 20, 1)
+                If TypeOf page Is Global.ObviRel.frmLearnerInfo7_3 Then Fill(Forms.frmLearnerInfo7_3.gridFirstTimeEnrolment, 2, 6, 1, 3, 13, 3, 3, 14, 2, 11, 15, 1, 11, 16, 1, 12, 21, 1)
+                Press(page, "cmdSave")
+                If Not ClosingEndsTheProgram(page) Then stayed.Add(page.Name)
+                Forms.frmSelectSchool.Show()
+                Forms.frmSelectSchool.cmdMenu3.PerformClick()
+                menu = Forms.frmLearnerMenu
+            Next
+        End Using
+        Assert.Empty(stayed)
     End Sub
 
     <Fact>

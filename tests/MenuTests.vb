@@ -69,6 +69,14 @@ Public Class MenuTests
     End Sub
 
     <Fact>
+    Public Sub ClickingACentreWithoutANameSelectsItsNumber()
+        Dim menu = StartAsAdministrator(Centres.Concat({"insert into tbl_General_Information (NatEMIS, ProvinceCD, CentreType) values (700000003, 7, 1)"}).ToArray())
+        ClickCell(menu.gridSchools, 3, 2)
+        Assert.Equal("", menu.txtSchoolName.Text)
+        Assert.Equal(700000003.0, Global.ObviRel.modCentralRoutines.gEmisnumber)
+    End Sub
+
+    <Fact>
     Public Sub AddNewCentreWantsANineDigitEmisNumber()
         Dim menu = StartAsAdministrator()
         Using boxes As New Dialogs("12345", DialogResult.OK, "700000009")
@@ -136,8 +144,11 @@ Public Class MenuTests
         Assert.Equal(2, admin.gridschools.MaxRows)
         admin.optLearnerEnrollment.Checked = True
         Assert.Equal(12.0, Cell(admin.gridschools, 3, 1))
+        ' Staff of Alpha in both captures and of the Northern Cape centre: the province's one centre, once.
+        Query("insert into tbl_Educator_Information (NatEmis, DataYear, IDNumber, CaptureCD) values (700000001, 2021, 'A1', 1), (700000001, 2021, 'A2', 2), (300000003, 2021, 'C1', 1)")
         admin.optEducator.Checked = True
-        Assert.Equal(0, admin.gridschools.MaxRows)
+        Assert.Equal(1, admin.gridschools.MaxRows)
+        Assert.Equal({"Alpha CLC", 2.0}, {Cell(admin.gridschools, 2, 1), Cell(admin.gridschools, 3, 1)})
         admin.cmdMenu.PerformClick()
         Assert.True(admin.IsDisposed)
     End Sub

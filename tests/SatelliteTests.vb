@@ -76,6 +76,32 @@ Public Class SatelliteTests
     End Sub
 
     <Fact>
+    Public Sub SatelliteRenamedBeforeItsFirstSaveIsStoredOnceUnderTheNewNameWithAFractionalDistanceInAnyCulture()
+        Dim page = NewSatellite()
+        Fill(page.gridCentre, 5, 5, "Hill Annex", 11, 10, 1, 5, 13, 2.5, 5, 24, "Mamelodi", 8, 24, "0122")
+        Key(page.gridCentre, 6, 7, "x"c)
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.Empty(Shown(Sub() page.cmdSave.PerformClick()))
+            Assert.Empty(Shown(Sub() page.cmdSave.PerformClick()))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+        Assert.Equal("Hill Annex|2.5", Query("select group_concat(Satellite_Name || '|' || NearestTownDist) from tbl_Satellite_Information"))
+    End Sub
+
+    <Fact>
+    Public Sub SatelliteStoredWithoutAnAccommodationCodeOpensWithItsAnswers()
+        Dim menu = MainMenu(1)
+        Query("insert into tbl_Satellite_Information (MainCentreNumber, ProvinceCD, Satellite_Name, BuildingOwnershipCD, Physical_Town) values (?, 7, 'Old Site', 2, 'Mamelodi')", Emis)
+        menu.cmdMenu5.PerformClick()
+        Assert.Empty(Shown(Sub() Forms.frmSelectSatellite.cmdEdit.PerformClick()))
+        Dim grid = Forms.frmSatelliteInfo1.gridCentre
+        Assert.Equal({2.0, "Mamelodi"}, {Cell(grid, 11, 10), Cell(grid, 5, 24)})
+    End Sub
+
+    <Fact>
     Public Sub PageTwoAsksForEachAnswerInTurnAndChecksTheCoordinates()
         Dim page = NewSatellite()
         Fill(page.gridCentre, 11, 10, 1, 5, 24, "Mamelodi", 8, 24, "0122")

@@ -63,6 +63,8 @@ Public Class StaffTests
         page.cmdPrevious.PerformClick()
         Assert.True(list.Visible)
         Assert.Equal({"TM  Dube", Id, "1"}, {Cell(list.gridEducator, 1, 1), Cell(list.gridEducator, 2, 1), list.txtNumber.Text})
+        list.cmdHelp.PerformClick()
+        Assert.True(list.Visible)
         list.cmdNext.PerformClick()
         Assert.True(Forms.frmSelectSatellite.Visible)
     End Sub
@@ -152,7 +154,29 @@ Public Class StaffTests
         Assert.Equal({12.0, "1", "1"}, {Cell(Forms.frmEducatorSubjectMajor.gridQual, 3, 3), Cell(Forms.frmEducatorSubjectMajor.gridQual, 3, 10), Cell(Forms.frmEducatorSubjectMajor.gridQual, 3, 44)})
         Forms.frmEducatorSubjectMajor.cmdEducatorList.PerformClick()
         list.cmdSpecialisation.PerformClick()
-        Assert.Equal(2.0, Cell(Forms.frmEducatorSubjectMajor.gridQual, 3, 7))
+        Dim major = Forms.frmEducatorSubjectMajor
+        Assert.Equal(2.0, Cell(major.gridQual, 3, 7))
+        ' A save refused for its category keeps the ticks saved before; a good category is saved whatever the last
+        ' row holds.
+        Dim codes = "select group_concat(QualificationCD, ' ') from (select QualificationCD from tbl_Educator_QualificationTypes where IDNumber = ? and DataYear = 2021 order by 1)"
+        Fill(major.gridQual, 3, 3, 9)
+        Assert.Equal({"Please Insert a value for qualification category from a range of 10 to 14 or 0 to continue"}, Shown(Sub() major.cmdSave.PerformClick()))
+        Assert.Equal("1 32 33 40", Query(codes, Id))
+        Fill(major.gridQual, 3, 3, 13, 3, 44, Nothing)
+        Assert.Empty(Shown(Sub() major.cmdSave.PerformClick()))
+        Assert.Equal("1 33 40", Query(codes, Id))
+        Assert.Equal(13L, Query("select QualificationCategory from tbl_Educator_Information"))
+    End Sub
+
+    <Fact>
+    Public Sub DeleteAsksOnceAndDeletesOnlyTheTickedOfTheRemovedMembers()
+        MainMenu(1).cmdMenu4.PerformClick()
+        Query("insert into tbl_Educator_Information (NatEmis, DataYear, IDNumber, CaptureCD, Initials, Surname, ActiveStatus) values (?, 2021, 'A1', 1, 'A', 'One', 0), (?, 2021, 'B2', 1, 'B', 'Two', 0)", Emis, Emis)
+        Forms.frmSelectEducator.cmdRestore.PerformClick()
+        Dim removed = Forms.frmInactiveEducators
+        Fill(removed.gridEducator, 5, 2, "1")
+        Assert.Equal(2, Shown(Sub() removed.cmdDelete.PerformClick(), DialogResult.Yes, DialogResult.Yes).Count)
+        Assert.Equal("One", Query("select group_concat(Surname) from tbl_Educator_Information"))
     End Sub
 
     <Fact>

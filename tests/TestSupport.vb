@@ -170,3 +170,22 @@ Public Module Session
         End Try
     End Function
 End Module
+
+''' <summary>Closes the form as its close box does, and tells whether the program then asked to end. Every open form
+''' refuses that ending, as a form may, so the test run goes on.</summary>
+Public Module CloseBox
+    Public Function ClosingEndsTheProgram(form As Form) As Boolean
+        Dim asked = False
+        Dim refuse As FormClosingEventHandler = Sub(sender, e)
+                                                    If e.CloseReason = CloseReason.ApplicationExitCall Then
+                                                        asked = True
+                                                        e.Cancel = True
+                                                    End If
+                                                End Sub
+        Dim open = Application.OpenForms.Cast(Of Form).ToList()
+        open.ForEach(Sub(f) AddHandler f.FormClosing, refuse)
+        form.Close()
+        open.ForEach(Sub(f) RemoveHandler f.FormClosing, refuse)
+        Return asked
+    End Function
+End Module

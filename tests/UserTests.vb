@@ -331,7 +331,7 @@ Public Class UserTests
     End Sub
 
     <Fact>
-    Public Sub UpdateEmisRefusesANumberAnyCentreHasAndMovesNothing()
+    Public Sub UpdateEmisMovesNothingForANumberAnyCentreHasOrWhenATableFails()
         Dim path = FreshDatabase()
         Sql("insert into tbl_General_Information (NatEMIS, ProvinceCD, Centres_Name, CentreType) values (100000001, 1, 'Centre One', 1), (200000002, 2, 'Elsewhere', 1);" &
             "insert into tbl_StaffCount (NatEMIS, Quantity) values (100000001, 4);")
@@ -341,6 +341,10 @@ Public Class UserTests
             Dim cleared = UpdateEmis(Forms.frmDataCaptured, "200000002")
             Assert.Equal({"You already have a centre with the EMIS number 200000002 and cannot use this number again. Please enter another valid EMIS number."}, d.Messages)
             Assert.Equal("", cleared)
+            ' A table that fails after others were renumbered leaves them all on the old number.
+            Sql("drop table tbl_AnnexureA")
+            UpdateEmis(Forms.frmDataCaptured, "100000009")
+            Assert.StartsWith("Error Description:", d.Last)
             Assert.Equal("1|1", Sql("select (select count(*) from tbl_General_Information where NatEMIS = 100000001), (select count(*) from tbl_StaffCount where NatEMIS = 100000001)"))
         End Using
     End Sub
