@@ -36,6 +36,17 @@ Public MustInherit Class Journey
         Next
     End Sub
 
+    ''' <summary>Runs the action with this culture as the program's, as on a machine set to it.</summary>
+    Protected Shared Sub InCulture(name As String, action As Action)
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo(name)
+        Try
+            action()
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         CloseAll()
     End Sub
@@ -206,13 +217,7 @@ Public Class CentreTests
         menu.cmdMenu1.PerformClick()
         Dim page = Forms.frmGeneralInfo_CET
         Fill(page.gridCentre, 3, 14, 1, 3, 19, 2.5, 3, 30, "Benoni", 8, 30, "1501", 3, 42, 28.3, 3, 43, -26.2)
-        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
-        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
-        Try
-            Assert.Empty(Shown(Sub() page.cmdSave.PerformClick()))
-        Finally
-            Threading.Thread.CurrentThread.CurrentCulture = culture
-        End Try
+        InCulture("de-DE", Sub() Assert.Empty(Shown(Sub() page.cmdSave.PerformClick())))
         Assert.Equal("East|C7|1|2.5", Query("select Region || '|' || Circuit || '|' || InternetAccess || '|' || Distance from tbl_General_Information"))
     End Sub
 End Class

@@ -80,14 +80,10 @@ Public Class SatelliteTests
         Dim page = NewSatellite()
         Fill(page.gridCentre, 5, 5, "Hill Annex", 11, 10, 1, 5, 13, 2.5, 5, 24, "Mamelodi", 8, 24, "0122")
         Key(page.gridCentre, 6, 7, "x"c)
-        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
-        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
-        Try
-            Assert.Empty(Shown(Sub() page.cmdSave.PerformClick()))
-            Assert.Empty(Shown(Sub() page.cmdSave.PerformClick()))
-        Finally
-            Threading.Thread.CurrentThread.CurrentCulture = culture
-        End Try
+        InCulture("de-DE", Sub()
+                               Assert.Empty(Shown(Sub() page.cmdSave.PerformClick()))
+                               Assert.Empty(Shown(Sub() page.cmdSave.PerformClick()))
+                           End Sub)
         Assert.Equal("Hill Annex|2.5", Query("select group_concat(Satellite_Name || '|' || NearestTownDist) from tbl_Satellite_Information"))
     End Sub
 
