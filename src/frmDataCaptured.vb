@@ -74,9 +74,6 @@ Public Class frmDataCaptured
         On Error GoTo Err_cmdDelete_Click
         Dim rowCount As Short
         Dim CenterNumber As Object = Nothing
-        Dim datarecord As String
-        Dim Reccount As Short
-        Dim strTable As String
         rowCount = 0
         rowCount = gridschools.ActiveRow
         Call gridschools.GetText(1, rowCount, CenterNumber)
@@ -90,112 +87,33 @@ Public Class frmDataCaptured
         ' Both confirmations must be accepted before anything is deleted.
         If UserWarning("This action will delete all the data and CANNOT be reversed. Are you sure you want to continue?") = False Then Exit Sub
         If UserWarning("Are you sure you want to delete?") = False Then Exit Sub
-        datarecord = "tbl_General_Information"
-        ' The variable names alternate, but every call passes the table name first and an empty
-        ' string third. Reccount is 1 only for tbl_General_Information and 2 for every other
-        ' table.
-        Reccount = 1
-        strTable = ""
-        Call DeleteRec(datarecord, Reccount, strTable)
-        strTable = "tbl_CentreManagement"
-        Reccount = 2
-        datarecord = ""
-        Call DeleteRec(strTable, Reccount, datarecord)
-        datarecord = "tbl_StaffCount"
-        Reccount = 2
-        strTable = ""
-        Call DeleteRec(datarecord, Reccount, strTable)
-        strTable = "tbl_Time_Operational"
-        Reccount = 2
-        datarecord = ""
-        Call DeleteRec(strTable, Reccount, datarecord)
-        datarecord = "tbl_Levels_Offered"
-        Reccount = 2
-        strTable = ""
-        Call DeleteRec(datarecord, Reccount, strTable)
-        strTable = "tbl_Duration_Operational"
-        Reccount = 2
-        datarecord = ""
-        Call DeleteRec(strTable, Reccount, datarecord)
-        datarecord = "tbl_Annual_Fee"
-        Reccount = 2
-        strTable = ""
-        Call DeleteRec(datarecord, Reccount, strTable)
-        strTable = "tbl_Learner_AgeEnrolment"
-        Reccount = 2
-        datarecord = ""
-        Call DeleteRec(strTable, Reccount, datarecord)
-        datarecord = "tbl_Learner_AgePromotion"
-        Reccount = 2
-        strTable = ""
-        Call DeleteRec(datarecord, Reccount, strTable)
-        strTable = "tbl_Learner_Disability"
-        Reccount = 2
-        datarecord = ""
-        Call DeleteRec(strTable, Reccount, datarecord)
-        datarecord = "tbl_Learner_EmploymentStatus"
-        Reccount = 2
-        strTable = ""
-        Call DeleteRec(datarecord, Reccount, strTable)
-        strTable = "tbl_Learner_FETProgrammes"
-        Reccount = 2
-        datarecord = ""
-        Call DeleteRec(strTable, Reccount, datarecord)
-        datarecord = "tbl_Learner_Enrolled"
-        Reccount = 2
-        strTable = ""
-        Call DeleteRec(datarecord, Reccount, strTable)
-        strTable = "tbl_Learner_FirstTime_Enrolment"
-        Reccount = 2
-        datarecord = ""
-        Call DeleteRec(strTable, Reccount, datarecord)
-        datarecord = "tbl_Learner_Language"
-        Reccount = 2
-        strTable = ""
-        Call DeleteRec(datarecord, Reccount, strTable)
-        strTable = "tbl_Learner_LearningLanguage"
-        Reccount = 2
-        datarecord = ""
-        Call DeleteRec(strTable, Reccount, datarecord)
-        datarecord = "tbl_Learner_LearningProgramme"
-        Reccount = 2
-        strTable = ""
-        Call DeleteRec(datarecord, Reccount, strTable)
-        strTable = "tbl_Learner_OrdinarySchools"
-        Reccount = 2
-        datarecord = ""
-        Call DeleteRec(strTable, Reccount, datarecord)
-        datarecord = "tbl_Learner_Placement_Test"
-        Reccount = 2
-        strTable = ""
-        Call DeleteRec(datarecord, Reccount, strTable)
-        strTable = "tbl_Learner_Race"
-        Reccount = 2
-        datarecord = ""
-        Call DeleteRec(strTable, Reccount, datarecord)
-        datarecord = "tbl_Learner_Success"
-        Reccount = 2
-        strTable = ""
-        Call DeleteRec(datarecord, Reccount, strTable)
-        strTable = "tbl_Levels_Offered"
-        Reccount = 2
-        datarecord = ""
-        Call DeleteRec(strTable, Reccount, datarecord)
-
-        datarecord = "tbl_Time_Operational"
-        Reccount = 2
-        strTable = ""
-        Call DeleteRec(datarecord, Reccount, strTable)
-
-        strTable = "tbl_OccupationalQualifications"
-        Reccount = 2
-        datarecord = ""
-        Call DeleteRec(strTable, Reccount, datarecord)
-
-        datarecord = "tbl_LearningProgramme"
-        Reccount = 2
-        strTable = ""
-        Call DeleteRec(datarecord, Reccount, strTable)
+        ' Delete control 1 clears tbl_General_Information for the centre in every year; 2 clears
+        ' each other table for this capture and year only.
+        Call DeleteRec("tbl_General_Information", 1, "")
+        Call DeleteRec("tbl_CentreManagement", 2, "")
+        Call DeleteRec("tbl_StaffCount", 2, "")
+        Call DeleteRec("tbl_Time_Operational", 2, "")
+        Call DeleteRec("tbl_Levels_Offered", 2, "")
+        Call DeleteRec("tbl_Duration_Operational", 2, "")
+        Call DeleteRec("tbl_Annual_Fee", 2, "")
+        Call DeleteRec("tbl_Learner_AgeEnrolment", 2, "")
+        Call DeleteRec("tbl_Learner_AgePromotion", 2, "")
+        Call DeleteRec("tbl_Learner_Disability", 2, "")
+        Call DeleteRec("tbl_Learner_EmploymentStatus", 2, "")
+        Call DeleteRec("tbl_Learner_FETProgrammes", 2, "")
+        Call DeleteRec("tbl_Learner_Enrolled", 2, "")
+        Call DeleteRec("tbl_Learner_FirstTime_Enrolment", 2, "")
+        Call DeleteRec("tbl_Learner_Language", 2, "")
+        Call DeleteRec("tbl_Learner_LearningLanguage", 2, "")
+        Call DeleteRec("tbl_Learner_LearningProgramme", 2, "")
+        Call DeleteRec("tbl_Learner_OrdinarySchools", 2, "")
+        Call DeleteRec("tbl_Learner_Placement_Test", 2, "")
+        Call DeleteRec("tbl_Learner_Race", 2, "")
+        Call DeleteRec("tbl_Learner_Success", 2, "")
+        Call DeleteRec("tbl_Levels_Offered", 2, "")
+        Call DeleteRec("tbl_Time_Operational", 2, "")
+        Call DeleteRec("tbl_OccupationalQualifications", 2, "")
+        Call DeleteRec("tbl_LearningProgramme", 2, "")
         ' The grid is reloaded and gEmisnumber cleared only after every delete has run.
         optGen.Checked = True
         Call Getgeneral()
@@ -209,7 +127,6 @@ Err_cmdDelete_Click:
     Private Sub cmdExport_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdExport.Click
         Dim gridok As Boolean
         Dim I As System.Windows.Forms.DialogResult
-        Dim c As String
         Dim d As New SaveFileDialog
         On Error GoTo Err_cmdExporttoexcelClick
         d.Filter = "Excel Files (*.xls)|*.xls"
@@ -221,10 +138,9 @@ Err_cmdDelete_Click:
                 Call UserMessage("You must provide a path and name for your export file.")
                 Exit Sub
             End If
-            c = reportString
             ' The second argument is the sheet name and the third is the path of the log file the
             ' grid writes.
-            gridok = Me.gridschools.ExportToExcel(d.FileName, c, "C:\LOGFILE.TXT")
+            gridok = Me.gridschools.ExportToExcel(d.FileName, reportString, "C:\LOGFILE.TXT")
             If gridok = True Then
                 Call UserMessage("Export complete.")
             Else

@@ -16,8 +16,7 @@ Partial Public Class frmEmisNumber
             rstemis.Open("Select NatEMIS from tbl_General_Information where natemis = " & SqlNumber(txtNewEMIS.Text), cn)
 
             If Not rstemis.EOF Then
-                vTable = "You already have a centre with the EMIS number " & txtNewEMIS.Text & " and cannot use this number again. Please enter another valid EMIS number."
-                UserMessage(vTable)
+                UserMessage("You already have a centre with the EMIS number " & txtNewEMIS.Text & " and cannot use this number again. Please enter another valid EMIS number.")
                 txtNewEMIS.Text = ""
                 rstemis.Close()
                 Exit Sub

@@ -48,8 +48,7 @@ Public Class frmPasswordExisting
     Private Function validation() As Boolean
         Dim focusSet As TextBox = New TextBox
         Dim errorMessages As String = ""
-        Dim isValid As New Boolean
-        isValid = True
+        Dim isValid As Boolean = True
 
 
         If String.IsNullOrEmpty(Me.txtUser.Text.Trim) And String.IsNullOrEmpty(Me.txtUserPassword.Text.Trim) Then

@@ -68,16 +68,14 @@ Public Class frmSelectDatabase
                 cmdStart.BackColor = Color.Yellow
             End If
         Catch ex As Exception
-            Dim myErr As String
-            myErr = ex.Message.ToString
-            UserMessage(myErr)
+            UserMessage(ex.Message)
         End Try
     End Sub
 
     Private Sub cmdStart_Click(sender As Object, e As EventArgs) Handles cmdStart.Click
         Try
             Cursor = Cursors.WaitCursor
-            Dim tnmessageString As String 'keep here
+            Dim strMessage As String
 
             If txtPath.Text <> "" And cboProvCD.Text <> "" And cboYear.Text <> "" Then
                 ' The province code is taken from the item data, not the index.
@@ -87,8 +85,8 @@ Public Class frmSelectDatabase
                 vDBpath = txtPath.Text
                 SaveRegistry()
             Else
-                tnmessageString = "Please insert your database path, survey year and province name to continue."
-                UserMessage(tnmessageString)
+                strMessage = "Please insert your database path, survey year and province name to continue."
+                UserMessage(strMessage)
                 Cursor = Cursors.Default
                 Exit Sub
             End If
@@ -97,11 +95,11 @@ Public Class frmSelectDatabase
             If Testdatabase() = True Then
 
             Else
-                tnmessageString = "You have either selected the incorrect database or this database no longer exists in that path. " & _
+                strMessage = "You have either selected the incorrect database or this database no longer exists in that path. " & _
                 vbCrLf & vbCrLf & "The correct database is called " & gDatabaseFileName & " " & _
                 vbCrLf & vbCrLf & "If you are unable to locate the correct database, please request assistance from the Information" & _
                 " Systems Directorate at PRIRIFEN."
-                UserMessage(tnmessageString)
+                UserMessage(strMessage)
                 cmdBrowse.BackColor = Color.Yellow
                 cmdStart.BackColor = GetDefaultBackColor()
                 Cursor = Cursors.Default
@@ -134,7 +132,7 @@ Public Class frmSelectDatabase
 
     End Sub
 
-    Private Sub saveregistry()
+    Private Sub SaveRegistry()
         SaveSetting("PRIRIFEN ANNUAL SURVEY", "Startup", "Database", IO.Path.Combine(My.Application.Info.DirectoryPath, gDatabaseFileName))
         SaveSetting("PRIRIFEN ANNUAL SURVEY", "Startup", "Province", IO.Path.Combine(My.Application.Info.DirectoryPath, gDatabaseFileName))
         ' These writes go to the same keys as the two above, so the stored values are vDBpath and

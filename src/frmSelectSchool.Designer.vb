@@ -34,7 +34,7 @@ Partial Class frmSelectSchool
         Me.txtSearch = New System.Windows.Forms.TextBox()
         Me.Label1 = New System.Windows.Forms.Label()
         Me.GroupBox3 = New System.Windows.Forms.GroupBox()
-        Me.Button2 = New System.Windows.Forms.Button()
+        Me.cmdAnnexureB = New System.Windows.Forms.Button()
         Me.cmdMenu5 = New System.Windows.Forms.Button()
         Me.cmdMenu4 = New System.Windows.Forms.Button()
         Me.cmdMenu3 = New System.Windows.Forms.Button()
@@ -151,7 +151,7 @@ Partial Class frmSelectSchool
         '
         'GroupBox3
         '
-        Me.GroupBox3.Controls.Add(Me.Button2)
+        Me.GroupBox3.Controls.Add(Me.cmdAnnexureB)
         Me.GroupBox3.Controls.Add(Me.cmdMenu5)
         Me.GroupBox3.Controls.Add(Me.cmdMenu4)
         Me.GroupBox3.Controls.Add(Me.cmdMenu3)
@@ -166,15 +166,15 @@ Partial Class frmSelectSchool
         Me.GroupBox3.TabStop = False
         Me.GroupBox3.Text = "Data Capture"
         '
-        'Button2
+        'cmdAnnexureB
         '
-        Me.Button2.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.Button2.Location = New System.Drawing.Point(7, 230)
-        Me.Button2.Name = "Button2"
-        Me.Button2.Size = New System.Drawing.Size(123, 23)
-        Me.Button2.TabIndex = 6
-        Me.Button2.Text = "Annexure B"
-        Me.Button2.UseVisualStyleBackColor = True
+        Me.cmdAnnexureB.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.cmdAnnexureB.Location = New System.Drawing.Point(7, 230)
+        Me.cmdAnnexureB.Name = "cmdAnnexureB"
+        Me.cmdAnnexureB.Size = New System.Drawing.Size(123, 23)
+        Me.cmdAnnexureB.TabIndex = 6
+        Me.cmdAnnexureB.Text = "Annexure B"
+        Me.cmdAnnexureB.UseVisualStyleBackColor = True
         '
         'cmdMenu5
         '
@@ -388,5 +388,5 @@ Partial Class frmSelectSchool
     Friend WithEvents cmdprevious As System.Windows.Forms.Button
     Friend WithEvents cmdPrint As System.Windows.Forms.Button
     Friend WithEvents cmdAdministration As System.Windows.Forms.Button
-    Friend WithEvents Button2 As System.Windows.Forms.Button
+    Friend WithEvents cmdAnnexureB As System.Windows.Forms.Button
 End Class

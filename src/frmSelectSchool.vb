@@ -235,10 +235,8 @@ Public Class frmSelectSchool
     ''' <param name="OptSearch"></param>
     ''' <param name="ProvinceCode"></param>
     Public Sub GetSchools(ByRef OptSearch As String, Optional ByRef ProvinceCode As Short = 0)
-        Dim vNum As Short = 0
         Dim row As Short
         Try
-            vNum = 0
             'Clear and Case set spreadsheet and write column headings
             OpenCon()
             ' Clear columns 1 to 3 over every current row before refilling, so a shorter result
@@ -277,13 +275,13 @@ Public Class frmSelectSchool
             Do While rs.EOF = False
                 ' A NatEMIS of 0 leaves column 2 blank. A blank cell reads back as "" and becomes
                 ' gEmisnumber 0, so MoveToForm will not open that row.
-                If rs.Fields("NatEMIS").Value <> 0 Then gridSchools.SetText(2, CInt(row), rs.Fields("NatEMIS").Value)
-                gridSchools.SetText(3, CInt(row), rs.Fields("Centres_name").Value)
-                gridSchools.SetText(1, CInt(row), rs.Fields("ProvinceCD").Value)
+                If rs.Fields("NatEMIS").Value <> 0 Then gridSchools.SetText(2, row, rs.Fields("NatEMIS").Value)
+                gridSchools.SetText(3, row, rs.Fields("Centres_name").Value)
+                gridSchools.SetText(1, row, rs.Fields("ProvinceCD").Value)
                 rs.MoveNext()
-                ' row is a Short, so past 32767 rows CShort throws and the catch below reports the
-                ' error.
-                row = CShort(row + 1)
+                ' row is a Short, so past 32767 rows the addition overflows and the catch below
+                ' reports the error.
+                row += 1
             Loop
             rs.Close()
             ' Close the connection
@@ -363,8 +361,8 @@ Public Class frmSelectSchool
         Dim vSchoolNumber As Object = Nothing
         'store the clicked row and correct column values into variables
         vrow = gridSchools.ActiveRow
-        gridSchools.GetText(3, CInt(vrow), vschoolname)
-        gridSchools.GetText(2, CInt(vrow), vSchoolNumber)
+        gridSchools.GetText(3, vrow, vschoolname)
+        gridSchools.GetText(2, vrow, vSchoolNumber)
         ' Either cell having a value is enough to treat the row as a selection.
         If Not IsNothing(vSchoolNumber) Or Not IsNothing(vschoolname) Then
             txtSchoolName.Text = CStr(vschoolname)
@@ -389,7 +387,7 @@ Public Class frmSelectSchool
         frmLearnerInfo7.Show()
     End Sub
 
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
+    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAnnexureB.Click
         Call MoveToForm(frmAnnexure)
     End Sub
     ''' <summary>
@@ -398,12 +396,12 @@ Public Class frmSelectSchool
     ''' </summary>
     Private Sub SetButtons(ByVal gEmisnumber As Double)
         If IsCET() Then
-            Button2.Enabled = False
+            cmdAnnexureB.Enabled = False
             cmdMenu5.Enabled = False
             cmdMenu3.Enabled = False
             gInstType = "CETs"
         Else
-            Button2.Enabled = True
+            cmdAnnexureB.Enabled = True
             cmdMenu5.Enabled = True
             cmdMenu3.Enabled = True
             gInstType = "CLCs"

@@ -89,7 +89,7 @@ Friend Class frmUsers
       rs = New Recordset
       ' The node key is "K" plus the user code, so ListItemKeyToId strips the prefix: "K12" gives
       ' 12. The row must match both the name and the code.
-      rs.Open("select * from GlobalSec where username ='" & safesql((n.Text)) & "' and usercode = " & ListItemKeyToId(n.Name), cn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+      rs.Open("select * from GlobalSec where username ='" & safesql(n.Text) & "' and usercode = " & ListItemKeyToId(n.Name), cn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 
       ' Single and double capture share one field, so only one of them may be saved.
       If tvwrights.Nodes("SingleCapture").Checked = True And tvwrights.Nodes("DoubleCapture").Checked = True Then
@@ -164,7 +164,7 @@ Friend Class frmUsers
         Exit Sub
       End If
 
-      cn.Execute("Delete * from GlobalSec where username = '" & safesql((n.Text)) & "' and Usercode = " & ListItemKeyToId(n.Name))
+      cn.Execute("Delete * from GlobalSec where username = '" & safesql(n.Text) & "' and Usercode = " & ListItemKeyToId(n.Name))
       LoadRights()
       LoadUsers()
     Catch ex As Exception
@@ -218,12 +218,10 @@ Friend Class frmUsers
 
     tvwrights.Nodes.Clear()
 
-    Dim n As System.Windows.Forms.TreeNode
-
-    n = tvwrights.Nodes.Add("Admin", "System Administration")
-    n = tvwrights.Nodes.Add("User", "System User")
-    n = tvwrights.Nodes.Add("SingleCapture", "Single Capture")
-    n = tvwrights.Nodes.Add("DoubleCapture", "Double Capture")
+    tvwrights.Nodes.Add("Admin", "System Administration")
+    tvwrights.Nodes.Add("User", "System User")
+    tvwrights.Nodes.Add("SingleCapture", "Single Capture")
+    tvwrights.Nodes.Add("DoubleCapture", "Double Capture")
     tvwrights.Visible = True
 
   End Sub

@@ -155,9 +155,9 @@ ExitHere:
     '------------------------------------------------------
     '   GLOBAL SUBROUTINE WHICH SHOWS A MSGBOX WITH AN INFORMATION ICON
     '------------------------------------------------------
-    Public Sub UserMessage(ByRef str_Renamed As String)
+    Public Sub UserMessage(ByRef message As String)
 
-        System.Windows.Forms.MessageBox.Show(str_Renamed, "User Message", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information)
+        System.Windows.Forms.MessageBox.Show(message, "User Message", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information)
 
     End Sub
 
@@ -165,12 +165,12 @@ ExitHere:
     '   GLOBAL SUBROUTINE WHICH SHOWS A MSGBOX WITH AN QUESTION ICON.
     '   RETURN A BOOLEAN VALUE DEPENDING ON WHAT THE USER CHOOSES ON IT
     '------------------------------------------------------
-    Public Function UserQuestion(ByRef str_Renamed As String) As Boolean
+    Public Function UserQuestion(ByRef message As String) As Boolean
         Dim Ans As Integer
 
         ' Any answer other than No counts as True.
         UserQuestion = True
-        Ans = System.Windows.Forms.MessageBox.Show(str_Renamed, "User Question?", System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question)
+        Ans = System.Windows.Forms.MessageBox.Show(message, "User Question?", System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question)
         ' DialogResult.No and vbNo are both 7, so the integer comparison matches.
         If Ans = vbNo Then UserQuestion = False
 
@@ -181,11 +181,11 @@ ExitHere:
     '   GLOBAL SUBROUTINE WHICH SHOWS A MSGBOX WITH A STOP ICON.
     '   RETURN A BOOLEAN VALUE DEPENDING ON WHAT THE USER CHOOSES ON IT
     '-------------------------------------------- ''-----------
-    Public Function UserWarning(ByRef str_Renamed As String) As Boolean
+    Public Function UserWarning(ByRef message As String) As Boolean
         Dim Ans As Integer
 
         UserWarning = True
-        Ans = System.Windows.Forms.MessageBox.Show(str_Renamed, "User Warning", System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Hand)
+        Ans = System.Windows.Forms.MessageBox.Show(message, "User Warning", System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Hand)
 
         ' Same rule as UserQuestion: only No returns False.
         If Ans = vbNo Then UserWarning = False
@@ -206,10 +206,10 @@ ExitHere:
     '   INCURRED ERROR NUMBER MUST NOT BE ZERO
     '   TO USED IT SIMPLY CALL ON THE ERRORHANDLER SECTION OF ANY SUBROUTINE
     '------------------------------------------------------
-    Public Sub ErrorMessage(ByRef str1 As String, ByRef str2 As String, ByRef str3 As String, ByRef Num As Double)
+    Public Sub ErrorMessage(ByRef location As String, ByRef description As String, ByRef procedure As String, ByRef Num As Double)
         Dim MsgString As String
-        ' The text shows str2, then str1, then str3, which differs from the parameter order.
-        MsgString = "Error Description: " & str2 & vbCrLf & "Location: " & str1 & vbCrLf & "Procedure: " & str3
+        ' The text shows the description first, then the location and the procedure.
+        MsgString = "Error Description: " & description & vbCrLf & "Location: " & location & vbCrLf & "Procedure: " & procedure
         ' The error number goes into the title, for example "Error : 5".
         System.Windows.Forms.MessageBox.Show(MsgString, "Error : " & Num, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
     End Sub

@@ -39,7 +39,7 @@ Public Class AnnexureTests
     ''' <summary>On the main menu, a click on the first centre, then Annexure B.</summary>
     Private Shared Function ChooseAnnexureB() As Global.ObviRel.frmAnnexure
         ClickCell(Forms.frmSelectSchool.gridSchools, 3, 1)
-        Forms.frmSelectSchool.Button2.PerformClick()
+        Forms.frmSelectSchool.cmdAnnexureB.PerformClick()
         Return Forms.frmAnnexure
     End Function
 

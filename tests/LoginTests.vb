@@ -1,4 +1,4 @@
-' Jobs J1-J8: Select Database, the login, the disclaimer; and the log row each save writes.
+' Select Database, the login, the disclaimer; and the log row each save writes.
 Imports System.Globalization
 Imports ObviRel.My.MyProject
 

@@ -1,4 +1,4 @@
-' Main menu jobs J9-J22 and the administration screen's J69, J70, J72-J74.
+' The main menu and the administration screen.
 Imports ObviRel.My.MyProject
 
 Public Class MenuTests

@@ -1,4 +1,4 @@
-' Users and EMIS numbers (J75-J81): the Users and Update EMIS number screens of Administrative Functions.
+' Users and EMIS numbers: the Users and Update EMIS number screens of Administrative Functions.
 Imports ObviRel
 
 Public Class UserTests
@@ -94,7 +94,7 @@ Public Class UserTests
     End Sub
 
     <Fact>
-    Public Sub J75_UsersListsUsersAndTicksTheRightsOfTheOneClicked()
+    Public Sub UsersListsUsersAndTicksTheRightsOfTheOneClicked()
         Using New Dialogs()
             Dim users = OpenUsers()
             Assert.Equal({"Administrator"}, UserNames(users))
@@ -105,7 +105,7 @@ Public Class UserTests
     End Sub
 
     <Fact>
-    Public Sub J76_SaveRightsRefusesBothCapturesThenSavesKeepingAdministration()
+    Public Sub SaveRightsRefusesBothCapturesThenSavesKeepingAdministration()
         Using d As New Dialogs()
             Dim users = OpenUsers()
             SelectUser(users, "Administrator")
@@ -119,7 +119,7 @@ Public Class UserTests
     End Sub
 
     <Fact>
-    Public Sub J77_AddedUserLogsInOnceItsRightsAreSet()
+    Public Sub AddedUserLogsInOnceItsRightsAreSet()
         Using d As New Dialogs()
             Dim users = OpenUsers()
             AddUser(users, "clerk", "Clerk@2021")
@@ -138,7 +138,7 @@ Public Class UserTests
     End Sub
 
     <Fact>
-    Public Sub J78_EditUserAsksThePasswordThenChangesIt()
+    Public Sub EditUserAsksThePasswordThenChangesIt()
         Using d As New Dialogs("wrong", DialogResult.OK, "admin", "N3w?pass")
             Dim users = OpenUsers()
             SelectUser(users, "Administrator")
@@ -165,7 +165,7 @@ Public Class UserTests
     End Sub
 
     <Fact>
-    Public Sub J79_DeleteUserSparesTheAdministratorAndDeletesOnlyWhenConfirmed()
+    Public Sub DeleteUserSparesTheAdministratorAndDeletesOnlyWhenConfirmed()
         Using d As New Dialogs(DialogResult.OK, DialogResult.No, DialogResult.Yes)
             Dim users = OpenUsers()
             AddUser(users, "temp", "temp")
@@ -182,7 +182,7 @@ Public Class UserTests
     End Sub
 
     <Fact>
-    Public Sub J80_DoneStaysOpenUntilTheNewUserHasRights()
+    Public Sub DoneStaysOpenUntilTheNewUserHasRights()
         Using d As New Dialogs()
             Dim users = OpenUsers()
             AddUser(users, "clerk", "clerk")
@@ -198,7 +198,7 @@ Public Class UserTests
     End Sub
 
     <Fact>
-    Public Sub J81_UpdateEmisMovesTheCentresGeneralStaffAndLearnerRows()
+    Public Sub UpdateEmisMovesTheCentresGeneralStaffAndLearnerRows()
         Dim path = FreshDatabase()
         Sql("insert into tbl_General_Information (NatEMIS, ProvinceCD, Centres_Name, CentreType) values (100000001, 1, 'Centre One', 1);" &
             "insert into tbl_StaffCount (NatEMIS, StaffCategoryCD, GenderCD, DataYear, Quantity, CaptureCD) values (100000001, 1, 1, 2021, 4, 1);" &
@@ -222,7 +222,7 @@ Public Class UserTests
     End Sub
 
     <Fact>
-    Public Sub J81_CancelEndsTheDialogAndToolAdministrationAnswersAgain()
+    Public Sub CancelEndsTheDialogAndToolAdministrationAnswersAgain()
         Dim path = FreshDatabase()
         Sql("insert into tbl_General_Information (NatEMIS, ProvinceCD, Centres_Name, CentreType) values (100000001, 1, 'Centre One', 1)")
         Start(path, 0, "Administrator", "admin")
