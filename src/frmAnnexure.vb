@@ -59,46 +59,46 @@ Public Class frmAnnexure
         strInsert = "Delete * from tbl_AnnexureA where NatEmis = " & gEmisnumber & " and CaptureCD = " & CStr(gcaptureCD) & " and DataYear = " & CStr(gYear) & " and CountryCD < 61"
         cn.Execute(strInsert) : CloseCon()
 
-        Dim strMF As String = ""
-        Dim strGrand As String = ""
+        Dim strQTY1 As String = ""
+        Dim strQTY2 As String = ""
 
-        Dim iLastRow As Integer = 0
-        Dim iMFRow As Integer = 0
-        Dim intMF As Integer = 0
-        Dim intGrand As Integer = 0
+        Dim row As Integer = 0
+        Dim countryCD As Integer = 0
+        Dim nQTY1 As Integer = 0
+        Dim nQTY2 As Integer = 0
 
         ' Grid rows 4 to 33 hold 30 countries. Column 2 is saved as CountryCD row-3 (1 to 30) and
         ' column 5 as row+27 (31 to 60), so row 4 gives codes 1 and 31 and row 33 gives 30 and 60.
         ' GetAnnexure reverses this mapping, so change both together.
-        For iLastRow = 4 To 33
-            grid.Row = iLastRow
+        For row = 4 To 33
+            grid.Row = row
             ' TryParse sets the value to 0 for a blank or non-numeric cell, so such cells, like
             ' zeros, are not inserted and come back empty after reload.
-            grid.Col = 2 : strMF = grid.Value.ToString : Integer.TryParse(strMF, intMF)
-            grid.Col = 5 : strGrand = grid.Value.ToString : Integer.TryParse(strGrand, intGrand)
+            grid.Col = 2 : strQTY1 = grid.Value.ToString : Integer.TryParse(strQTY1, nQTY1)
+            grid.Col = 5 : strQTY2 = grid.Value.ToString : Integer.TryParse(strQTY2, nQTY2)
 
-            If intMF <> 0 Then
+            If nQTY1 <> 0 Then
 
-                iMFRow = iLastRow - 3
+                countryCD = row - 3
 
                 OpenCon()
                 strInsert = "Insert into tbl_AnnexureA(NatEmis,ProvinceCD,CaptureCD,CountryCD,DataYear,Quantity)" & _
                                     "VALUES(" & gEmisnumber & "," & CStr(gProvCD) & "," & CStr(gcaptureCD) & ","
-                strInsert = strInsert & CStr(iMFRow) & "," & CStr(gYear) & "," & CStr(intMF) & ")"
+                strInsert = strInsert & CStr(countryCD) & "," & CStr(gYear) & "," & CStr(nQTY1) & ")"
 
                 cn.Execute(strInsert) : CloseCon()
 
             End If
 
-            If intGrand <> 0 Then
+            If nQTY2 <> 0 Then
 
-                'Save grand total for row
-                iMFRow = iLastRow + 27
+                'Save the column 5 country for row
+                countryCD = row + 27
 
                 OpenCon()
                 strInsert = "Insert into tbl_AnnexureA(NatEmis,ProvinceCD,CaptureCD,CountryCD,DataYear,Quantity)" & _
                                     "VALUES(" & gEmisnumber & "," & CStr(gProvCD) & "," & CStr(gcaptureCD) & ","
-                strInsert = strInsert & CStr(iMFRow) & "," & CStr(gYear) & "," & CStr(intGrand) & ")"
+                strInsert = strInsert & CStr(countryCD) & "," & CStr(gYear) & "," & CStr(nQTY2) & ")"
                 cn.Execute(strInsert) : CloseCon()
             End If
         Next
@@ -111,26 +111,26 @@ Public Class frmAnnexure
         grid.ClearRange(5, 4, 5, 33, True)
 
         Dim rsGet As New ADODB.Recordset
-        Dim stGet As String
-        Dim iMFRow As Integer
+        Dim strsql As String
+        Dim row As Integer
 
-        stGet = "SELECT * from tbl_AnnexureA Where NatEMIS = " & gEmisnumber & " and CaptureCD = " & CStr(gcaptureCD) _
+        strsql = "SELECT * from tbl_AnnexureA Where NatEMIS = " & gEmisnumber & " and CaptureCD = " & CStr(gcaptureCD) _
                 & " and DataYear =" & CStr(gYear) & " and CountryCD < 61 and ProvinceCD =" & CStr(gProvCD)
         OpenCon()
-        rsGet.Open(stGet, cn)
+        rsGet.Open(strsql, cn)
 
         While Not rsGet.EOF
             Select Case CInt(rsGet.Fields("CountryCD").Value.ToString)
                 Case 1 To 30
-                    iMFRow = CInt(rsGet.Fields("CountryCD").Value.ToString) + 3
+                    row = CInt(rsGet.Fields("CountryCD").Value.ToString) + 3
                     ' Stored zeros are shown as blank cells.
                     If rsGet.Fields("Quantity").Value.ToString = "0" Then
                     Else
-                        grid.SetText(2, iMFRow, rsGet.Fields("Quantity").Value.ToString)
+                        grid.SetText(2, row, rsGet.Fields("Quantity").Value.ToString)
                     End If
                 Case 31 To 60
-                    iMFRow = CInt(rsGet.Fields("CountryCD").Value.ToString) - 27
-                    If rsGet.Fields("Quantity").Value.ToString = "0" Then Else : grid.SetText(5, iMFRow, rsGet.Fields("Quantity").Value.ToString)
+                    row = CInt(rsGet.Fields("CountryCD").Value.ToString) - 27
+                    If rsGet.Fields("Quantity").Value.ToString = "0" Then Else : grid.SetText(5, row, rsGet.Fields("Quantity").Value.ToString)
             End Select
             rsGet.MoveNext()
         End While

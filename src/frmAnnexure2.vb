@@ -40,7 +40,7 @@ Public Class frmAnnexure2
         Dim strQTY1, strQTY2 As String
         strQTY1 = ""
         strQTY2 = ""
-        Dim nrow As Integer = 0
+        Dim countryCD As Integer = 0
         Dim nQTY1 As Integer = 0
         Dim nQTY2 As Integer = 0
         row = 4
@@ -57,17 +57,17 @@ Public Class frmAnnexure2
             If nQTY1 <> 0 Then
                 ' Column 2 rows 4 to 33 become CountryCD 61 to 90, e.g. row 4 gives 61;
                 ' GetAnnexure subtracts the same 57 to place it back.
-                nrow = row + 57
+                countryCD = row + 57
                 OpenCon()
-                cn.Execute("Insert into tbl_AnnexureA(NatEmis,ProvinceCD,CaptureCD,CountryCD,DataYear,Quantity)VALUES(" & gEmisnumber & "," & gProvCD & "," & gcaptureCD & "," & nrow & "," & gYear & "," & nQTY1 & ")")
+                cn.Execute("Insert into tbl_AnnexureA(NatEmis,ProvinceCD,CaptureCD,CountryCD,DataYear,Quantity)VALUES(" & gEmisnumber & "," & gProvCD & "," & gcaptureCD & "," & countryCD & "," & gYear & "," & nQTY1 & ")")
                 CloseCon()
             End If
             If nQTY2 <> 0 Then
                 ' Column 5 rows 4 to 33 become CountryCD 91 to 120, e.g. row 33 gives 120;
                 ' GetAnnexure reverses this with 87.
-                nrow = row + 87
+                countryCD = row + 87
                 OpenCon()
-                cn.Execute("Insert into tbl_AnnexureA(NatEmis,ProvinceCD,CaptureCD,CountryCD,DataYear,Quantity)VALUES(" & gEmisnumber & "," & gProvCD & "," & gcaptureCD & "," & nrow & "," & gYear & "," & nQTY2 & ")")
+                cn.Execute("Insert into tbl_AnnexureA(NatEmis,ProvinceCD,CaptureCD,CountryCD,DataYear,Quantity)VALUES(" & gEmisnumber & "," & gProvCD & "," & gcaptureCD & "," & countryCD & "," & gYear & "," & nQTY2 & ")")
                 CloseCon()
             End If
             row = row + 1

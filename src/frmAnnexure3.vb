@@ -51,12 +51,12 @@ Public Class frmAnnexure3
 	Private Sub SaveAnnexure()
 
 		Dim row As Integer
-		Dim rowNum1 As Integer
-		Dim rowNum2 As Integer
-		Dim pattern As String
-		Dim pattern2 As String
-		Dim m1 As Integer
-		Dim f1 As Integer
+		Dim countryCD1 As Integer
+		Dim countryCD2 As Integer
+		Dim strQTY1 As String
+		Dim strQTY2 As String
+		Dim nQTY1 As Integer
+		Dim nQTY2 As Integer
 
 		'delete all Annexure B data from database
 		OpenCon()
@@ -65,35 +65,35 @@ Public Class frmAnnexure3
 		cn.Execute("Delete * from tbl_AnnexureA where NatEmis = " & gEmisnumber & " and CaptureCD = " & gcaptureCD & " and DataYear = " & gYear & " and CountryCD > 120")
 		CloseCon()
 
-		pattern = ""
-		pattern2 = ""
-		rowNum1 = 0
-		rowNum2 = 0
-		m1 = 0
-		f1 = 0
+		strQTY1 = ""
+		strQTY2 = ""
+		countryCD1 = 0
+		countryCD2 = 0
+		nQTY1 = 0
+		nQTY2 = 0
 
 		row = 4
 		Do Until row > 28
 
 			grid.Row = row
 			grid.Col = 2
-			pattern = grid.Value.ToString
+			strQTY1 = grid.Value.ToString
 
 			' TryParse leaves 0 for blank or non-numeric text, and zero values are never inserted.
-			Integer.TryParse(pattern, m1)
+			Integer.TryParse(strQTY1, nQTY1)
 
 			grid.Col = 5
-			pattern2 = grid.Value.ToString
+			strQTY2 = grid.Value.ToString
 
-			Integer.TryParse(pattern2, f1)
+			Integer.TryParse(strQTY2, nQTY2)
 
-			If m1 <> 0 Then
+			If nQTY1 <> 0 Then
 
 				' For example, row 4 stores code 121 here and code 146 below.
-				rowNum1 = row + 117
+				countryCD1 = row + 117
 
 				OpenCon()
-				cn.Execute("Insert into tbl_AnnexureA(NatEmis,ProvinceCD,CaptureCD,CountryCD,DataYear,Quantity)VALUES(" & gEmisnumber & "," & gProvCD & "," & gcaptureCD & "," & rowNum1 & "," & gYear & "," & m1 & ")")
+				cn.Execute("Insert into tbl_AnnexureA(NatEmis,ProvinceCD,CaptureCD,CountryCD,DataYear,Quantity)VALUES(" & gEmisnumber & "," & gProvCD & "," & gcaptureCD & "," & countryCD1 & "," & gYear & "," & nQTY1 & ")")
 				CloseCon()
 
 			End If
@@ -101,12 +101,12 @@ Public Class frmAnnexure3
 			' Column 5 of row 28 holds the grand total, not a count, so it is never saved.
 			If row <> 28 Then
 
-				If f1 <> 0 Then
+				If nQTY2 <> 0 Then
 
-					rowNum2 = row + 142
+					countryCD2 = row + 142
 
 					OpenCon()
-					cn.Execute("Insert into tbl_AnnexureA(NatEmis,ProvinceCD,CaptureCD,CountryCD,DataYear,Quantity)VALUES(" & gEmisnumber & "," & gProvCD & "," & gcaptureCD & "," & rowNum2 & "," & gYear & "," & f1 & ")")
+					cn.Execute("Insert into tbl_AnnexureA(NatEmis,ProvinceCD,CaptureCD,CountryCD,DataYear,Quantity)VALUES(" & gEmisnumber & "," & gProvCD & "," & gcaptureCD & "," & countryCD2 & "," & gYear & "," & nQTY2 & ")")
 					CloseCon()
 
 				End If
@@ -120,14 +120,14 @@ Public Class frmAnnexure3
 	End Sub
 	Private Sub GetAnnexure()
 
-		Dim j As Integer
+		Dim row As Integer
 
 		Dim rsB As New Recordset
         Dim rsTotal As New Recordset
 
 		Dim SQL_B As String
         Dim SQL_total As String
-		Dim provincecd As Integer
+		Dim countryCD As Integer
 
 		' Clearing first keeps cells without a stored row blank after a reload.
 		grid.ClearRange(2, 4, 2, 28, True)
@@ -141,26 +141,26 @@ Public Class frmAnnexure3
 		OpenCon()
 		rsB.Open(SQL_B, cn)
         While rsB.EOF <> True
-            provincecd = CInt(rsB.Fields("CountryCD").Value.ToString)
+            countryCD = CInt(rsB.Fields("CountryCD").Value.ToString)
             ' This is the inverse of SaveAnnexure: 121 maps to row 4, column 2, and 146 maps to
             ' row 4, column 5.
-            If provincecd >= 121 And provincecd <= 145 Then
-                j = CInt(rsB.Fields("CountryCD").Value.ToString) - 117
+            If countryCD >= 121 And countryCD <= 145 Then
+                row = CInt(rsB.Fields("CountryCD").Value.ToString) - 117
 
                 ' Stored zeros are shown as blank cells.
                 If CStr(rsB.Fields("Quantity").Value.ToString) = "0" Then
                     GoTo nextrec
                 End If
 
-                grid.SetText(2, j, rsB.Fields("Quantity").Value.ToString)
-            ElseIf provincecd >= 146 And provincecd <= 169 Then
-                j = CInt(rsB.Fields("CountryCD").Value.ToString) - 142
+                grid.SetText(2, row, rsB.Fields("Quantity").Value.ToString)
+            ElseIf countryCD >= 146 And countryCD <= 169 Then
+                row = CInt(rsB.Fields("CountryCD").Value.ToString) - 142
 
                 If CStr(rsB.Fields("Quantity").Value.ToString) = "0" Then
                     GoTo nextrec
                 End If
 
-                grid.SetText(5, j, rsB.Fields("Quantity").Value.ToString)
+                grid.SetText(5, row, rsB.Fields("Quantity").Value.ToString)
             End If
 nextrec:
             rsB.MoveNext()
@@ -207,51 +207,51 @@ nextrec:
 
 		cmdSave.BackColor = System.Drawing.Color.Yellow
 
-		Dim grid_total_males As Integer
+		Dim gridTotal As Integer
 		Dim GrandTotal As Integer
-		Dim row_m_local As Byte
-		Dim row_local_totals As Byte
+		Dim col2Row As Byte
+		Dim col5Row As Byte
 
-        Dim tempmale As Object
+        Dim col2Value As Object
 
 		Dim SQL_totals As String
         Dim rsTotals As New Recordset
 
-		' male totals
-		row_m_local = 4
+		' column 2 total
+		col2Row = 4
 
-		grid_total_males = 0
+		gridTotal = 0
 		GrandTotal = 0
 
-        'get local male grid total
+        'add up column 2
 
 		Do
-            tempmale = Nothing
+            col2Value = Nothing
 
-            grid.GetText(2, row_m_local, tempmale)
+            grid.GetText(2, col2Row, col2Value)
             ' A blank cell gives Nothing, and CInt turns it into 0.
-            grid_total_males = grid_total_males + CInt(tempmale)
+            gridTotal = gridTotal + CInt(col2Value)
 
-            row_m_local = row_m_local + 1
+            col2Row = col2Row + 1
 
-        Loop While row_m_local <= 28
+        Loop While col2Row <= 28
 
 
-        'international total males
-        row_local_totals = 4
+        'add column 5, above the grand total cell
+        col5Row = 4
         Do
-            Dim tempexpat As Object
-            tempexpat = Nothing
+            Dim col5Value As Object
+            col5Value = Nothing
 
 
             ' This sum stops at row 27 because row 28 is the cell being written.
-            grid.GetText(5, row_local_totals, tempexpat)
+            grid.GetText(5, col5Row, col5Value)
 
-            grid_total_males = grid_total_males + CInt(tempexpat)
+            gridTotal = gridTotal + CInt(col5Value)
 
-            row_local_totals = row_local_totals + 1
+            col5Row = col5Row + 1
 
-        Loop While row_local_totals <= 27
+        Loop While col5Row <= 27
 
         'get grand total
         SQL_totals = "Select sum(Quantity) from tbl_AnnexureA where NatEMIS = " & gEmisnumber & " and CaptureCD = " & gcaptureCD & " and CountryCD <= 120 and DataYear = " & gYear
@@ -272,7 +272,7 @@ nextrec:
 
 		' This matches the GetAnnexure total: the other page's stored counts plus this grid's
 		' values as typed.
-		GrandTotal = GrandTotal + grid_total_males
+		GrandTotal = GrandTotal + gridTotal
 
 		grid.SetText(5, 28, GrandTotal)
 

@@ -37,17 +37,16 @@ Public Class frmAnnexure4
 
     Private Sub SaveAnnexure()
 
-        Dim msg As String
+        Dim strsql As String
         Dim rowIndex As Integer = 0
         Dim countryCD As Integer = 0, quantity As Integer = 0
         Dim sQuantity As String = ""
-        Dim updateRecCount As Integer = 0
 
         OpenCon()
         ' Every stored code above 180 for this survey is deleted before rows are re-inserted, so a
         ' cell cleared to zero or left blank leaves no record.
-        msg = "Delete * from tbl_AnnexureA where NatEmis = " & gEmisnumber & " and CaptureCD = " & gcaptureCD & " and DataYear = " & gYear & " and CountryCD > 180"
-        cn.Execute(msg)
+        strsql = "Delete * from tbl_AnnexureA where NatEmis = " & gEmisnumber & " and CaptureCD = " & gcaptureCD & " and DataYear = " & gYear & " and CountryCD > 180"
+        cn.Execute(strsql)
 
         For rowIndex = 4 To 7
             grid.Row = rowIndex
@@ -65,14 +64,14 @@ Public Class frmAnnexure4
 
                 OpenCon()
 
-                msg = "Insert into tbl_AnnexureA(NatEmis,ProvinceCD,CaptureCD,CountryCD,DataYear,Quantity)VALUES(" & _
+                strsql = "Insert into tbl_AnnexureA(NatEmis,ProvinceCD,CaptureCD,CountryCD,DataYear,Quantity)VALUES(" & _
                                 gEmisnumber & "," & _
                                 gProvCD & "," & _
                                 gcaptureCD & "," & _
                                 countryCD & "," & _
                                 gYear & "," & _
                                 quantity & ")"
-                cn.Execute(msg)
+                cn.Execute(strsql)
                 CloseCon()
             End If
         Next
@@ -88,20 +87,18 @@ Public Class frmAnnexure4
     End Sub
 
     Private Sub grid_EditChange(ByVal sender As System.Object, ByVal e As AxFPSpread._DSpreadEvents_EditChangeEvent) Handles grid.EditChange
-        Dim changeVal As String
+        Dim sSQL As String
         Dim quantity As Integer = 0
-        Dim expr1000 As Integer = 0
-        Dim totals As String
+        Dim otherPagesTotal As Integer = 0
         Dim totalRS As ADODB.Recordset
 
         cmdSave.BackColor = Color.Yellow
-        Dim totaltxt As Object = New Object
-        totaltxt = Nothing
+        Dim totaltxt As Object = Nothing
 
-        'get textboxes total and place in revenue totals 
+        'add up the grid's entry cells
 
-        For colIndex = 4 To 7
-            grid.GetText(2, colIndex, totaltxt)
+        For rowIndex = 4 To 7
+            grid.GetText(2, rowIndex, totaltxt)
             If IsNumeric(totaltxt) Then
                 quantity += CType(totaltxt, Integer)
             End If
@@ -109,28 +106,28 @@ Public Class frmAnnexure4
 
         ' Codes up to 180 come from the other annexure pages, so cell (5,7) shows the grid's four
         ' cells plus everything saved elsewhere.
-        changeVal = "Select sum(Quantity) from tbl_AnnexureA " & _
+        sSQL = "Select sum(Quantity) from tbl_AnnexureA " & _
                         "where NatEMIS = " & gEmisnumber & " and " & _
                         "CaptureCD = " & gcaptureCD & " and " & _
                         "CountryCD <= 180 and DataYear = " & gYear
 
         totalRS = New ADODB.Recordset
         OpenCon()
-        totalRS.Open(changeVal, cn)
+        totalRS.Open(sSQL, cn)
 
         While Not totalRS.EOF
             If Not IsDBNull(totalRS.Fields("Expr1000").Value) Then
                 ' The unnamed sum column is read as Expr1000, and only the first row is used
                 ' because the aggregate returns one row.
-                expr1000 = CType(totalRS.Fields("Expr1000").Value.ToString, Integer)
+                otherPagesTotal = CType(totalRS.Fields("Expr1000").Value.ToString, Integer)
             Else
-                expr1000 = 0
+                otherPagesTotal = 0
             End If
             Exit While
         End While
         totalRS.Close()
         CloseCon()
-        quantity += expr1000
+        quantity += otherPagesTotal
         grid.SetText(5, 7, quantity)
     End Sub
 
@@ -211,8 +208,7 @@ Public Class frmAnnexure4
     End Sub
 
     Private Function Audit() As Boolean
-        Dim row As Integer, col As Integer
-        Dim vStr As Object = New Object
+        Dim vStr As Object
         Dim total As Integer
         ' This runs before the comparison, which reads Grand_total_females and Grand_total_males.
         SetTotals_2p3()

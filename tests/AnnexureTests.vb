@@ -1,4 +1,4 @@
-' Jobs J100-J102: Annexure B, students by country of origin, reached from the main menu; and page 3's audit against
+' Annexure B, students by country of origin, reached from the main menu; and page 3's audit against
 ' the 2.3 and 2.4.1 figures, which the tests put straight into the database.
 Imports AxFPSpread
 Imports ObviRel.My.MyProject
