@@ -127,10 +127,9 @@ Public Class frmEducatorSubjectMajor
             cn.BeginTrans()
             cn.Execute("Delete from  tbl_Educator_qualificationtypes where IDnumber = '" & Replace(Vedid, "'", "''") & "' and qualificationCD < 33 and datayear = " & gYear)
             Dim i As Short
-            Dim k As Object
-            Dim val1 As Object = Nothing
-            Dim val2 As Object = Nothing
-            Dim val3 As Object = Nothing
+            Dim qualificationCategory As Object = Nothing
+            Dim mathematicsQualified As Object = Nothing
+            Dim naturalScienceQualified As Object = Nothing
             Dim qualificationtype As Object = Nothing
             Dim loopindex As Short
             Call Me.gridQual.GetText(3, 3, qualificationtype)
@@ -163,10 +162,10 @@ Public Class frmEducatorSubjectMajor
                 End If
             Next
 
-            Call gridQual.GetText(3, 3, val1)
-            Call gridQual.GetText(3, 6, val2)
-            Call gridQual.GetText(3, 7, val3)
-            If val1 IsNot Nothing Then
+            Call gridQual.GetText(3, 3, qualificationCategory)
+            Call gridQual.GetText(3, 6, mathematicsQualified)
+            Call gridQual.GetText(3, 7, naturalScienceQualified)
+            If qualificationCategory IsNot Nothing Then
                 Dim cmdUpdate As New ADODB.Command
                 cmdUpdate.ActiveConnection = cn
                 cmdUpdate.CommandText = "update tbl_educator_information set QualificationCategory = ?, 
@@ -174,9 +173,9 @@ Public Class frmEducatorSubjectMajor
                             where IDnumber = '" & Replace(Vedid, "'", "''") & "'"
                 ' Double.Parse throws on an empty or non-numeric cell. The Catch below then shows
                 ' the error and the update does not run.
-                cmdUpdate.Parameters.Append(cmdUpdate.CreateParameter("QualificationCategory", ADODB.DataTypeEnum.adDouble, ADODB.ParameterDirectionEnum.adParamInput, , Double.Parse(CStr(val1), Globalization.CultureInfo.InvariantCulture)))
-                cmdUpdate.Parameters.Append(cmdUpdate.CreateParameter("MathematicsQualified", ADODB.DataTypeEnum.adDouble, ADODB.ParameterDirectionEnum.adParamInput, , Double.Parse(CStr(val2), Globalization.CultureInfo.InvariantCulture)))
-                cmdUpdate.Parameters.Append(cmdUpdate.CreateParameter("NaturalScienceQualified", ADODB.DataTypeEnum.adDouble, ADODB.ParameterDirectionEnum.adParamInput, , Double.Parse(CStr(val3), Globalization.CultureInfo.InvariantCulture)))
+                cmdUpdate.Parameters.Append(cmdUpdate.CreateParameter("QualificationCategory", ADODB.DataTypeEnum.adDouble, ADODB.ParameterDirectionEnum.adParamInput, , Double.Parse(CStr(qualificationCategory), Globalization.CultureInfo.InvariantCulture)))
+                cmdUpdate.Parameters.Append(cmdUpdate.CreateParameter("MathematicsQualified", ADODB.DataTypeEnum.adDouble, ADODB.ParameterDirectionEnum.adParamInput, , Double.Parse(CStr(mathematicsQualified), Globalization.CultureInfo.InvariantCulture)))
+                cmdUpdate.Parameters.Append(cmdUpdate.CreateParameter("NaturalScienceQualified", ADODB.DataTypeEnum.adDouble, ADODB.ParameterDirectionEnum.adParamInput, , Double.Parse(CStr(naturalScienceQualified), Globalization.CultureInfo.InvariantCulture)))
                 cmdUpdate.Execute()
             End If
             cn.CommitTrans()

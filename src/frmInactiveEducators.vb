@@ -218,12 +218,10 @@ Public Class frmInactiveEducators
 
     Private Sub cmdPrint_Click(sender As Object, e As EventArgs) Handles cmdPrint.Click
         Dim p1 As New Microsoft.VisualBasic.PowerPacks.Printing.Compatibility.VB6.Printer
-        Dim GridErr As Object
         Try
-            GridErr = Nothing
+            vIDNumber = Nothing
             ' Rows load from row 1 upward, so an empty ID in row 1 means the list is empty.
-            gridEducator.GetText(2, 1, GridErr)
-            vIDNumber = GridErr
+            gridEducator.GetText(2, 1, vIDNumber)
             If vIDNumber <> "" Then
                 Dim pd As New Printing.PrintDocument
                 Dim ppd As New PrintDialog

@@ -104,11 +104,11 @@ Public Class frmStaff
         'Save the data to the respective database tables
 
         Dim recID As Object
-        Dim s As Short
-        Dim c As Short
-        Dim counter As Short
+        Dim col As Short
+        Dim row As Short
+        Dim remunerationCD As Short
         Dim genderCD As Short
-        Dim positionCD As Short
+        Dim durationCD As Short
         Dim appointmentNatureCD As Short
         Dim staffCategoryCD As Short
 
@@ -122,105 +122,105 @@ Public Class frmStaff
             "  and  dataYear =" & gYear & " and captureCD = " & gcaptureCD)
 
             'Lableled School/College
-            For c = 7 To 12
-                ' The first grid index s runs 4–11 and the second index c runs 7–12. c gives
-                ' staffCategoryCD in pairs, with genderCD 1 then 2. s gives RemunerationCD in
-                ' fours, DurationCD (from positionCD) in pairs and AppointmentnatureCD
-                ' alternating. Example: s = 9, c = 10 stores category 2, gender 2, remuneration 2,
-                ' duration 1, appointment nature 2. GetStaffData must invert exactly this mapping.
-                For s = 4 To 11
+            For row = 7 To 12
+                ' Columns run 4–11 and rows 7–12. The row gives staffCategoryCD in pairs, with
+                ' genderCD 1 then 2. The column gives RemunerationCD in fours, DurationCD in pairs
+                ' and AppointmentnatureCD alternating. Example: column 9, row 10 stores category 2,
+                ' gender 2, remuneration 2, duration 1, appointment nature 2. GetStaffData must
+                ' invert exactly this mapping.
+                For col = 4 To 11
                     recID = Nothing
-                    Select Case c
+                    Select Case row
                         Case 7, 8
                             staffCategoryCD = 1
-                            If c = 7 Then
+                            If row = 7 Then
                                 genderCD = 1
                             End If
-                            If c = 8 Then
+                            If row = 8 Then
                                 genderCD = 2
                             End If
                         Case 9, 10
                             staffCategoryCD = 2
-                            If c = 9 Then
+                            If row = 9 Then
                                 genderCD = 1
                             End If
-                            If c = 10 Then
+                            If row = 10 Then
                                 genderCD = 2
                             End If
                         Case 11, 12
                             staffCategoryCD = 3
-                            If c = 11 Then
+                            If row = 11 Then
                                 genderCD = 1
                             End If
-                            If c = 12 Then
+                            If row = 12 Then
                                 genderCD = 2
                             End If
                     End Select
-                    Select Case s
+                    Select Case col
                         Case 4, 6, 8, 10
                             appointmentNatureCD = 1
                         Case 5, 7, 9, 11
                             appointmentNatureCD = 2
                     End Select
-                    Select Case s
+                    Select Case col
                         Case 4, 5, 8, 9
-                            positionCD = 1
+                            durationCD = 1
                         Case 6, 7, 10, 11
-                            positionCD = 2
+                            durationCD = 2
                     End Select
                     'Remuneration
-                    Select Case s
+                    Select Case col
                         Case 4 To 7
-                            counter = 1
+                            remunerationCD = 1
                         Case 8 To 11
-                            counter = 2
+                            remunerationCD = 2
                     End Select
-                    gridStaff.GetText(s, c, recID)
+                    gridStaff.GetText(col, row, recID)
                     ' Val(recID) <> Nothing compares against 0, so a cell holding 0 writes no
                     ' row.
                     If recID Is Nothing Or Val(recID) <> Nothing Then
                         cn.Execute("Insert into tbl_StaffCount(NatEMIS,StaffcategoryCD,GenderCD,RemunerationCD,DurationCD,AppointmentnatureCD,datayear,quantity,captureCD)VALUES(" & _
                         gEmisnumber & "," & staffCategoryCD & "," & genderCD & "," & _
-                        counter & "," & positionCD & "," & appointmentNatureCD & "," & _
+                        remunerationCD & "," & durationCD & "," & appointmentNatureCD & "," & _
                         gYear & "," & Val(recID) & "," & gcaptureCD & ")")
 
                     End If
                 Next
             Next
             'Not labeled School/College
-            For c = 16 To 21
-                ' Second block: one cell per category and gender, all at first index 4. These are
+            For row = 16 To 21
+                ' Second block: one cell per category and gender, all in column 4. These are
                 ' saved with RemunerationCD 3 and with DurationCD and AppointmentnatureCD 0.
                 ' GetStaffData recognises them by RemunerationCD 3 alone.
                 recID = Nothing
-                Select Case c
+                Select Case row
                     Case 16, 17
                         staffCategoryCD = 1
-                        If c = 16 Then
+                        If row = 16 Then
                             genderCD = 1
                         End If
-                        If c = 17 Then
+                        If row = 17 Then
                             genderCD = 2
                         End If
                     Case 18, 19
                         staffCategoryCD = 2
-                        If c = 18 Then
+                        If row = 18 Then
                             genderCD = 1
                         End If
-                        If c = 19 Then
+                        If row = 19 Then
                             genderCD = 2
                         End If
                     Case 20, 21
                         staffCategoryCD = 3
-                        If c = 20 Then
+                        If row = 20 Then
                             genderCD = 1
                         End If
-                        If c = 21 Then
+                        If row = 21 Then
                             genderCD = 2
                         End If
                 End Select
 
-                gridStaff.GetText(4, c, recID)
+                gridStaff.GetText(4, row, recID)
                 If recID Is Nothing Or Val(recID) <> Nothing Then
                     cn.Execute("Insert into tbl_StaffCount(NatEMIS,StaffcategoryCD,GenderCD,RemunerationCD,DurationCD,AppointmentnatureCD,datayear,quantity,captureCD)VALUES(" & _
                     gEmisnumber & "," & staffCategoryCD & "," & genderCD & "," & _
@@ -243,8 +243,8 @@ Public Class frmStaff
     ''' </summary>
     Private Sub GetStaffData()
         'Retrieve data from the database and place in the Grid
-        Dim counterRow As Short
-        Dim counterCol As Short
+        Dim col As Short
+        Dim row As Short
 
         OpenCon()
         Try
@@ -264,52 +264,52 @@ Public Class frmStaff
                         Select Case rs.Fields("staffcategoryCD").Value
                             Case 1
                                 If rs.Fields("genderCd").Value = 1 Then
-                                    counterCol = 16
+                                    row = 16
                                 End If
                                 If rs.Fields("genderCd").Value = 2 Then
-                                    counterCol = 17
+                                    row = 17
                                 End If
                             Case 2
                                 If rs.Fields("genderCd").Value = 1 Then
-                                    counterCol = 18
+                                    row = 18
                                 End If
                                 If rs.Fields("genderCd").Value = 2 Then
-                                    counterCol = 19
+                                    row = 19
                                 End If
                             Case 3
                                 If rs.Fields("genderCd").Value = 1 Then
-                                    counterCol = 20
+                                    row = 20
                                 End If
                                 If rs.Fields("genderCd").Value = 2 Then
-                                    counterCol = 21
+                                    row = 21
                                 End If
                         End Select
-                        gridStaff.SetText(4, counterCol, rs.Fields("quantity").Value)
+                        gridStaff.SetText(4, row, rs.Fields("quantity").Value)
                     Case Else
                         Select Case rs.Fields("staffcategoryCD").Value
                             Case 1
                                 If rs.Fields("genderCd").Value = 1 Then
-                                    counterCol = 7
+                                    row = 7
                                 End If
                                 If rs.Fields("genderCd").Value = 2 Then
-                                    counterCol = 8
+                                    row = 8
                                 End If
                             Case 2
                                 If rs.Fields("genderCd").Value = 1 Then
-                                    counterCol = 9
+                                    row = 9
                                 End If
                                 If rs.Fields("genderCd").Value = 2 Then
-                                    counterCol = 10
+                                    row = 10
                                 End If
                             Case 3
                                 If rs.Fields("genderCd").Value = 1 Then
-                                    counterCol = 11
+                                    row = 11
                                 End If
                                 If rs.Fields("genderCd").Value = 2 Then
-                                    counterCol = 12
+                                    row = 12
                                 End If
                         End Select
-                        ' counterRow and counterCol carry over from the previous record. A code
+                        ' col and row carry over from the previous record. A code
                         ' outside the cases matched here therefore puts the value in the previous
                         ' record's cell.
                         Select Case rs.Fields("remunerationCD").Value
@@ -317,40 +317,38 @@ Public Class frmStaff
                                 Select Case rs.Fields("DurationCD").Value
                                     Case 1
                                         If rs.Fields("appointmentnaturecd").Value = 1 Then
-                                            counterRow = 4
+                                            col = 4
                                         End If
                                         If rs.Fields("appointmentnaturecd").Value = 2 Then
-                                            counterRow = 5
+                                            col = 5
                                         End If
                                     Case 2
                                         If rs.Fields("appointmentnaturecd").Value = 1 Then
-                                            counterRow = 6
+                                            col = 6
                                         End If
                                         If rs.Fields("appointmentnaturecd").Value = 2 Then
-                                            counterRow = 7
+                                            col = 7
                                         End If
                                 End Select
                             Case 2
                                 Select Case rs.Fields("DurationCD").Value
                                     Case 1
                                         If rs.Fields("appointmentnaturecd").Value = 1 Then
-                                            counterRow = 8
+                                            col = 8
                                         End If
                                         If rs.Fields("appointmentnaturecd").Value = 2 Then
-                                            counterRow = 9
+                                            col = 9
                                         End If
                                     Case 2
                                         If rs.Fields("appointmentnaturecd").Value = 1 Then
-                                            counterRow = 10
+                                            col = 10
                                         End If
                                         If rs.Fields("appointmentnaturecd").Value = 2 Then
-                                            counterRow = 11
+                                            col = 11
                                         End If
                                 End Select
                         End Select
-                        ' The index order matches SaveStaffData's GetText(s, c): counterRow holds
-                        ' the 4–11 index and counterCol the 7–12 index.
-                        gridStaff.SetText(counterRow, counterCol, rs.Fields("quantity"))
+                        gridStaff.SetText(col, row, rs.Fields("quantity"))
                 End Select
                 rs.MoveNext()
             Loop
@@ -390,7 +388,7 @@ Public Class frmStaff
                 For rowCounter = 7 To 8
                     gridStaff.Row = rowCounter
                     gridStaff.Col = colCounter
-                    gridStaff.BackColor = Color.FromArgb(223, 223, 223)
+                    gridStaff.BackColor = GetDefaultBackColor()
                     gridStaff.Lock = True
                 Next
             Next colCounter
@@ -398,18 +396,16 @@ Public Class frmStaff
             For rowCounter = 16 To 17
                 gridStaff.Row = rowCounter
                 gridStaff.Col = 4
-                gridStaff.BackColor = Color.FromArgb(223, 223, 223)
+                gridStaff.BackColor = GetDefaultBackColor()
                 gridStaff.Lock = True
             Next rowCounter
 
-            colCounter = 3
-            rowCounter = 2
             Dim recid As Object = Nothing
-            gridStaff.GetText(rowCounter, colCounter, recid) 'Get data
+            gridStaff.GetText(2, 3, recid) 'Get data
             ' The placeholder is replaced together with its surrounding double quotes. Once it has
             ' been replaced, a second call leaves the text unchanged.
             Dim text As String = recid.ToString.Replace("""{InstType}""", "College")
-            gridStaff.SetText(rowCounter, colCounter, text)
+            gridStaff.SetText(2, 3, text)
             ' Without this exit, the non-CET locking and heading text below would also run and
             ' overwrite the CET setup.
             Exit Sub
@@ -419,7 +415,7 @@ Public Class frmStaff
             For rowCounter = 9 To 10
                 gridStaff.Row = rowCounter
                 gridStaff.Col = colCounter
-                gridStaff.BackColor = Color.FromArgb(223, 223, 223)
+                gridStaff.BackColor = GetDefaultBackColor()
                 gridStaff.Lock = True
             Next
         Next colCounter
@@ -427,17 +423,14 @@ Public Class frmStaff
         For rowCounter = 18 To 19
             gridStaff.Row = rowCounter
             gridStaff.Col = 4
-            gridStaff.BackColor = Color.FromArgb(223, 223, 223)
+            gridStaff.BackColor = GetDefaultBackColor()
             gridStaff.Lock = True
         Next rowCounter
 
-        colCounter = 3
-        rowCounter = 2
-
         Dim recid2 As Object = Nothing
-        gridStaff.GetText(rowCounter, colCounter, recid2) 'Get data
+        gridStaff.GetText(2, 3, recid2) 'Get data
         Dim text2 As String = recid2.ToString.Replace("""{InstType}""", "Main Centre AND all the Satellites where applicable")
-        gridStaff.SetText(rowCounter, colCounter, text2)
+        gridStaff.SetText(2, 3, text2)
 
     End Sub
 

@@ -1,4 +1,4 @@
-' Jobs J34-J57: staff counts, the staff list, a staff member's details and qualifications, removed staff; and the
+' Staff counts, the staff list, a staff member's details and qualifications, removed staff; and the
 ' checks a staff member's save rests on.
 Imports AxFPSpread
 Imports ObviRel.My.MyProject
