@@ -630,60 +630,60 @@ Public Class frmGeneralInfo1
         'uses logical to check if fields are filled
         'if empty a message is returned,
         'else the accommodation type is returned
-        Dim IsAccSet As Boolean
-        Dim gval As Object = Nothing
+        Dim isAccommodationSet As Boolean
+        Dim cellValue As Object = Nothing
 
-        IsAccSet = False
-        gridCentre.GetText(3, 8, gval)
+        isAccommodationSet = False
+        gridCentre.GetText(3, 8, cellValue)
         'board
-        If gval = "X" Or gval = "x" Then
+        If cellValue = "X" Or cellValue = "x" Then
             GetAccommodation = 1
-            IsAccSet = True
+            isAccommodationSet = True
         End If
 
-        gval = Nothing
+        cellValue = Nothing
         ' Each check overwrites the result, so when several cells are ticked the last one checked
         ' wins. For example, X in both (3,8) and (10,9) returns 6.
-        gridCentre.GetText(6, 8, gval)
+        gridCentre.GetText(6, 8, cellValue)
         'v-h-s
-        If gval = "X" Or gval = "x" Then
+        If cellValue = "X" Or cellValue = "x" Then
             GetAccommodation = 2
-            IsAccSet = True
+            isAccommodationSet = True
         End If
 
-        gval = Nothing
-        gridCentre.GetText(10, 8, gval)
+        cellValue = Nothing
+        gridCentre.GetText(10, 8, cellValue)
         'h-b-s
-        If gval = "X" Or gval = "x" Then
+        If cellValue = "X" Or cellValue = "x" Then
             GetAccommodation = 5
-            IsAccSet = True
+            isAccommodationSet = True
         End If
 
-        gval = Nothing
-        gridCentre.GetText(3, 9, gval)
+        cellValue = Nothing
+        gridCentre.GetText(3, 9, cellValue)
         'v-s
-        If gval = "X" Or gval = "x" Then
+        If cellValue = "X" Or cellValue = "x" Then
             GetAccommodation = 3
-            IsAccSet = True
+            isAccommodationSet = True
         End If
 
-        gval = Nothing
-        gridCentre.GetText(6, 9, gval)
+        cellValue = Nothing
+        gridCentre.GetText(6, 9, cellValue)
         'v-h-s-b
-        If gval = "X" Or gval = "x" Then
+        If cellValue = "X" Or cellValue = "x" Then
             GetAccommodation = 4
-            IsAccSet = True
+            isAccommodationSet = True
         End If
 
-        gval = Nothing
-        gridCentre.GetText(10, 9, gval)
+        cellValue = Nothing
+        gridCentre.GetText(10, 9, cellValue)
         'no accom 
-        If gval = "X" Or gval = "x" Then
+        If cellValue = "X" Or cellValue = "x" Then
             GetAccommodation = 6
-            IsAccSet = True
+            isAccommodationSet = True
         End If
 
-        If IsAccSet = False Then
+        If isAccommodationSet = False Then
             'display error message, return option not set
             UserMessage("You have not answered Question 1.4 and this will be logged as an error unless completed.")
 
@@ -737,18 +737,18 @@ Public Class frmGeneralInfo1
     Private Sub gridCentre_EditChange(ByVal sender As System.Object, ByVal e As AxFPSpread._DSpreadEvents_EditChangeEvent) Handles gridCentre.EditChange
 
 
-        Dim mstring As Object = Nothing
-        Dim macol As Short
-        Dim marow As Short
+        Dim cellText As Object = Nothing
+        Dim activeCol As Short
+        Dim activeRow As Short
 
-        marow = gridCentre.ActiveRow
-        macol = gridCentre.ActiveCol
+        activeRow = gridCentre.ActiveRow
+        activeCol = gridCentre.ActiveCol
 
-        If marow = 8 Then
-            If macol = 3 Then
-                gridCentre.GetText(macol, marow, mstring)
-                If mstring = "X" Or mstring = "x" Then
-                    gridCentre.SetText(macol, marow, "X")
+        If activeRow = 8 Then
+            If activeCol = 3 Then
+                gridCentre.GetText(activeCol, activeRow, cellText)
+                If cellText = "X" Or cellText = "x" Then
+                    gridCentre.SetText(activeCol, activeRow, "X")
                     gridCentre.SetText(6, 8, "")
                     gridCentre.SetText(10, 8, "")
 
@@ -756,12 +756,12 @@ Public Class frmGeneralInfo1
                     gridCentre.SetText(6, 9, "")
                     gridCentre.SetText(10, 9, "")
                 Else
-                    gridCentre.SetText(macol, marow, "")
+                    gridCentre.SetText(activeCol, activeRow, "")
                 End If
-            ElseIf macol = 6 Then
-                gridCentre.GetText(macol, marow, mstring)
-                If mstring = "X" Or mstring = "x" Then
-                    gridCentre.SetText(macol, marow, "X")
+            ElseIf activeCol = 6 Then
+                gridCentre.GetText(activeCol, activeRow, cellText)
+                If cellText = "X" Or cellText = "x" Then
+                    gridCentre.SetText(activeCol, activeRow, "X")
                     gridCentre.SetText(3, 8, "")
                     gridCentre.SetText(10, 8, "")
 
@@ -769,12 +769,12 @@ Public Class frmGeneralInfo1
                     gridCentre.SetText(6, 9, "")
                     gridCentre.SetText(10, 9, "")
                 Else
-                    gridCentre.SetText(macol, marow, "")
+                    gridCentre.SetText(activeCol, activeRow, "")
                 End If
-            ElseIf macol = 10 Then
-                gridCentre.GetText(macol, marow, mstring)
-                If mstring = "X" Or mstring = "x" Then
-                    gridCentre.SetText(macol, marow, "X")
+            ElseIf activeCol = 10 Then
+                gridCentre.GetText(activeCol, activeRow, cellText)
+                If cellText = "X" Or cellText = "x" Then
+                    gridCentre.SetText(activeCol, activeRow, "X")
                     gridCentre.SetText(3, 8, "")
                     gridCentre.SetText(6, 8, "")
 
@@ -782,17 +782,17 @@ Public Class frmGeneralInfo1
                     gridCentre.SetText(6, 9, "")
                     gridCentre.SetText(10, 9, "")
                 Else
-                    gridCentre.SetText(macol, marow, "")
+                    gridCentre.SetText(activeCol, activeRow, "")
                 End If
 
             End If
         End If
 
-        If marow = 9 Then
-            If macol = 3 Then
-                gridCentre.GetText(macol, marow, mstring)
-                If mstring = "X" Or mstring = "x" Then
-                    gridCentre.SetText(macol, marow, "X")
+        If activeRow = 9 Then
+            If activeCol = 3 Then
+                gridCentre.GetText(activeCol, activeRow, cellText)
+                If cellText = "X" Or cellText = "x" Then
+                    gridCentre.SetText(activeCol, activeRow, "X")
                     gridCentre.SetText(3, 8, "")
                     gridCentre.SetText(6, 8, "")
                     gridCentre.SetText(10, 8, "")
@@ -800,12 +800,12 @@ Public Class frmGeneralInfo1
                     gridCentre.SetText(6, 9, "")
                     gridCentre.SetText(10, 9, "")
                 Else
-                    gridCentre.SetText(macol, marow, "")
+                    gridCentre.SetText(activeCol, activeRow, "")
                 End If
-            ElseIf macol = 6 Then
-                gridCentre.GetText(macol, marow, mstring)
-                If mstring = "X" Or mstring = "x" Then
-                    gridCentre.SetText(macol, marow, "X")
+            ElseIf activeCol = 6 Then
+                gridCentre.GetText(activeCol, activeRow, cellText)
+                If cellText = "X" Or cellText = "x" Then
+                    gridCentre.SetText(activeCol, activeRow, "X")
                     gridCentre.SetText(3, 8, "")
                     gridCentre.SetText(6, 8, "")
                     gridCentre.SetText(10, 8, "")
@@ -813,12 +813,12 @@ Public Class frmGeneralInfo1
                     gridCentre.SetText(3, 9, "")
                     gridCentre.SetText(10, 9, "")
                 Else
-                    gridCentre.SetText(macol, marow, "")
+                    gridCentre.SetText(activeCol, activeRow, "")
                 End If
-            ElseIf macol = 10 Then
-                gridCentre.GetText(macol, marow, mstring)
-                If mstring = "X" Or mstring = "x" Then
-                    gridCentre.SetText(macol, marow, "X")
+            ElseIf activeCol = 10 Then
+                gridCentre.GetText(activeCol, activeRow, cellText)
+                If cellText = "X" Or cellText = "x" Then
+                    gridCentre.SetText(activeCol, activeRow, "X")
                     gridCentre.SetText(3, 8, "")
                     gridCentre.SetText(6, 8, "")
                     gridCentre.SetText(10, 8, "")
@@ -826,7 +826,7 @@ Public Class frmGeneralInfo1
                     gridCentre.SetText(3, 9, "")
                     gridCentre.SetText(6, 9, "")
                 Else
-                    gridCentre.SetText(macol, marow, "")
+                    gridCentre.SetText(activeCol, activeRow, "")
                 End If
 
             End If

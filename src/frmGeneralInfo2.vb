@@ -503,19 +503,19 @@ Public Class frmGeneralInfo2
     ''' </summary>
     Private Sub SaveDurationOperational()
 
-        Dim hrsOp As Object
-        Dim dtyOp As Object
+        Dim hoursOperational As Object
+        Dim daysOperational As Object
 
 
-        dtyOp = Nothing
-        hrsOp = Nothing
+        daysOperational = Nothing
+        hoursOperational = Nothing
 
 
-        gridTimes.GetText(9, 10, dtyOp)
-        gridTimes.GetText(9, 11, hrsOp)
+        gridTimes.GetText(9, 10, daysOperational)
+        gridTimes.GetText(9, 11, hoursOperational)
 
         cn.Execute("INSERT INTO tbl_Duration_Operational(NatEMIS,CaptureCD,ProvinceCD,DaysOperational,HoursOperational,DataYear)VALUES (" _
-                  & gEmisnumber & "," & gcaptureCD & "," & gProvCD & "," & Val(dtyOp) & ",'" & safesql(CStr(hrsOp)) _
+                  & gEmisnumber & "," & gcaptureCD & "," & gProvCD & "," & Val(daysOperational) & ",'" & safesql(CStr(hoursOperational)) _
                    & "'," & gYear & ")")
         SaveLogData(g_user, g_usercode, "tbl_Duration_Operational", gEmisnumber, Now())
 
@@ -595,30 +595,30 @@ Public Class frmGeneralInfo2
 
 	Private Sub SaveTimeOperational()
 		
-		Dim w1 As Object
-		Dim w2 As Object
-		Dim w3 As Object
+		Dim timeOperational1 As Object
+		Dim timeOperational2 As Object
+		Dim timeOperational3 As Object
 		
 		
 		Try
 			
-			w1 = Nothing
-			w2 = Nothing
-			w3 = Nothing
+			timeOperational1 = Nothing
+			timeOperational2 = Nothing
+			timeOperational3 = Nothing
 			
-			gridTimes.GetText(3, 8, w1)
-			gridTimes.GetText(6, 8, w2)
-			gridTimes.GetText(9, 8, w3)
+			gridTimes.GetText(3, 8, timeOperational1)
+			gridTimes.GetText(6, 8, timeOperational2)
+			gridTimes.GetText(9, 8, timeOperational3)
 
             ' All three codes are always written. Val turns a blank cell into 0.
             cn.Execute("INSERT INTO tbl_Time_operational(NatEMIS,CaptureCD,ProvinceCD,TimeOperationalCD,Answer,DataYear)VALUES (" _
-                             & gEmisnumber & "," & gcaptureCD & "," & gProvCD & "," & 1 & "," & Val(w1) & "," & gYear & ")")
+                             & gEmisnumber & "," & gcaptureCD & "," & gProvCD & "," & 1 & "," & Val(timeOperational1) & "," & gYear & ")")
 
             cn.Execute("INSERT INTO tbl_Time_operational(NatEMIS,CaptureCD,ProvinceCD,TimeOperationalCD,Answer,DataYear)VALUES (" _
-                             & gEmisnumber & "," & gcaptureCD & "," & gProvCD & "," & 2 & "," & Val(w2) & "," & gYear & ")")
+                             & gEmisnumber & "," & gcaptureCD & "," & gProvCD & "," & 2 & "," & Val(timeOperational2) & "," & gYear & ")")
 
             cn.Execute("INSERT INTO tbl_Time_operational(NatEMIS,CaptureCD,ProvinceCD,TimeOperationalCD,Answer,DataYear)VALUES (" _
-                             & gEmisnumber & "," & gcaptureCD & "," & gProvCD & "," & 3 & "," & Val(w3) & "," & gYear & ")")
+                             & gEmisnumber & "," & gcaptureCD & "," & gProvCD & "," & 3 & "," & Val(timeOperational3) & "," & gYear & ")")
 
             cmdNext.Enabled = True
 
@@ -662,7 +662,7 @@ Public Class frmGeneralInfo2
                 gridTimes.SetText(ActiveCol, 5, "")
                 gridTimes.Row = 5
                 gridTimes.Col = ActiveCol
-                gridTimes.BackColor = System.Drawing.Color.FromArgb(223, 223, 223)
+                gridTimes.BackColor = GetDefaultBackColor()
                 gridTimes.Lock = True
 
             End If
@@ -691,22 +691,22 @@ Public Class frmGeneralInfo2
                 gridTimes.SetText(ActiveCol, 16, "")
                 gridTimes.Row = 16
                 gridTimes.Col = ActiveCol
-                gridTimes.BackColor = System.Drawing.Color.FromArgb(223, 223, 223)
+                gridTimes.BackColor = GetDefaultBackColor()
                 gridTimes.Lock = True
                 gridTimes.SetText(ActiveCol, 17, "")
                 gridTimes.Row = 17
                 gridTimes.Col = ActiveCol
-                gridTimes.BackColor = System.Drawing.Color.FromArgb(223, 223, 223)
+                gridTimes.BackColor = GetDefaultBackColor()
                 gridTimes.Lock = True
                 gridTimes.SetText(ActiveCol, 18, "")
                 gridTimes.Row = 18
                 gridTimes.Col = ActiveCol
-                gridTimes.BackColor = System.Drawing.Color.FromArgb(223, 223, 223)
+                gridTimes.BackColor = GetDefaultBackColor()
                 gridTimes.Lock = True
                 gridTimes.SetText(ActiveCol, 19, "")
                 gridTimes.Row = 19
                 gridTimes.Col = ActiveCol
-                gridTimes.BackColor = System.Drawing.Color.FromArgb(223, 223, 223)
+                gridTimes.BackColor = GetDefaultBackColor()
                 gridTimes.Lock = True
 
             End If

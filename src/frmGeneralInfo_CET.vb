@@ -129,7 +129,7 @@ Public Class frmGeneralInfo_CET
             Dim TeleFaxNumber As String
             Dim TeleHomeNumber As String
             Dim CellNumber As String
-            Dim cm_name As String
+            Dim centreManager As String
             Dim Municipality As String
             Dim Email As String
             ' Both UPDATE and INSERT write InternetAccess from (5,38), where GetGeneralInfo shows it.
@@ -230,7 +230,7 @@ Public Class frmGeneralInfo_CET
             vdata = Nothing
             gridCentre.GetText(3, 32, vdata)
             If vdata Is Nothing Then vdata = ""
-            cm_name = safesql(CStr(vdata))
+            centreManager = safesql(CStr(vdata))
             vdata = Nothing
             gridCentre.GetText(5, 33, vdata)
             If vdata Is Nothing Then vdata = ""
@@ -315,7 +315,7 @@ Public Class frmGeneralInfo_CET
                     ", Centretype =" & CentreType & ", BuildingOwnership = " & Building_Own & ", Region = '" & Region & "', District = '" & District & "', Circuit = '" & Circuit & "', ClosestTown = '" & ClosestTown & "', Distance = " & Distance.ToString(System.Globalization.CultureInfo.InvariantCulture) & _
                     ", Physical_Street = '" & physicalStreet & "', Physical_Building = '" & physicalBuilding & "', Physical_Streetnumber = '" & physicalStreetNumber & "', Physical_Town = '" & physicalTown & "', Physical_Code = '" & physicalAreaCode & "', Postal_Office = '" & postal_office & "', Postal_Bag = '" & postal_bag & "', Postal_Box = '" & Box & _
                     "', Postal_Town = '" & postalTown & "', Postal_Code = '" & postalAreaCode & "', Telephone_Number = '" & TeleNumber & "', TeleFax_Number = '" & TeleFaxNumber & "', Telephone_HomeNumber = '" & TeleHomeNumber & "', CellPhone = '" & CellNumber & _
-                     "', Municipality = '" & Municipality & "', Email = '" & Email & "', yearupdated = '" & gYear.ToString & "', CentreManager = '" & cm_name & "', InternetAccess = " & InternetConnectCode & ", Longitude = " & LongitudeText & ", Latitude = " & LatitudeText & " Where NateMIS = " & gEmisnumber
+                     "', Municipality = '" & Municipality & "', Email = '" & Email & "', yearupdated = '" & gYear.ToString & "', CentreManager = '" & centreManager & "', InternetAccess = " & InternetConnectCode & ", Longitude = " & LongitudeText & ", Latitude = " & LatitudeText & " Where NateMIS = " & gEmisnumber
                     ' The UPDATE also rewrites NatEmis and ProvinceCD from the current globals and
                     ' stamps yearupdated with gYear.
                     cn.Execute(sqlstring_log)
@@ -326,7 +326,7 @@ Public Class frmGeneralInfo_CET
                     sqlstring_log = sqlstring_log & ",ClosestTown,Distance, Region, District, Circuit, Physical_building, Physical_streetnumber, Physical_Street,Physical_Town, Physical_Code,Postal_Box, Postal_Bag,Postal_office,Postal_town, Postal_Code, Telephone_Number,TeleFax_Number,  Telephone_HomeNumber, CellPhone, Email, Municipality,YearUpdated, CentreManager, InternetAccess, Longitude, Latitude)"
                     sqlstring_log = sqlstring_log & " Values ( " & gEmisnumber & "," & gProvCD & ",'" & CentreName & "'," & HostSchool_EmisNumber & "," & AccomTypeCode & "," & CentreType & "," & Building_Own & ",'" & ClosestTown & "'," & Distance.ToString(System.Globalization.CultureInfo.InvariantCulture) & ",'" & Region & "','" & District & "','"
                     sqlstring_log = sqlstring_log & Circuit & "','" & physicalBuilding & "','" & physicalStreetNumber & "','" & physicalStreet & "','" & physicalTown & "','" & physicalAreaCode & "','" & Box & "','" & postal_bag & "','" & postal_office & "','" & postalTown & "','" & postalAreaCode & "','" & TeleNumber & "','"
-                    sqlstring_log = sqlstring_log & TeleFaxNumber & "','" & TeleHomeNumber & "','" & CellNumber & "','" & Email & "','" & Municipality & "','" & gYear.ToString & "','" & cm_name & "', " & InternetConnectCode & ", " & LongitudeText & ", " & LatitudeText & ")"
+                    sqlstring_log = sqlstring_log & TeleFaxNumber & "','" & TeleHomeNumber & "','" & CellNumber & "','" & Email & "','" & Municipality & "','" & gYear.ToString & "','" & centreManager & "', " & InternetConnectCode & ", " & LongitudeText & ", " & LatitudeText & ")"
                     cn.Execute(sqlstring_log)
                 End If
                 ' Updated only after the database write, so the global name matches what was

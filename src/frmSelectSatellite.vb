@@ -74,7 +74,7 @@ Public Class frmSelectSatellite
     End Sub
 
     Private Sub cmdEdit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdEdit.Click
-        Dim maxrows, i As Short
+        Dim activeRow, i As Short
         Dim snum, sname
 
         snum = Nothing
@@ -82,10 +82,10 @@ Public Class frmSelectSatellite
 
         i = 0
 
-        maxrows = gridSatellite.ActiveRow
+        activeRow = gridSatellite.ActiveRow
 
-        gridSatellite.GetText(1, maxrows, snum)
-        gridSatellite.GetText(2, maxrows, sname)
+        gridSatellite.GetText(1, activeRow, snum)
+        gridSatellite.GetText(2, activeRow, sname)
 
         vSatelliteNumber = snum
         vSatelliteName = sname
@@ -114,17 +114,17 @@ Public Class frmSelectSatellite
 
     Private Sub cmdDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDelete.Click
         Try
-            Dim maxrows As Short
+            Dim activeRow As Short
             Dim snum, sname, s
 
             snum = Nothing
             sname = Nothing
 
-            maxrows = gridSatellite.ActiveRow
+            activeRow = gridSatellite.ActiveRow
 
 
-            gridSatellite.GetText(1, maxrows, snum)
-            gridSatellite.GetText(2, maxrows, sname)
+            gridSatellite.GetText(1, activeRow, snum)
+            gridSatellite.GetText(2, activeRow, sname)
 
 
             vSatelliteNumber = snum
@@ -210,9 +210,8 @@ Public Class frmSelectSatellite
             Dim gridrow As Integer = 1
             rs = New ADODB.Recordset
 
-            ' Cursor type 3 is a static cursor, which makes RecordCount return the real number of
-            ' rows rather than -1.
-            rs.Open("Select SatelliteNumber, Satellite_Name  from tbl_Satellite_Information where MainCentreNumber = " & gEmisnumber, cn, 3, -1)
+            ' A static cursor makes RecordCount return the real number of rows rather than -1.
+            rs.Open("Select SatelliteNumber, Satellite_Name  from tbl_Satellite_Information where MainCentreNumber = " & gEmisnumber, cn, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
             txtNumber.Text = rs.RecordCount.ToString
 
 

@@ -1,4 +1,4 @@
-' Jobs J23-J33: general information of a centre (CLC pages 1 and 2, the CET page), and the checks their saves rest on.
+' General information of a centre (CLC pages 1 and 2, the CET page), and the checks their saves rest on.
 Imports System.Drawing
 Imports AxFPSpread
 Imports ObviRel.My.MyProject

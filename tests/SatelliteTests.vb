@@ -1,4 +1,4 @@
-' Jobs J58-J68: the satellites of a CLC, their two pages, and the checks the saves rest on.
+' The satellites of a CLC, their two pages, and the checks the saves rest on.
 Imports ObviRel.My.MyProject
 
 Public Class SatelliteTests
