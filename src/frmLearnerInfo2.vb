@@ -261,17 +261,16 @@ Public Class frmLearnerInfo2
         Try
 
             rs = New ADODB.Recordset
-            Dim Sex_Level As Short
-            Dim cit_Level As Short
+            Dim col As Short
             rs.Open("SELECT * from tbl_Learner_Enrolled Where NatEMIS = " & gEmisnumber & " and CaptureCD = " & gcaptureCD & " and DataYear =" & gYear, cn, ADODB.CursorTypeEnum.adOpenUnspecified, ADODB.LockTypeEnum.adLockUnspecified)
             While rs.EOF = False
-                Dim GenderCD As Short
+                Dim row As Short
                 ' Rows 10 and 11 hold gender codes 1 and 2, and columns 2 to 11 hold level codes 1
                 ' to 10. A record with GenderCD 2 and LevelCD 4 therefore lands in column 5, row
                 ' 11. This must stay the mirror of the mapping in SaveEnrolment.
-                GenderCD = Val(rs.Fields("Gendercd").Value) + 9
-                cit_Level = rs.Fields("LevelCD").Value + 1
-                gridEnrolment.SetText(cit_Level, GenderCD, rs.Fields("Quantity").Value)
+                row = Val(rs.Fields("Gendercd").Value) + 9
+                col = rs.Fields("LevelCD").Value + 1
+                gridEnrolment.SetText(col, row, rs.Fields("Quantity").Value)
                 rs.MoveNext()
             End While
 
@@ -279,15 +278,15 @@ Public Class frmLearnerInfo2
 
             rs.Open("SELECT * from tbl_Levels_Offered Where NatEMIS = " & gEmisnumber & " and CaptureCD = " & gcaptureCD & " and DataYear =" & gYear, cn, ADODB.CursorTypeEnum.adOpenUnspecified, ADODB.LockTypeEnum.adLockUnspecified)
             While rs.EOF = False
-                Sex_Level = rs.Fields("LevelCD").Value + 1
+                col = rs.Fields("LevelCD").Value + 1
                 ' Answer 2 is the not-offered mark written by SaveEnrolment. Restoring it also
                 ' locks both gender rows of that column, so counts cannot be typed there.
                 If rs.Fields("answer").Value = 2 Then
-                    gridEnrolment.SetText(Sex_Level, 9, "X")
-                    gridEnrolment.Col = Sex_Level
+                    gridEnrolment.SetText(col, 9, "X")
+                    gridEnrolment.Col = col
                     gridEnrolment.Row = 10
                     gridEnrolment.Lock = True
-                    gridEnrolment.Col = Sex_Level
+                    gridEnrolment.Col = col
                     gridEnrolment.Row = 11
                     gridEnrolment.Lock = True
                 End If
@@ -402,19 +401,19 @@ Public Class frmLearnerInfo2
     Private Sub GetCitezenshipData()
         Try
 
-            Dim Cult_Level As Short
+            Dim col As Short
             rs = New ADODB.Recordset
 
             rs.Open("SELECT * from tbl_Learner_Enrolled_Citizenship Where NatEMIS = " & gEmisnumber & " and CaptureCD = " & gcaptureCD & " and CitezenshipCD = 1 and DataYear =" & gYear, cn, ADODB.CursorTypeEnum.adOpenUnspecified, ADODB.LockTypeEnum.adLockUnspecified)
 
             While rs.EOF = False
-                Dim GenderCD As Short
+                Dim row As Short
                 ' Reverses the offsets used in SaveCitizenshipStudents, so gender 1 goes to row 18
                 ' and level 1 to column 4.
-                GenderCD = Val(rs.Fields("Gendercd").Value) + 17
-                Cult_Level = rs.Fields("LevelCD").Value + 3
+                row = Val(rs.Fields("Gendercd").Value) + 17
+                col = rs.Fields("LevelCD").Value + 3
 
-                gridEnrolment.SetText(Cult_Level, GenderCD, rs.Fields("Quantity").Value)
+                gridEnrolment.SetText(col, row, rs.Fields("Quantity").Value)
                 rs.MoveNext()
             End While
 
@@ -423,12 +422,12 @@ Public Class frmLearnerInfo2
 
             rs.Open("SELECT * from tbl_Learner_Enrolled_Citizenship Where NatEMIS = " & gEmisnumber & " and CaptureCD = " & gcaptureCD & " and CitezenshipCD = 2 and DataYear =" & gYear, cn, ADODB.CursorTypeEnum.adOpenUnspecified, ADODB.LockTypeEnum.adLockUnspecified)
             While rs.EOF = False
-                Dim GenderCD As Short
+                Dim row As Short
                 ' Foreign learners use rows 25 and 26, so gender 1 goes to row 25.
-                GenderCD = Val(rs.Fields("Gendercd").Value) + 24
-                Cult_Level = rs.Fields("LevelCD").Value + 3
+                row = Val(rs.Fields("Gendercd").Value) + 24
+                col = rs.Fields("LevelCD").Value + 3
 
-                gridEnrolment.SetText(Cult_Level, GenderCD, rs.Fields("Quantity").Value)
+                gridEnrolment.SetText(col, row, rs.Fields("Quantity").Value)
                 rs.MoveNext()
             End While
 
@@ -440,26 +439,26 @@ Public Class frmLearnerInfo2
     End Sub
 
     Private Function Audit() As Boolean
-        Dim d As Object = Nothing
-        Dim c As Object = Nothing
-        Dim z As Object = Nothing
-        Dim zz As Object = Nothing
-        Dim t As Object = Nothing
-        Dim tt As Object = Nothing
+        Dim maleTotal As Object = Nothing
+        Dim femaleTotal As Object = Nothing
+        Dim localMales As Object = Nothing
+        Dim localFemales As Object = Nothing
+        Dim foreignMales As Object = Nothing
+        Dim foreignFemales As Object = Nothing
 
-        gridEnrolment.GetText(12, 10, d)
-        gridEnrolment.GetText(12, 11, c)
-        gridEnrolment.GetText(14, 18, z)
-        gridEnrolment.GetText(14, 19, zz)
-        gridEnrolment.GetText(14, 25, t)
-        gridEnrolment.GetText(14, 26, tt)
+        gridEnrolment.GetText(12, 10, maleTotal)
+        gridEnrolment.GetText(12, 11, femaleTotal)
+        gridEnrolment.GetText(14, 18, localMales)
+        gridEnrolment.GetText(14, 19, localFemales)
+        gridEnrolment.GetText(14, 25, foreignMales)
+        gridEnrolment.GetText(14, 26, foreignFemales)
 
 
         ' For each gender, the column 14 figures of the local and foreign rows must add up to the
         ' column 12 figure of the matching enrolment row. Rows 18 and 25 are checked against row
         ' 10, and rows 19 and 26 against row 11. For example, 30 local and 20 foreign pass only if
         ' row 10 shows 50.
-        If (CInt(z) + CInt(t) <> CInt(d)) Or (CInt(zz) + CInt(tt) <> CInt(c)) Then
+        If (CInt(localMales) + CInt(foreignMales) <> CInt(maleTotal)) Or (CInt(localFemales) + CInt(foreignFemales) <> CInt(femaleTotal)) Then
             Return False
 
         Else

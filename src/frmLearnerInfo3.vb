@@ -38,10 +38,8 @@ Public Class frmLearnerInfo3
         gridAge.RowHidden = True
     End Sub
     Private Sub cmdSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSave.Click
-        Dim UserMessage As String
         If Not Audit() Then
-            UserMessage = "THE TOTALS FOR TABLE 3.2.1 MUST EQUAL THE TOTAL OF MALES IN ROW 2.3.1 IN TABLE 2.3"
-            modExtendedMsgBox.UserMessage(UserMessage)
+            UserMessage("THE TOTALS FOR TABLE 3.2.1 MUST EQUAL THE TOTAL OF MALES IN ROW 2.3.1 IN TABLE 2.3")
             Exit Sub
         End If
         SaveAge()
@@ -109,9 +107,9 @@ Public Class frmLearnerInfo3
 
     End Sub
     Private Sub SaveAge()
-        Dim count As Short, lOldValue, lQuestion_No As Object
-        Dim nLevelcd, VAge0 As Object
-        Dim LevelCD As Short
+        Dim row As Short, quantity As Object
+        Dim age, levelCD As Object
+        Dim col As Short
         Try
             ' Saving replaces every male, non-LSEN row for this school, capture and year: the
             ' delete runs first, so a cell cleared in the grid leaves no row behind. A failed
@@ -120,28 +118,27 @@ Public Class frmLearnerInfo3
             cn.Execute("Delete from tbl_Learner_AgeEnrolment Where LSEN_YN = 0 and GenderCD = 1 and NatEMIS = " & gEmisnumber & " and CaptureCD = " & gcaptureCD & " and DataYear =" & gYear)
             ' Grid rows 7 to 49 are age rows; row 50 holds the totals and is never stored. Row r
             ' is saved as Age r + 8, e.g. row 7 is age 15 and row 49 is age 57.
-            For count = 7 To 49
-                nLevelcd = count + 8
+            For row = 7 To 49
+                age = row + 8
 
                 ' Grid columns 2 to 11 map to LevelCD 1 to 10 (column minus 1); GetAge uses the
                 ' reverse mapping, so both must change together.
-                For LevelCD = 2 To 11
-                    lOldValue = Nothing
-                    lQuestion_No = 1
-                    VAge0 = LevelCD - 1
+                For col = 2 To 11
+                    quantity = Nothing
+                    levelCD = col - 1
 
-                    gridAge.GetText(LevelCD, count, lOldValue)
+                    gridAge.GetText(col, row, quantity)
 
                     ' Only filled cells are inserted; blank cells produce no row.
-                    If lOldValue IsNot Nothing Then
+                    If quantity IsNot Nothing Then
 
-                        cn.Execute("INSERT INTO tbl_Learner_AgeEnrolment(NatEMIS,CaptureCD,ProvinceCD,Age,levelCD,GenderCD,LSEN_YN,Quantity,DataYear)" & "VALUES (" & gEmisnumber & "," & gcaptureCD & "," & gProvCD & "," & nLevelcd & "," & VAge0 & ",1,0," & CDbl(lOldValue) & "," & gYear & ")")
+                        cn.Execute("INSERT INTO tbl_Learner_AgeEnrolment(NatEMIS,CaptureCD,ProvinceCD,Age,levelCD,GenderCD,LSEN_YN,Quantity,DataYear)" & "VALUES (" & gEmisnumber & "," & gcaptureCD & "," & gProvCD & "," & age & "," & levelCD & ",1,0," & CDbl(quantity) & "," & gYear & ")")
 
                     End If
 
-                Next LevelCD
+                Next col
 
-            Next count
+            Next row
             cn.CommitTrans()
             cmdSave.BackColor = SystemColors.Control
 
@@ -155,7 +152,7 @@ Public Class frmLearnerInfo3
 
     End Sub
     Private Sub GetAge()
-        Dim levelCD As Object, LevelCDFld, Gender, Vage As Short
+        Dim levelCD As Object, col, Gender, row As Short
 
         Try
             rs = New Recordset
@@ -166,14 +163,14 @@ Public Class frmLearnerInfo3
                 levelCD = Trim(rs.Fields("LevelCD").Value)
                 ' Reverse of the save mapping: LevelCD 1 goes to column 2, and Age 15 goes to row
                 ' 7.
-                LevelCDFld = rs.Fields("LevelCD").Value + 1
-                Vage = rs.Fields("Age").Value - 8
+                col = rs.Fields("LevelCD").Value + 1
+                row = rs.Fields("Age").Value - 8
 
                 If Not IsDBNull(rs.Fields("Quantity").Value) Then
                     ' Zero quantities are left blank in the grid, so a saved zero reloads as an
                     ' empty cell.
                     If (Val(rs.Fields("Quantity").Value)) <> 0 Then
-                        gridAge.SetText(LevelCDFld, Vage, rs.Fields("Quantity").Value)
+                        gridAge.SetText(col, row, rs.Fields("Quantity").Value)
 
                     End If
                 End If
@@ -208,9 +205,7 @@ Public Class frmLearnerInfo3
         rs.Open("SELECT tbl_Learner_Enrolled.NatEmis, " & " Sum(tbl_Learner_Enrolled.Quantity) AS Total, " & "tbl_Learner_Enrolled.LevelCD " & "FROM tbl_Learner_Enrolled where natemis = " & gEmisnumber & " and CaptureCD = " & gcaptureCD & " and DataYear =" & gYear & " " & "GROUP BY tbl_Learner_Enrolled.NatEmis, " & " tbl_Learner_Enrolled.LevelCD", cn)
         ' Without control totals the audit has nothing to compare against, so saving is disabled.
         If rs.EOF Then
-            Dim UserMessage As String
-            UserMessage = "You cannot continue as you have not entered your control totals in Question 2.3"
-            modExtendedMsgBox.UserMessage(UserMessage)
+            UserMessage("You cannot continue as you have not entered your control totals in Question 2.3")
             cmdSave.Enabled = False
         End If
         Do While Not rs.EOF
@@ -241,7 +236,7 @@ Public Class frmLearnerInfo3
     Private Function Audit() As Boolean
 
         ' Audit the submitted data with data in table 2.3 (control Totals)
-        Dim count As Integer
+        Dim col As Integer
         Dim vGrandtotal As Object = Nothing
 
         ' Row 50 is the totals row and column 12 the grand total. An empty cell converts to 0
@@ -250,12 +245,12 @@ Public Class frmLearnerInfo3
         SetTotals_2p3()
         If CInt(vGrandtotal) <> AuditRoutines.Grand_total_males Then Return False
 
-        For count = 2 To 11
+        For col = 2 To 11
             vGrandtotal = Nothing
-            gridAge.GetText(count, 50, vGrandtotal)
+            gridAge.GetText(col, 50, vGrandtotal)
             ' MaleTotals is zero-based by level, so column 2 (LevelCD 1) compares with index 0.
-            If CInt(vGrandtotal) <> AuditRoutines.MaleTotals(count - 2) Then Return False
-        Next count
+            If CInt(vGrandtotal) <> AuditRoutines.MaleTotals(col - 2) Then Return False
+        Next col
         Return True
 
     End Function

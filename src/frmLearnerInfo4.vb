@@ -126,32 +126,30 @@ Public Class frmLearnerInfo4
             cn.BeginTrans()
             cn.Execute("Delete from tbl_Learner_AgeEnrolment Where LSEN_YN = 0 and GenderCD = 2 and NatEMIS = " & gEmisnumber & " and CaptureCD = " & gcaptureCD & " and DataYear =" & gYear)
 
-            Dim i As Short
-            Dim j As Short
-            For i = 7 To 49
-                Dim Level As Object
+            Dim row As Short
+            Dim col As Short
+            For row = 7 To 49
+                Dim levelCD As Object
                 Dim Age As Object
-                Dim Val2 As Object
-                Dim value1 As Object
+                Dim quantity As Object
                 ' Row-to-age mapping: row 7 is age 15 and row 49 is age 57. GetAge uses Age - 8,
                 ' so both formulas must change together.
-                Age = i + 8
-                For j = 2 To 11
-                    Val2 = Nothing
-                    value1 = 2
+                Age = row + 8
+                For col = 2 To 11
+                    quantity = Nothing
                     ' Column-to-level mapping: column 2 is level 1 and column 11 is level 10. This
                     ' is the inverse of LevelCD + 1 in GetAge.
-                    Level = j - 1
-                    gridAge.GetText(j, i, Val2)
+                    levelCD = col - 1
+                    gridAge.GetText(col, row, quantity)
                     ' Empty cells are skipped, so no row is stored for them.
-                    If Not Val2 Is Nothing Then
-                        Dim sql As String = "INSERT INTO tbl_Learner_AgeEnrolment(NatEMIS,CaptureCD,ProvinceCD,Age,levelCD,GenderCD,LSEN_YN,Quantity,DataYear)VALUES (" & gEmisnumber & "," & gcaptureCD & "," & gProvCD & "," & Age & "," & Level & ",2,0,?," & gYear & ")"
+                    If Not quantity Is Nothing Then
+                        Dim sql As String = "INSERT INTO tbl_Learner_AgeEnrolment(NatEMIS,CaptureCD,ProvinceCD,Age,levelCD,GenderCD,LSEN_YN,Quantity,DataYear)VALUES (" & gEmisnumber & "," & gcaptureCD & "," & gProvCD & "," & Age & "," & levelCD & ",2,0,?," & gYear & ")"
                         Dim cmd As New ADODB.Command
                         cmd.ActiveConnection = cn
                         cmd.CommandText = sql
                         ' Only Quantity is sent as a parameter (adDouble). The key values are
                         ' joined into the SQL text.
-                        cmd.Parameters.Append(cmd.CreateParameter("Quantity", ADODB.DataTypeEnum.adDouble, ADODB.ParameterDirectionEnum.adParamInput, 0, Val2))
+                        cmd.Parameters.Append(cmd.CreateParameter("Quantity", ADODB.DataTypeEnum.adDouble, ADODB.ParameterDirectionEnum.adParamInput, 0, quantity))
                         cmd.Execute()
                     End If
                 Next

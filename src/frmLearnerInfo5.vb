@@ -102,15 +102,12 @@ Public Class frmLearnerInfo5
     End Sub
 
     Private Sub SavelearnersPromoted()
-        Dim count As Short
-        Dim protected_Row As Short
-        Dim valueA As Object
-        Dim cStartYear As Object
-        Dim begin_school_year As Object
-        Dim LevelNo As Object
-        Dim qtyNonSne As Object
-        Dim source As String
-        Dim recaffected As Object
+        Dim col As Short
+        Dim row As Short
+        Dim quantity As Object
+        Dim levelCD As Object
+        Dim age As Object
+        Dim genderCD As Object
 
         Try
 
@@ -121,20 +118,19 @@ Public Class frmLearnerInfo5
 
             ' Rows 7 to 49 hold ages 15 to 57, and columns 2 to 5 hold levels 1 to 4. For example,
             ' row 10, column 3 is saved as age 18, level 2.
-            For protected_Row = 7 To 49
-                begin_school_year = protected_Row + 8
-                For count = 2 To 5
-                    valueA = Nothing
-                    LevelNo = 1
-                    qtyNonSne = Nothing
-                    cStartYear = count - 1
-                    gridpromoted.GetText(count, protected_Row, valueA)
-                    If valueA IsNot Nothing Then
-                        ' LevelNo is always 1 and is passed in the GenderCD position, matching the
-                        ' gendercd = 1 filter used by the delete and the load.
+            For row = 7 To 49
+                age = row + 8
+                For col = 2 To 5
+                    quantity = Nothing
+                    genderCD = 1
+                    levelCD = col - 1
+                    gridpromoted.GetText(col, row, quantity)
+                    If quantity IsNot Nothing Then
+                        ' GenderCD is always 1, matching the gendercd = 1 filter used by the delete
+                        ' and the load.
                         ExecuteQuery("INSERT INTO tbl_Learner_AgePromotion(NatEMIS,CaptureCD,ProvinceCD,Age,levelCD,GenderCD,Quantity,DataYear)" & _
-                       "VALUES (?,?,?,?,?,?,?,?)", CStr(gEmisnumber), CStr(gcaptureCD), CStr(gProvCD), CStr(begin_school_year), CStr(cStartYear), CStr(LevelNo), _
-                       CStr(valueA), CStr(gYear))
+                       "VALUES (?,?,?,?,?,?,?,?)", CStr(gEmisnumber), CStr(gcaptureCD), CStr(gProvCD), CStr(age), CStr(levelCD), CStr(genderCD), _
+                       CStr(quantity), CStr(gYear))
                     End If
                 Next
             Next
@@ -155,7 +151,7 @@ Public Class frmLearnerInfo5
     Private Sub GetLearnersPromoted()
         Dim lqueryA As String
         Dim levelNo As Short
-        Dim PLevelNo As Short
+        Dim col As Short
         Dim ageRow As Short
         Dim genderCD As Short
         Try
@@ -168,11 +164,11 @@ Public Class frmLearnerInfo5
             While Not rs.EOF
                 genderCD = Trim(rs.Fields("Gendercd").Value)
                 levelNo = Trim(rs.Fields("LevelCD").Value)
-                PLevelNo = rs("LevelCD").Value + 1
+                col = rs("LevelCD").Value + 1
                 ageRow = rs("Age").Value - 8
                 If Not IsDBNull(rs("Quantity").Value) Then
                     If Not Val(rs("Quantity").Value) = 0 Then
-                        gridpromoted.SetText(PLevelNo, ageRow, rs("Quantity").Value)
+                        gridpromoted.SetText(col, ageRow, rs("Quantity").Value)
                     End If
                 End If
                 rs.MoveNext()

@@ -119,13 +119,12 @@ Public Class frmLearnerInfo5_2
     ''' </summary>
     Private Sub SavelearnersPromoted()
 
-        Dim myRow As Short
-        Dim myCol As Short
-        Dim myVal As Object
-        Dim Gender As Object
-        Dim MyAge As Object
-        Dim MyLevel As Object
-        Dim MyQuantity As Object
+        Dim col As Short
+        Dim row As Short
+        Dim quantity As Object
+        Dim levelCD As Object
+        Dim age As Object
+        Dim genderCD As Object
 
         Try
 
@@ -136,28 +135,25 @@ Public Class frmLearnerInfo5_2
 
 
             ' Grid rows 7 to 49 hold ages 15 to 57. Rows above 7 are never saved.
-            For myCol = 7 To 49
-                MyAge = myCol + 8
+            For row = 7 To 49
+                age = row + 8
 
-                For myRow = 2 To 5
-                    myVal = Nothing
-                    MyQuantity = 2
-                    Gender = myRow - 1
-                    ' Spread's GetText takes the column first, so myRow is the grid column (level)
-                    ' and myCol the grid row (age). A value in column 3, row 10 saves as level 2,
-                    ' age 18.
-                    Call gridpromoted.GetText(myRow, myCol, myVal)
+                For col = 2 To 5
+                    quantity = Nothing
+                    genderCD = 2
+                    levelCD = col - 1
+                    ' A value in column 3, row 10 saves as level 2, age 18.
+                    Call gridpromoted.GetText(col, row, quantity)
 
-                    If Not myVal Is Nothing Then
+                    If Not quantity Is Nothing Then
 
                         Dim insertCommand As New ADODB.Command
                         insertCommand.ActiveConnection = cn
                         insertCommand.CommandText = "INSERT INTO tbl_Learner_AgePromotion(NatEMIS,CaptureCD,ProvinceCD,Age,levelCD,GenderCD,Quantity,DataYear)" & "VALUES (?,?,?,?,?,?,?,?)"
                         Dim recordsAffected As Object = Nothing
-                        ' Values bind by position, so levelCD takes Gender (grid column minus 1,
-                        ' levels 1 to 4), GenderCD takes MyQuantity (always 2), and Quantity takes
-                        ' the cell value.
-                        Dim insertValues As Object = New Object() {gEmisnumber, gcaptureCD, gProvCD, MyAge, Gender, MyQuantity, myVal, gYear}
+                        ' Values bind by position: levelCD is the grid column minus 1 (levels 1
+                        ' to 4), GenderCD is always 2, and Quantity is the cell value.
+                        Dim insertValues As Object = New Object() {gEmisnumber, gcaptureCD, gProvCD, age, levelCD, genderCD, quantity, gYear}
                         insertCommand.Execute(recordsAffected, insertValues)
 
                     End If
@@ -184,20 +180,20 @@ Public Class frmLearnerInfo5_2
 
                 Dim Gender As Short
                 Dim MyLevel As Short
-                Dim MyLevelCD As Short
-                Dim MyAge As Short
+                Dim col As Short
+                Dim row As Short
 
                 Gender = Trim(rs("Gendercd").Value)
                 MyLevel = Trim(rs("LevelCD").Value)
                 ' Level n sits in grid column n + 1, mirroring the save. Level 2, age 18 loads
                 ' into column 3, row 10.
-                MyLevelCD = rs("LevelCD").Value + 1
-                MyAge = rs("Age").Value - 8  'We subtract 8 from full age as we are starting on 9 so we must have age 1 starting at 1 instead of 9
+                col = rs("LevelCD").Value + 1
+                row = rs("Age").Value - 8  'We subtract 8 from full age as we are starting on 9 so we must have age 1 starting at 1 instead of 9
 
                 If Not (IsDBNull(rs("Quantity").Value)) Then
                     ' Null and zero quantities leave the cell empty.
                     If Val(rs("Quantity").Value) <> 0 Then
-                        Call gridpromoted.SetText(MyLevelCD, MyAge, rs("Quantity").Value)
+                        Call gridpromoted.SetText(col, row, rs("Quantity").Value)
 
                     End If
                 End If

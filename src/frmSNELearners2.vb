@@ -112,18 +112,17 @@ Public Class frmSNELearners2
         Dim LevelCD As Short
         Dim value As Object
         Dim GenderCD As Short
-        Dim mintProvinceCD As Short
+        Dim disabilityCD As Short
         Dim cmdInsert As ADODB.Command
         Try
             'Update Data
             'UPGRADE_WARNING: Couldn't resolve default property of object cn.Execute(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
             cn.Execute("Delete from tbl_Learner_Disability where CaptureCD = " & CStr(gcaptureCD) & " and NatEMIS = " & gEmisnumber & " and GenderCD = 2 and DataYear =" & gYear)
             'Insert data
-            For k = 5 To 21 'for grade from RRC to GRADE 12
-                ' Despite its name, this value goes into DisabilityCD: row k holds disability code
-                ' k - 4.
-                mintProvinceCD = k - 4
-                For j = 2 To 11 ' for disabilities
+            For k = 5 To 21 'for disabilities
+                ' Row k holds disability code k - 4.
+                disabilityCD = k - 4
+                For j = 2 To 11 ' for levels
                     ' Reset on each pass so an empty cell does not reuse the previous cell's
                     ' value.
                     value = Nothing
@@ -135,7 +134,7 @@ Public Class frmSNELearners2
                     If Not value Is Nothing Then
                         cmdInsert = New ADODB.Command
                         cmdInsert.ActiveConnection = cn
-                        cmdInsert.CommandText = "INSERT INTO tbl_Learner_Disability(NatEMIS,CaptureCD,ProvinceCD,DisabilityCD,LevelCD,GenderCD,Quantity,DataYear)" & "VALUES (" & CStr(gEmisnumber) & "," & CStr(gcaptureCD) & "," & CStr(gProvCD) & "," & CStr(mintProvinceCD) & "," & CStr(LevelCD) & "," & CStr(GenderCD) & ",?," & gYear & ")"
+                        cmdInsert.CommandText = "INSERT INTO tbl_Learner_Disability(NatEMIS,CaptureCD,ProvinceCD,DisabilityCD,LevelCD,GenderCD,Quantity,DataYear)" & "VALUES (" & CStr(gEmisnumber) & "," & CStr(gcaptureCD) & "," & CStr(gProvCD) & "," & CStr(disabilityCD) & "," & CStr(LevelCD) & "," & CStr(GenderCD) & ",?," & gYear & ")"
                         ' A non-numeric cell makes CDbl throw, which stops the loop; rows inserted
                         ' before it stay and the Save button keeps its yellow colour.
                         cmdInsert.Parameters.Append(cmdInsert.CreateParameter("Quantity", ADODB.DataTypeEnum.adDouble, ADODB.ParameterDirectionEnum.adParamInput, , CDbl(value)))

@@ -1,4 +1,4 @@
-' Issue 7, jobs J83-J99: the student section reached from the main menu, the learner menu, the learner pages
+' The student section reached from the main menu, the learner menu, the learner pages
 ' through the forms, and the audits their saves rest on.
 Imports AxFPSpread
 Imports ObviRel.My.MyProject
