@@ -138,10 +138,10 @@ Public Class frmLearnerInfo10
     End Sub
 
     Private Sub SavePlacement()
-        Dim Total As Object
+        Dim row As Object
         Dim Col As Short
-        Dim Rows As Short
-        Dim Level As Short
+        Dim levelCD As Short
+        Dim learningAreaCD As Short
         Try
             'delete the current data in the database; a failed insert undoes the delete
             cn.BeginTrans()
@@ -151,19 +151,19 @@ Public Class frmLearnerInfo10
             ' replaces them; blank cells insert nothing and read back as blank. Row r is learning
             ' area r - 5 and column c is level c - 2, e.g. row 6, column 3 saves learning area 1,
             ' level 1.
-            For Total = 6 To 23
-                Level = Total - 5
+            For row = 6 To 23
+                learningAreaCD = row - 5
                 For Col = 3 To 6
-                    Rows = Col - 2
+                    levelCD = Col - 2
                     Dim tmpData As Object = Nothing
-                    gridPlacement.GetText(Col, Total, tmpData)
+                    gridPlacement.GetText(Col, row, tmpData)
                     If tmpData Is Nothing Then
                     Else
                         cn.Execute("INSERT INTO tbl_Learner_Placement_Test(NatEMIS,ProvinceCD,captureCD,LearningAreaCD,LevelCD,Quantity,DataYear)VALUES " & _
-                        "(" & gEmisnumber & "," & gProvCD & "," & gcaptureCD & "," & Level & "," & Rows & "," & Val(tmpData) & "," & gYear & ")")
+                        "(" & gEmisnumber & "," & gProvCD & "," & gcaptureCD & "," & learningAreaCD & "," & levelCD & "," & Val(tmpData) & "," & gYear & ")")
                     End If
                 Next Col
-            Next Total
+            Next row
             cn.CommitTrans()
             ' Logged only when every insert succeeded; an error jumps to the handler and the
             ' rows stored before are kept.
@@ -184,13 +184,13 @@ Public Class frmLearnerInfo10
                 gridPlacement.SetText(7, 3, "")
             End If
             Do While Not rs.EOF
-                Dim yRow As Short
-                Dim xCol As Short
+                Dim col As Short
+                Dim row As Short
                 ' Inverse of the SavePlacement mapping: learning area 1 goes to row 6, level 1 to
-                ' column 3. SetText takes the column first, so yRow is the column here.
-                xCol = Val(rs.Fields("learningAreaCD").Value) + 5
-                yRow = rs.Fields("LevelCD").Value + 2     ' +2 for title at top
-                gridPlacement.SetText(yRow, xCol, rs.Fields("Quantity").Value)
+                ' column 3.
+                row = Val(rs.Fields("learningAreaCD").Value) + 5
+                col = rs.Fields("LevelCD").Value + 2     ' +2 for title at top
+                gridPlacement.SetText(col, row, rs.Fields("Quantity").Value)
                 If Len(rs.Fields("Quantity").Value) <> 0 Then
                     gridPlacement.SetText(7, 3, 1)
                 End If
@@ -203,34 +203,34 @@ Public Class frmLearnerInfo10
     End Sub
 
     Private Sub SaveMainstream()
-        Dim Grades As Object
-        Dim Rows As Short
-        Dim MFCD As Short
+        Dim row As Object
+        Dim col As Short
+        Dim gradeCD As Short
         Try
             'delete the current data in the database
             cn.Execute("Delete from tbl_Learner_OrdinarySchools Where NatEMIS = " & gEmisnumber & " and CaptureCD =" & gcaptureCD & " and DataYear =" & gYear)
 
             ' Rows 28 to 32 hold grades 8 to 12; columns 4 and 5 hold gender 1 and gender 2, e.g.
             ' row 30, column 5 saves grade 10, gender 2.
-            For Grades = 28 To 32
-                Select Case Grades
-                    Case 28 : MFCD = 8
-                    Case 29 : MFCD = 9
-                    Case 30 : MFCD = 10
-                    Case 31 : MFCD = 11
-                    Case 32 : MFCD = 12
+            For row = 28 To 32
+                Select Case row
+                    Case 28 : gradeCD = 8
+                    Case 29 : gradeCD = 9
+                    Case 30 : gradeCD = 10
+                    Case 31 : gradeCD = 11
+                    Case 32 : gradeCD = 12
                 End Select
-                For Rows = 4 To 5
+                For col = 4 To 5
                     Dim tmpData As Object = Nothing
-                    Dim MRow As Short = Rows - 3  ' 1 - male; 2 - female
-                    gridPlacement.GetText(Rows, Grades, tmpData)
+                    Dim genderCD As Short = col - 3  ' 1 - male; 2 - female
+                    gridPlacement.GetText(col, row, tmpData)
                     If tmpData Is Nothing Then
                     Else
                         cn.Execute("INSERT INTO tbl_Learner_OrdinarySchools(NatEMIS,CaptureCD,ProvinceCD,GradeCD,GenderCD,Quantity,DataYear)VALUES " & _
-                        "(" & gEmisnumber & ",'" & gcaptureCD & "'," & gProvCD & "," & MFCD & "," & MRow & "," & Val(tmpData) & "," & gYear & ")")
+                        "(" & gEmisnumber & ",'" & gcaptureCD & "'," & gProvCD & "," & gradeCD & "," & genderCD & "," & Val(tmpData) & "," & gYear & ")")
                     End If
-                Next Rows
-            Next Grades
+                Next col
+            Next row
             SaveLogData(g_user, g_usercode, "tbl_Learner_OrdinarySchools", gEmisnumber, Now)
         Catch ex As Exception
             cmdSave.BackColor = Color.Yellow

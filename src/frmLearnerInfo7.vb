@@ -147,7 +147,7 @@ Public Class frmLearnerInfo7
         Dim NQF_Level As Object = Nothing
         Dim NQF_Field As Object = Nothing
         Dim Quantity As Object = Nothing
-        Dim Quaid_Row As Short
+        Dim QuaId_Row As Short
         Dim RecordsAffected As Object
         Dim strMessage As String
         Try

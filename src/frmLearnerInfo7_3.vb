@@ -104,26 +104,24 @@ Public Class frmLearnerInfo7_3
         End Try
     End Sub
     Private Sub SaveFirstTimeEnrolment()
-        Dim Ncol, Nrow As Short
+        Dim genderCD, levelCD As Short
         Dim gridcell As Object
-        Dim La As Short
-        Dim Fld As Object
-        Dim SP As String
+        Dim col As Short
         Try
             cn.Execute("Delete from tbl_Learner_FirstTime_Enrolment Where NatEMIS = " & gEmisnumber & " and CaptureCD = " & gcaptureCD & _
                " and DataYear =" & gYear)
-            For G = 6 To 7
+            For row = 6 To 7
                 ' Row 6 gives GenderCD 1 and row 7 gives GenderCD 2.
-                Ncol = G - 5
-                For La = 2 To 11
+                genderCD = row - 5
+                For col = 2 To 11
                     gridcell = vbNullString
-                    Nrow = La - 1
-                    ' La is the column (levels 1 to 10 in columns 2 to 11) and G the row (6 male,
-                    ' 7 female). Cells that GetText leaves as Nothing are not inserted.
-                    gridFirstTimeEnrolment.GetText(La, G, gridcell)
+                    levelCD = col - 1
+                    ' Levels 1 to 10 sit in columns 2 to 11, and row 6 is male, row 7 female.
+                    ' Cells that GetText leaves as Nothing are not inserted.
+                    gridFirstTimeEnrolment.GetText(col, row, gridcell)
                     If gridcell IsNot Nothing Then
                         cn.Execute("INSERT INTO tbl_Learner_FirstTime_Enrolment(NatEMIS,CaptureCD,ProvinceCD,levelCD,GenderCD,Quantity,DataYear)" & _
-                                    "VALUES (" & gEmisnumber & "," & gcaptureCD & "," & gProvCD & "," & Nrow & "," & Ncol & "," & CInt(gridcell) & "," & gYear & ")")
+                                    "VALUES (" & gEmisnumber & "," & gcaptureCD & "," & gProvCD & "," & levelCD & "," & genderCD & "," & CInt(gridcell) & "," & gYear & ")")
                     End If
                 Next
             Next
@@ -134,17 +132,16 @@ Public Class frmLearnerInfo7_3
         End Try
     End Sub
     Private Sub GetFirstTimeEnrolment()
-        Dim NewRow, NewCol As Short
+        Dim col, row As Short
         Try
             rs = New Recordset
             rs.Open("SELECT * from tbl_Learner_FirstTime_Enrolment" & " Where NatEMIS = " & gEmisnumber & " and CaptureCD = " & gcaptureCD & _
                     " and DataYear =" & gYear, cn)
             Do While rs.EOF = False
-                NewCol = Val(rs.Fields("Gendercd").Value) + 5 ' ADD FIVE BECAUSE STARTING COLUMN IS FIVE AS ACCORDING TO THE EXCEL SHEET
-                NewRow = rs.Fields("LevelCD").Value + 1  'ADD PLUS ONE BECAUSE STARTING IN SECOND ROW (VA IS BASE 0)
-                ' The column comes first here, so NewRow holds the column. Level 1 goes to column
-                ' 2, and gender 1 or 2 goes to row 6 or 7.
-                gridFirstTimeEnrolment.SetText(NewRow, NewCol, rs.Fields("Quantity").Value)
+                row = Val(rs.Fields("Gendercd").Value) + 5 ' ADD FIVE BECAUSE GENDER 1 IS IN ROW SIX AS ACCORDING TO THE EXCEL SHEET
+                col = rs.Fields("LevelCD").Value + 1  'ADD PLUS ONE BECAUSE STARTING IN SECOND COLUMN (VA IS BASE 0)
+                ' Level 1 goes to column 2, and gender 1 or 2 goes to row 6 or 7.
+                gridFirstTimeEnrolment.SetText(col, row, rs.Fields("Quantity").Value)
                 rs.MoveNext()
             Loop
 
@@ -195,16 +192,14 @@ Public Class frmLearnerInfo7_3
         Next
     End Sub
     Private Sub SaveEmploymentStatus()
-        Dim Ncol, Nrow, A As Short
+        Dim genderCD, levelCD, col As Short
         Dim gridcell As Object
-        Dim Fld As Object
-        Dim SP As String
         Dim EmploymentStatusCD As Short
         Try
             cn.Execute("Delete from tbl_Learner_EmploymentStatus Where  NatEMIS =" & gEmisnumber & " and CaptureCD = " & gcaptureCD & _
                          " and DataYear =" & gYear)
-            For B = 13 To 22
-                Select Case B
+            For row = 13 To 22
+                Select Case row
                     Case 13, 14
                         EmploymentStatusCD = 1
                     Case 15, 16
@@ -217,22 +212,22 @@ Public Class frmLearnerInfo7_3
                         EmploymentStatusCD = 5
                 End Select
 
-                Select Case B
+                Select Case row
                     Case 13, 15, 17, 19, 21
-                        Ncol = 1  'MALE
+                        genderCD = 1  'MALE
                     Case Else
-                        Ncol = 2  'FEMALE
+                        genderCD = 2  'FEMALE
                 End Select
 
-                For A = 3 To 12
-                    Nrow = A - 2
+                For col = 3 To 12
+                    levelCD = col - 2
                     gridcell = vbNullString
-                    ' A is the column (level = A - 2) and B the row. Rows 13 to 22 hold five
-                    ' status pairs, with the male row first in each pair.
-                    gridFirstTimeEnrolment.GetText(A, B, gridcell)
+                    ' Columns 3 to 12 hold levels 1 to 10. Rows 13 to 22 hold five status pairs,
+                    ' with the male row first in each pair.
+                    gridFirstTimeEnrolment.GetText(col, row, gridcell)
                     If gridcell IsNot Nothing Then
                         cn.Execute("INSERT INTO tbl_Learner_EmploymentStatus(NatEMIS,CaptureCD,ProvinceCD,EmploymentStatusCD,GenderCD,LevelCD,Quantity,DataYear)" & _
-                                     "VALUES (" & gEmisnumber & "," & gcaptureCD & "," & gProvCD & "," & EmploymentStatusCD & "," & Ncol & "," & Nrow & " ," & CInt(gridcell) & "," & gYear & ")")
+                                     "VALUES (" & gEmisnumber & "," & gcaptureCD & "," & gProvCD & "," & EmploymentStatusCD & "," & genderCD & "," & levelCD & " ," & CInt(gridcell) & "," & gYear & ")")
                     End If
                 Next
             Next
@@ -247,19 +242,18 @@ Public Class frmLearnerInfo7_3
     End Sub
     Private Sub GetEmploymentStatus()
         'RETURNS SO MANY (TOTAL) DIFFERENT VARIABLES PER LEVELCD, EMPLOYMENTSTATUSCD, GENDERCD 
-        Dim Nrow, Ncol As Short
+        Dim col, row As Short
         Try
             rs = New Recordset
             rs.Open("SELECT * FROM tbl_Learner_EmploymentStatus" & " Where   NatEMIS =" & gEmisnumber & " and CaptureCD = " & gcaptureCD & _
                   " and DataYear =" & gYear, cn)
 
             Do While rs.EOF = False
-                Nrow = Val(rs.Fields("LevelCD").Value) + 2 ' ADD plus two TO ROW TO START AT ROW FOUR AND 5/ROW
-                ' GetText and SetText take the column first, so Nrow is really the level column
-                ' and Ncol the grid row. Example: status 3, gender 2 gives 2*3 + 2 + 10 = row 18,
-                ' the female row of the third status pair, matching the save mapping.
-                Ncol = 2 * Val(rs.Fields("EmploymentstatusCD").Value) + Val(rs.Fields("Gendercd").Value) + 10
-                gridFirstTimeEnrolment.SetText(Nrow, Ncol, rs.Fields("Quantity").Value)
+                col = Val(rs.Fields("LevelCD").Value) + 2 ' ADD plus two TO START LEVEL 1 AT COLUMN THREE
+                ' Example: status 3, gender 2 gives 2*3 + 2 + 10 = row 18, the female row of the
+                ' third status pair, matching the save mapping.
+                row = 2 * Val(rs.Fields("EmploymentstatusCD").Value) + Val(rs.Fields("Gendercd").Value) + 10
+                gridFirstTimeEnrolment.SetText(col, row, rs.Fields("Quantity").Value)
                 rs.MoveNext()
             Loop
             rs.Close()
@@ -276,24 +270,24 @@ Public Class frmLearnerInfo7_3
     End Sub
     Private Function Audit() As Boolean
         Call SetTotals_2p3()
-        ' row is the level (1 to 10), read from grid column row + 2. Only the employment rows 13
-        ' to 22 are checked here, not the first-time enrolment rows.
-        For row As Byte = 1 To 10
+        ' Level n (1 to 10) is read from grid column n + 2. Only the employment rows 13 to 22 are
+        ' checked here, not the first-time enrolment rows.
+        For level As Byte = 1 To 10
             Dim ML = 0, FL = 0
-            For col As Byte = 13 To 22    'Declare the loop counter
+            For row As Byte = 13 To 22    'Declare the loop counter
                 ' Odd rows (13, 15 ... 21) are male and even rows female, the same split
                 ' SaveEmploymentStatus uses for GenderCD.
-                If col Mod 2 Then            ' If number is odd, return -1 (True).
+                If row Mod 2 Then            ' If number is odd, return -1 (True).
                     Dim gridcell As Object = vbNullString
-                    gridFirstTimeEnrolment.GetText(row + 2, col, gridcell)
+                    gridFirstTimeEnrolment.GetText(level + 2, row, gridcell)
                     ML = ML + CInt(gridcell)
                 Else                        'if number is even return 0 (false)
                     Dim gridcell As Object = vbNullString
-                    gridFirstTimeEnrolment.GetText(row + 2, col, gridcell)
+                    gridFirstTimeEnrolment.GetText(level + 2, row, gridcell)
                     FL = FL + CInt(gridcell)
                 End If
             Next
-            Select Case row
+            Select Case level
                 Case 1
                     If Not L1M = ML Or Not L1F = FL Then Return False
                 Case 2
@@ -314,7 +308,7 @@ Public Class frmLearnerInfo7_3
                     If Not OCM = ML Or Not OCF = FL Then Return False
                 Case 10
                     If Not SDM = ML Or Not SDF = FL Then Return False
-                ' Unreachable while row runs from 1 to 10.
+                ' Unreachable while level runs from 1 to 10.
                 Case Else
                     Return False
             End Select

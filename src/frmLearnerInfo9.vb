@@ -137,11 +137,11 @@ Friend Class frmLearnerInfo9
     End Sub
 	
 	Private Sub SaveLearningProgramme()
-		Dim LearnerLevelCD As Short
-		Dim Genderbox As Short
+		Dim col As Short
+		Dim levelCD As Short
 		Dim GenderCD As Short
-		Dim LanguageCD As Short
-        Dim empty As Object
+		Dim row As Short
+        Dim quantity As Object
 
         Try
 
@@ -153,51 +153,51 @@ Friend Class frmLearnerInfo9
 
             ' Subtracting 5 from the grid row gives the language code: row 6 is language 1 and row
             ' 27 is language 22.
-            For LanguageCD = 6 To 27
+            For row = 6 To 27
 
-                For LearnerLevelCD = 2 To 9
-                    empty = Nothing
+                For col = 2 To 9
+                    quantity = Nothing
 
                     ' Columns come in pairs per level: 2-3 is level 1, 4-5 level 2, 6-7 level 3
                     ' and 8-9 level 4.
-                    Select Case LearnerLevelCD
+                    Select Case col
                         Case 2, 3
-                            Genderbox = 1
+                            levelCD = 1
                         Case 4, 5
-                            Genderbox = 2
+                            levelCD = 2
                         Case 6, 7
-                            Genderbox = 3
+                            levelCD = 3
                         Case 8, 9
-                            Genderbox = 4
+                            levelCD = 4
 
                     End Select
 
                     ' Within each pair, the even column is gender 1 and the odd column is gender
                     ' 2.
-                    Select Case LearnerLevelCD
+                    Select Case col
                         Case 2, 4, 6, 8
                             GenderCD = 1
                         Case 3, 5, 7, 9
                             GenderCD = 2
 
                     End Select
-                    gridLearningProgramme.GetText(LearnerLevelCD, LanguageCD, empty)
+                    gridLearningProgramme.GetText(col, row, quantity)
 
 
-                    If Not empty Is Nothing Then
+                    If Not quantity Is Nothing Then
 
                         Dim cmdInsert As New ADODB.Command
                         cmdInsert.ActiveConnection = cn
                         cmdInsert.CommandText = "INSERT INTO tbl_Learner_LearningLanguage(NatEMIS,CaptureCD,ProvinceCD,LearninglanguageCD,LevelCD,GenderCD,Quantity,DataYear)VALUES (" _
-                        & gEmisnumber & "," & gcaptureCD & "," & gProvCD & "," & LanguageCD - 5 & "," & Genderbox & "," & GenderCD & ",?," & gYear & ")"
+                        & gEmisnumber & "," & gcaptureCD & "," & gProvCD & "," & row - 5 & "," & levelCD & "," & GenderCD & ",?," & gYear & ")"
                         ' The cell text is bound as a parameter rather than joined into the SQL.
-                        cmdInsert.Parameters.Append(cmdInsert.CreateParameter("Quantity", DataTypeEnum.adVarWChar, ParameterDirectionEnum.adParamInput, 255, empty))
+                        cmdInsert.Parameters.Append(cmdInsert.CreateParameter("Quantity", DataTypeEnum.adVarWChar, ParameterDirectionEnum.adParamInput, 255, quantity))
                         cmdInsert.Execute()
 
 
                     End If
-                Next LearnerLevelCD
-            Next LanguageCD
+                Next col
+            Next row
 
             SaveLogData(g_user, g_usercode, "tbl_Learner_LearningLanguage", gEmisnumber, Now)
             ' Restoring the normal colour marks the grid as saved.
@@ -213,9 +213,9 @@ Friend Class frmLearnerInfo9
 	End Sub
 	
 	Private Sub GetLearningProgramme()
-		Dim LearnerLevelCD As Short
-		Dim LanguageCD As Short
-        Dim LearnerLevelCD1 As Short
+		Dim levelCol As Short
+		Dim row As Short
+        Dim col As Short
 
         Try
 
@@ -225,22 +225,22 @@ Friend Class frmLearnerInfo9
             While Not rs.EOF
 
                 ' This reverses the save mapping, so language 4 goes to row 9.
-                LanguageCD = Val(rs.Fields("learningLanguageCD").Value) + 5
+                row = Val(rs.Fields("learningLanguageCD").Value) + 5
                 ' The level gives the column just before its pair, and adding the gender picks the
                 ' column. For level 3 and gender 2, 5 + 2 gives column 7.
                 Select Case CShort(rs.Fields("LevelCD").Value)
                     Case 1
-                        LearnerLevelCD = 1
+                        levelCol = 1
                     Case 2
-                        LearnerLevelCD = 3
+                        levelCol = 3
                     Case 3
-                        LearnerLevelCD = 5
+                        levelCol = 5
                     Case 4
-                        LearnerLevelCD = 7
+                        levelCol = 7
 
                 End Select
-                LearnerLevelCD1 = rs.Fields("Gendercd").Value + LearnerLevelCD
-                gridLearningProgramme.SetText(LearnerLevelCD1, LanguageCD, rs.Fields("quantity"))
+                col = rs.Fields("Gendercd").Value + levelCol
+                gridLearningProgramme.SetText(col, row, rs.Fields("quantity"))
                 rs.MoveNext()
             End While
             rs.Close()

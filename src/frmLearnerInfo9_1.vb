@@ -110,9 +110,9 @@ Public Class frmLearnerInfo9_1
         End Try
     End Sub
     Private Sub GetFETProgrammes()
-        Dim ProgCD, LevCD As Short
-        Dim row As Short
-        Dim Value As Object
+        Dim levelCol, LevCD As Short
+        Dim col As Short
+        Dim row As Object
 
      
         Try
@@ -122,22 +122,21 @@ Public Class frmLearnerInfo9_1
 
 
             Do While rs.EOF = False
-                Value = rs.Fields("programmeCD").Value
-                ' Value ends up as the grid row and row as the grid column, matching
-                ' SetText(column, row, text). For example, programmeCD 2, LevelCD 6 and gender 1
-                ' give row 28, column 4, the same cell SaveFETProgrammes reads back.
-                Value = Val(Value) + 26
+                row = rs.Fields("programmeCD").Value
+                ' For example, programmeCD 2, LevelCD 6 and gender 1 give row 28, column 4, the
+                ' same cell SaveFETProgrammes reads back.
+                row = Val(row) + 26
                 LevCD = rs.Fields("LevelCD").Value
                 Select Case LevCD
                     Case Is = 5
-                        ProgCD = 1
+                        levelCol = 1
                     Case Is = 6
-                        ProgCD = 3
+                        levelCol = 3
                     Case Is = 7
-                        ProgCD = 5
+                        levelCol = 5
                 End Select
-                row = rs.Fields("Gendercd").Value + ProgCD
-                gridLearningProgramme.SetText(row, Value, rs.Fields("quantity").Value)
+                col = rs.Fields("Gendercd").Value + levelCol
+                gridLearningProgramme.SetText(col, row, rs.Fields("quantity").Value)
 
                 rs.MoveNext()
             Loop
@@ -203,8 +202,8 @@ Public Class frmLearnerInfo9_1
     End Sub
 
     Private Sub GetNSCProgrammes()
-        Dim progCD, Col, LevelCD As Short
-        Dim Gen As Short
+        Dim row, levelCol, LevelCD As Short
+        Dim col As Short
         Dim Value As Object
 
 
@@ -215,13 +214,13 @@ Public Class frmLearnerInfo9_1
 
             Do While rs.EOF = False
                 Value = rs.Fields("programmeCD").Value
-                progCD = Val(Value) + 38
+                row = Val(Value) + 38
                 LevelCD = rs.Fields("LevelCD").Value
-                Col = 7
+                levelCol = 7
                 ' Gendercd 1 or 2 plus 7 gives column 8 or 9, the inverse of the
                 ' column-to-GenderCD mapping in SaveNSCProgrammes.
-                Gen = rs.Fields("Gendercd").Value + Col
-                gridLearningProgramme.SetText(Gen, progCD, rs.Fields("quantity").Value)
+                col = rs.Fields("Gendercd").Value + levelCol
+                gridLearningProgramme.SetText(col, row, rs.Fields("quantity").Value)
 
                 rs.MoveNext()
             Loop
@@ -477,9 +476,9 @@ Public Class frmLearnerInfo9_1
     End Sub
 
     Private Sub GetLearningProgramme()
-        Dim col, LevCD As Short
-        Dim Gen As Short
-        Dim Value As Object
+        Dim levelCol, LevCD As Short
+        Dim col As Short
+        Dim row As Object
 
 
         Try
@@ -488,23 +487,23 @@ Public Class frmLearnerInfo9_1
             rs.Open("SELECT * from tbl_Learner_LearningProgramme where " & " CaptureCD = " & CShort(gcaptureCD) & " and NatEMIS = " & gEmisnumber & " and DataYear =" & gYear, cn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
 
             Do While rs.EOF = False
-                Value = rs.Fields("learningProgrammeCD").Value
+                row = rs.Fields("learningProgrammeCD").Value
                 ' For example, learningProgrammeCD 5, LevelCD 3 and gender 2 give row 8 and column
                 ' 5 + 2 = 7, the cell SaveLearningProgramme maps back to the same codes.
-                Value = Val(Value) + 3
+                row = Val(row) + 3
                 LevCD = rs.Fields("LevelCD").Value
                 Select Case LevCD
                     Case Is = 1
-                        col = 1
+                        levelCol = 1
                     Case Is = 2
-                        col = 3
+                        levelCol = 3
                     Case Is = 3
-                        col = 5
+                        levelCol = 5
                     Case Is = 4
-                        col = 7
+                        levelCol = 7
                 End Select
-                Gen = rs.Fields("Gendercd").Value + col
-                gridLearningProgramme.SetText(Gen, Value, rs.Fields("quantity").Value)
+                col = rs.Fields("Gendercd").Value + levelCol
+                gridLearningProgramme.SetText(col, row, rs.Fields("quantity").Value)
                 rs.MoveNext()
             Loop
             rs.Close()
