@@ -1,10 +1,10 @@
 Module ModDatabaseConnection
     'Code to open a connection with the database
-    Public cn As Adodb.Connection
+    Public cn As ADODB.Connection
     Public vDBpath As String
     Public Sub OpenCon()
         Try
-            cn = New Adodb.Connection
+            cn = New ADODB.Connection
             cn.Provider = "Microsoft.jet.oledb.4.0"
             cn.Properties("Data Source").Value = vDBpath
             cn.Properties("Jet OLEDB:Database Password").Value = "<DB_PASSWORD>"

@@ -20,7 +20,7 @@ Module modCentralRoutines
     Public Abet1M As Short, Abet1F As Short, Abet2M As Short, Abet2F As Short, Abet3M As Short, Abet3F As Short
     Public Abet4M As Short, Abet4F As Short, Fet10M As Short, Fet10F As Short, Fet11M As Short, Fet11F As Short
     Public Fet12M As Short, Fet12F As Short, OM As Short, OF_Renamed As Short
-    Dim rs As Adodb.Recordset
+    Dim rs As ADODB.Recordset
     Public closeApplicationFlag As Boolean = True
     Public versionNumber As String = Application.ProductVersion
     Public releaseDate As String = New FileInfo(Assembly.GetExecutingAssembly().Location).LastWriteTime.ToString()
@@ -62,7 +62,7 @@ Module modCentralRoutines
 
     Public Sub GetLevelTotals(ByRef frm As System.Windows.Forms.Form)
         Array.Clear(vtotal, 0, vtotal.Length)
-        Dim Rs As New Adodb.Recordset
+        Dim Rs As New ADODB.Recordset
         Rs.Open("SELECT tbl_Learner_Enrolled.NatEmis,  Sum(tbl_Learner_Enrolled.Quantity) AS Total, tbl_Learner_Enrolled.LevelCD FROM tbl_Learner_Enrolled where natemis = " & gEmisnumber & " and CaptureCD = " & gcaptureCD & " and DataYear =" & gYear & " GROUP BY tbl_Learner_Enrolled.NatEmis,  tbl_Learner_Enrolled.LevelCD", cn)
         If Rs.EOF Then
             UserMessage("You cannot continue as you have not entered your control totals in Question 2.3")
@@ -235,7 +235,7 @@ Module modCentralRoutines
 
     Public Function TestForRecord() As Boolean
         On Error GoTo ErrorRout
-        Dim Rs As New Adodb.Recordset
+        Dim Rs As New ADODB.Recordset
         OpenCon()
         Rs.Open("Select Centres_name From tbl_general_Information where natemis = " & gEmisnumber, cn)
 
@@ -269,7 +269,7 @@ ErrorRout:
     Public Function MaintainSecurity() As Boolean
         On Error GoTo ErrorRout
         OpenCon()
-        rs = New Adodb.Recordset
+        rs = New ADODB.Recordset
         rs.Open("Select * from globalsec where usercode = " & g_usercode, cn)
         With rs
             gcaptureCD = rs.Fields("captureID").Value
@@ -329,12 +329,12 @@ ErrorRout:
 
     End Sub
 
-    Dim result As Adodb.RecordsetClass
+    Dim result As ADODB.RecordsetClass
     Public Function IsCET() As Boolean
         Dim strSQL As String = String.Format("SELECT CentreType FROM tbl_General_Information where NatEMIS = {0}", Convert.ToInt32(gEmisnumber))
-        result = New Adodb.RecordsetClass
+        result = New ADODB.RecordsetClass
         ModDatabaseConnection.OpenCon()
-        result.Open(strSQL, ModDatabaseConnection.cn, Adodb.CursorTypeEnum.adOpenStatic)
+        result.Open(strSQL, ModDatabaseConnection.cn, ADODB.CursorTypeEnum.adOpenStatic)
         Try
             While result.EOF = False
                 If result.Fields("CentreType").Value = 3 Then
