@@ -1,7 +1,7 @@
 ' Replacement for the FarPoint Spread ActiveX grid (AxFPSpread.AxvaSpread; ActiveX is not to be had here): a
 ' control that keeps its cells, draws and edits them, and reads its layout, as text, from the string resource
-' "<grid name>.Layout" of its form (layout format: notes/grids.md part C, plus the kind "combo <a>|<b>|...",
-' less the row-header bar: "headers" takes none or cols).
+' "<grid name>.Layout" of its form, one directive a line: grid, size, headers (none or cols), list, hide,
+' colhead, width, cells and text (see LoadLayout and ReadCells).
 Imports System.ComponentModel
 Imports System.Drawing
 Imports System.Drawing.Printing
@@ -149,7 +149,7 @@ Namespace Global.AxFPSpread
             End If
         End Sub
 
-        ' Reads a layout (notes/grids.md part C). A line it cannot read is reported on stderr and skipped.
+        ' Reads a layout, one directive a line. A line it cannot read is reported on stderr and skipped.
         Friend Sub LoadLayout(text As String)
             Dim number = 0
             For Each raw In text.Split(ChrW(10))
