@@ -151,50 +151,45 @@ Public Class frmLearnerInfo2_1
 
         Try
 
-            Dim nLevelCode As Short
-            Dim ngenderCode As Short
-            Dim nRow As Short
-            Dim Answer As Object
+            Dim raceCD As Short
+            Dim genderCD As Short
+            Dim col As Short
+            Dim levelCD As Object
             cn.Execute("Delete from tbl_Learner_Race Where LSEN_YN = No and  NatEMIS =" & gEmisnumber & " and CaptureCD = " & gcaptureCD & " and DataYear =" & gYear)
 
 
             Dim nHeadcount As Object
-            Dim nCol As Short
+            Dim row As Short
             ' Grid rows 6 to 15 form five pairs, each giving the code stored in RaceCD (1 to 5);
             ' the even row is male (GenderCD 1) and the odd row female (GenderCD 2).
-            For nCol = 6 To 15
-                'nCol = Column value for Grade level, Race and Gender
-                'nCol= 6,8,10,12 is Row 1 on spreel (Grade, African, Male)
-                'nCol= 7,9,11,13 is Row 2 in the grid (Grade, African, Female)
-                Select Case nCol
+            For row = 6 To 15
+                Select Case row
                     Case 6, 7
-                        nLevelCode = 1
+                        raceCD = 1
                     Case 8, 9
-                        nLevelCode = 2
+                        raceCD = 2
                     Case 10, 11
-                        nLevelCode = 3
+                        raceCD = 3
                     Case 12, 13
-                        nLevelCode = 4
+                        raceCD = 4
                     Case 14, 15
-                        nLevelCode = 5
+                        raceCD = 5
                 End Select
-                Select Case nCol
+                Select Case row
                     Case 6, 8, 10, 12, 14 'Male
-                        ngenderCode = 1
+                        genderCD = 1
                     Case Else
-                        ngenderCode = 2
+                        genderCD = 2
                 End Select
                 ' Columns 3 to 12 become LevelCD 1 to 10. Example: row 9, column 4 stores RaceCD
                 ' 2, GenderCD 2, LevelCD 2.
-                For nRow = 3 To 12
+                For col = 3 To 12
 
                     nHeadcount = Nothing
-                    Answer = nRow - 2
-                    ' GetText and SetText take the column first, as gridRace.Col = i + 2 in Load
-                    ' shows, so nRow is the grid column here and nCol the grid row.
-                    gridRace.GetText(nRow, nCol, nHeadcount)
+                    levelCD = col - 2
+                    gridRace.GetText(col, row, nHeadcount)
                     If Not IsNothing(nHeadcount) Then
-                        cn.Execute("INSERT INTO tbl_Learner_Race(NatEMIS,CaptureCD,ProvinceCD,RaceCD,GenderCD,LevelCD,LSEN_YN,Quantity,DataYear)VALUES (" & gEmisnumber & "," & gcaptureCD & "," & gProvCD & "," & nLevelCode & "," & ngenderCode & "," & Answer & " ,0," & CInt(nHeadcount) & "," & gYear & ")")
+                        cn.Execute("INSERT INTO tbl_Learner_Race(NatEMIS,CaptureCD,ProvinceCD,RaceCD,GenderCD,LevelCD,LSEN_YN,Quantity,DataYear)VALUES (" & gEmisnumber & "," & gcaptureCD & "," & gProvCD & "," & raceCD & "," & genderCD & "," & levelCD & " ,0," & CInt(nHeadcount) & "," & gYear & ")")
                     End If
                 Next
             Next
@@ -214,9 +209,9 @@ Public Class frmLearnerInfo2_1
     Private Sub GetRace()
 
         'Poulate grid
-        Dim nlevelcode As Short
+        Dim col As Short
 
-        Dim nRow As Short
+        Dim row As Short
 
         Try
 
@@ -228,11 +223,11 @@ Public Class frmLearnerInfo2_1
 
                 ' This reverses the SaveRace mapping: LevelCD 2 gives column 4, and RaceCD 2 with
                 ' GenderCD 2 gives row 2*2 + 2 + 3 = 9.
-                nlevelcode = Val(rs.Fields("LevelCD").Value) + 2
+                col = Val(rs.Fields("LevelCD").Value) + 2
 
-                nRow = (2 * Val(rs.Fields("RaceCD").Value)) + Val(rs.Fields("Gendercd").Value) + 3
+                row = (2 * Val(rs.Fields("RaceCD").Value)) + Val(rs.Fields("Gendercd").Value) + 3
                 If Not IsDBNull(rs.Fields("Quantity").Value) AndAlso (rs.Fields("Quantity").Value.ToString.Trim <> "0") Then
-                    gridRace.SetText(nlevelcode, nRow, rs.Fields("Quantity").Value)
+                    gridRace.SetText(col, row, rs.Fields("Quantity").Value)
                 End If
 
                 rs.MoveNext()

@@ -127,12 +127,12 @@ Public Class frmLearnerInfo6
             rs.Open("SELECT * from tbl_Learner_language Where languageTypecd = 2 and CaptureCD = " & gcaptureCD & " and LSEN_YN = 0 and NatEMIS = " & gEmisnumber & " and DataYear =" & gYear, cn)
 
             Do While Not rs.EOF
-                Dim save_col As Short = Val(rs.Fields("languageCd").Value) + 23
-                Dim save_row As Short
-                save_row = rs.Fields("LevelCD").Value + 1 'field row
+                Dim row As Short = Val(rs.Fields("languageCd").Value) + 23
+                Dim col As Short
+                col = rs.Fields("LevelCD").Value + 1 'field column
                 ' A null or zero quantity is skipped on load, so that cell stays blank.
                 If Not IsDBNull(rs.Fields("Quantity").Value) AndAlso rs.Fields("Quantity").Value.ToString.Trim <> "0" Then
-                    gridHomeLang.SetText(save_row, save_col, rs.Fields("Quantity").Value)
+                    gridHomeLang.SetText(col, row, rs.Fields("Quantity").Value)
                 End If
                 rs.MoveNext()
             Loop
@@ -147,31 +147,31 @@ Public Class frmLearnerInfo6
     End Sub
 
     Private Sub SaveLOLT()
-        Dim save_colQ As Short
-        Dim save_rowQ As Short
-        Dim save_col As Short
-        Dim save_row As Short
+        Dim row As Short
+        Dim col As Short
+        Dim languageCD As Short
+        Dim levelCD As Short
         Dim save_val
         Dim cmd As ADODB.Command
         Try
             'added loop for column write
-            For save_colQ = 24 To 36
-                ' LOLT columns 24 to 36 map to LanguageCD 1 to 13. For example, column 30 is
-                ' language 7.
-                save_col = save_colQ - 23
-                For save_rowQ = 2 To 11
+            For row = 24 To 36
+                ' LOLT rows 24 to 36 map to LanguageCD 1 to 13. For example, row 30 is language
+                ' 7.
+                languageCD = row - 23
+                For col = 2 To 11
                     save_val = Nothing
-                    save_row = save_rowQ - 1
-                    gridHomeLang.GetText(save_rowQ, save_colQ, save_val)
+                    levelCD = col - 1
+                    gridHomeLang.GetText(col, row, save_val)
                     ' Only non-empty LOLT cells are inserted, so blank cells leave no row.
                     If Not save_val Is Nothing Then
                         cmd = New ADODB.Command()
                         cmd.ActiveConnection = cn
                         cmd.CommandText = "INSERT INTO tbl_Learner_language(NatEMIS,CaptureCD,ProvinceCD,LanguageCD,LanguageTypeCD,LevelCD,LSEN_YN,Quantity,DataYear)VALUES (?,?,?,?,2,?,0,?,?)"
-                        cmd.Execute(Nothing, New Object() {gEmisnumber, gcaptureCD, gProvCD, save_col, save_row, save_val, gYear})
+                        cmd.Execute(Nothing, New Object() {gEmisnumber, gcaptureCD, gProvCD, languageCD, levelCD, save_val, gYear})
                     End If
-                Next save_rowQ
-            Next save_colQ
+                Next col
+            Next row
             'TO CREATE THE LOG FILE--------------------------
             SaveLogData(g_user, g_usercode, "tbl_Learner_language", gEmisnumber, Now)
             Exit Sub
@@ -183,68 +183,68 @@ Public Class frmLearnerInfo6
 
     Private Sub SaveHomelanguage()
         Dim save_level
-        Dim save_colQ As Short
-        Dim save_rowQ As Short
-        Dim save_col As Short
+        Dim row As Short
+        Dim col As Short
+        Dim languageCD As Short
         Dim save_val
 
-        Dim save_level1 As String
+        Dim strMessage As String
         Dim cmd As ADODB.Command
         Try
             'added loop for column write
-            For save_colQ = 6 To 18 'loop 12 columns
-                ' Home-language columns 6 to 18 map to LanguageCD 1 to 13, and rows 2 to 11 map to
-                ' LevelCD 1 to 10. For example, column 8, row 3 is language 3, level 2.
-                save_col = save_colQ - 5 'Start at first save column and Increment
-                save_rowQ = 2 'reset Start at row for each column
-                Do Until save_rowQ > 11
+            For row = 6 To 18 'loop the language rows
+                ' Home-language rows 6 to 18 map to LanguageCD 1 to 13, and columns 2 to 11 map to
+                ' LevelCD 1 to 10. For example, row 8, column 3 is language 3, level 2.
+                languageCD = row - 5 'Start at first language and Increment
+                col = 2 'reset Start at column for each row
+                Do Until col > 11
                     save_val = Nothing
                     save_level = Nothing
-                    Select Case save_rowQ
+                    Select Case col
                         Case 2 To 4
-                            ' These labels exist only for the error message. Row 5 gives
-                            ' "GETC-ABET-Level 4(NQF L1)", rows 6 to 8 give NSC Grade 10 to 12 at
-                            ' NQF L2 to L4, and row 9 gives NQF L4.
-                            save_level = "LANMERO Sub-Level " & (save_rowQ - 1)
+                            ' These labels exist only for the error message. Column 5 gives
+                            ' "GETC-ABET-Level 4(NQF L1)", columns 6 to 8 give NSC Grade 10 to 12
+                            ' at NQF L2 to L4, and column 9 gives NQF L4.
+                            save_level = "LANMERO Sub-Level " & (col - 1)
                         Case 5
-                            save_level = "GETC-ABET-Level " & (save_rowQ - 1) & "(NQF L" & (save_rowQ - 4) & ")"
+                            save_level = "GETC-ABET-Level " & (col - 1) & "(NQF L" & (col - 4) & ")"
                         Case 6 To 8
-                            save_level = "NSC Grade " & (save_rowQ + 4) & "(NQF L" & (save_rowQ - 4) & ")"
+                            save_level = "NSC Grade " & (col + 4) & "(NQF L" & (col - 4) & ")"
                         Case 9
-                            save_level = "Senior Certificate (NQF L" & (save_rowQ - 5) & ")"
+                            save_level = "Senior Certificate (NQF L" & (col - 5) & ")"
                         Case 10
                             save_level = "Occupational Qualifications"
                         Case 11
                             save_level = "Skills/Other Programmes"
                     End Select
-                    ' Column 19 is the row total. Every level row must match vtotal for that level
-                    ' before it is saved, and the first row that doesn't ends the save with a
-                    ' message.
-                    gridHomeLang.GetText(save_rowQ, 19, save_val) 'get total column
+                    ' Row 19 is the column total. Every level column must match vtotal for that
+                    ' level before it is saved, and the first column that doesn't ends the save
+                    ' with a message.
+                    gridHomeLang.GetText(col, 19, save_val) 'get total row
                     If save_val Is Nothing Then save_val = 0 'turn null into zero
                     'moved total enforce from Studentinfo
-                    If save_val <> vtotal(save_rowQ - 1) Then
-                        save_level1 = "Your total in Column " & save_level & " does not balance with the headcount total for this level entered in Question 2.3" & vbCrLf & "You cannot save your data unless your totals balance."
+                    If save_val <> vtotal(col - 1) Then
+                        strMessage = "Your total in Column " & save_level & " does not balance with the headcount total for this level entered in Question 2.3" & vbCrLf & "You cannot save your data unless your totals balance."
                         cn.RollbackTrans()
-                        UserMessage(save_level1)
+                        UserMessage(strMessage)
                         Exit Sub
                     End If
                     If Not save_val Is Nothing Then
                         save_val = Nothing
-                        gridHomeLang.GetText(save_rowQ, save_colQ, save_val) 'Get quantity
-                        ' Unlike LOLT, every home-language cell in a balanced row is inserted, and
-                        ' blank cells are stored as 0.
+                        gridHomeLang.GetText(col, row, save_val) 'Get quantity
+                        ' Unlike LOLT, every home-language cell in a balanced column is inserted,
+                        ' and blank cells are stored as 0.
                         If save_val Is Nothing Then save_val = 0 'zero
                         save_level = Nothing
-                        save_level = save_rowQ - 1
+                        save_level = col - 1
                         cmd = New ADODB.Command()
                         cmd.ActiveConnection = cn
                         cmd.CommandText = "INSERT INTO tbl_Learner_language(NatEMIS,CaptureCD,ProvinceCD,LanguageCD,LanguageTypeCD,LevelCD,LSEN_YN,Quantity,DataYear)VALUES (?,?,?,?,1,?,0,?,?)"
-                        cmd.Execute(Nothing, New Object() {gEmisnumber, gcaptureCD, gProvCD, save_col, save_level, save_val, gYear})
+                        cmd.Execute(Nothing, New Object() {gEmisnumber, gcaptureCD, gProvCD, languageCD, save_level, save_val, gYear})
                     End If
-                    save_rowQ = save_rowQ + 1
+                    col = col + 1
                 Loop
-            Next save_colQ
+            Next row
             cn.CommitTrans()
             ' This is reached only when every row balances, so the save button stays yellow after
             ' a rejected save.
@@ -266,9 +266,9 @@ Public Class frmLearnerInfo6
             rs.Open("SELECT * from tbl_Learner_language Where languagetypecd = 1  and CaptureCD = " & gcaptureCD & " and LSEN_YN = 0 and NatEMIS = " & gEmisnumber & " and DataYear =" & gYear, cn)
 
             Do While Not rs.EOF
-                Dim save_col As Short = Val(rs.Fields("languageCd").Value) + 5 'field column
-                Dim save_row As Short
-                save_row = rs.Fields("LevelCD").Value + 1 'field row
+                Dim row As Short = Val(rs.Fields("languageCd").Value) + 5 'field row
+                Dim col As Short
+                col = rs.Fields("LevelCD").Value + 1 'field column
                 Dim save_val = Nothing
 
                 ' filter out null lines from previous versions of app
@@ -277,7 +277,7 @@ Public Class frmLearnerInfo6
                     ' blank.
                     If Val(rs.Fields("Quantity").Value) <> 0 Then
                         save_val = rs.Fields("Quantity").Value
-                        gridHomeLang.SetText(save_row, save_col, save_val)
+                        gridHomeLang.SetText(col, row, save_val)
                     End If
                 End If
                 rs.MoveNext()
