@@ -204,21 +204,21 @@ Public Class frmEducatorData
             Dim gender = Nothing
             Dim dateofbirth = Nothing
             Dim race = Nothing
-            Dim cat = Nothing
-            Dim ctz = Nothing
+            Dim citizenship = Nothing
+            Dim country = Nothing
             gridgeneral.GetText(2, 9, gender)
             gridgeneral.GetText(2, 13, dateofbirth)
             gridgeneral.GetText(9, 13, race)
-            gridgeneral.GetText(9, 9, cat)
-            gridgeneral.GetText(5, 10, ctz)
+            gridgeneral.GetText(9, 9, citizenship)
+            gridgeneral.GetText(5, 10, country)
 
-            If cat Is Nothing Then
+            If citizenship Is Nothing Then
                 MsgBox("You must answer the question on citizenship.")
                 gridgeneral.SetActiveCell(9, 9)
                 Exit Sub
             End If
             ' Code 2 (not a citizen here) also needs the country in cell (5,10).
-            If cat = 2 And ctz = "" Then
+            If citizenship = 2 And country = "" Then
                 MsgBox("You must answer the question on country of citizenship.")
                 gridgeneral.SetActiveCell(5, 10)
                 Exit Sub
@@ -264,41 +264,41 @@ Public Class frmEducatorData
 
             'headoffice 
 
-            Dim head = Nothing
+            Dim category = Nothing
             ' Category codes must match the legend set in Load: CET rejects 1 and CLC rejects 2.
-            gridgeneral.GetText(9, 4, head)
+            gridgeneral.GetText(9, 4, category)
             If IsCET() = True Then
-                If Val(head) = 1 Then
+                If Val(category) = 1 Then
                     MsgBox("CET staff can only be Management or Support staff, please correct the category in 3.2. ")
                     Exit Sub
                 End If
             Else
-                If Val(head) = 2 Then
+                If Val(category) = 2 Then
                     MsgBox("CLC staff can not be Management staff, please correct the category in 3.2. ")
                     Exit Sub
                 End If
             End If
 
-            Dim hoffice = Nothing
+            Dim headOffice = Nothing
 
-            gridgeneral.GetText(9, 3, hoffice)
-            If Val(hoffice) = 1 And Val(head) = 1 Then
+            gridgeneral.GetText(9, 3, headOffice)
+            If Val(headOffice) = 1 And Val(category) = 1 Then
                 MsgBox("Lecture staff cannot be members of staff at Head Office, please correct 3.1. ")
                 Exit Sub
             End If
 
             'category
-            head = Nothing
+            category = Nothing
             ' For CET, codes 3 to 7 are rejected. For CLC, codes below 3 are rejected, and because
             ' Val of empty text is 0 an empty cell fails here too.
-            gridgeneral.GetText(9, 19, head)
+            gridgeneral.GetText(9, 19, category)
             If IsCET() = True Then
-                If Val(head) > 2 And Val(head) < 8 Then
+                If Val(category) > 2 And Val(category) < 8 Then
                     MsgBox("Head Office staff can only be Principal, Deputy Principal or support staff please correct the category in 3.20. ")
                     Exit Sub
                 End If
             Else
-                If Val(head) < 3 Then
+                If Val(category) < 3 Then
                     MsgBox("CLC staff can not be Principal or Deputy Principal, please correct the category in 3.20. ")
                     Exit Sub
                 End If

@@ -157,7 +157,7 @@ Public Class frmEducatorQualification
     Private Sub SaveEducatorQualifications()
 
         Dim i As Int16
-        Dim teachercd As Int16
+        Dim qualificationCode As Int16
         Dim qualificationCD As Object
 
 
@@ -182,10 +182,10 @@ Public Class frmEducatorQualification
                         gridQual.GetText(1, i, qualificationCD)
 
                         If qualificationCD <> "" Then
-                            teachercd = Val(qualificationCD)
+                            qualificationCode = Val(qualificationCD)
                         End If
 
-                        cn.Execute("insert into tbl_Educator_qualificationtypes(NatEMIS,datayear,IDNumber,qualificationCD)VALUES(" & gEmisnumber & "," & gYear & ",'" & Replace(Vedid, "'", "''") & "'," & teachercd & ")")
+                        cn.Execute("insert into tbl_Educator_qualificationtypes(NatEMIS,datayear,IDNumber,qualificationCD)VALUES(" & gEmisnumber & "," & gYear & ",'" & Replace(Vedid, "'", "''") & "'," & qualificationCode & ")")
 
 
                     End If
