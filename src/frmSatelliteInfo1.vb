@@ -600,45 +600,45 @@ Public Class frmSatelliteInfo1
         'purpose is to get the accommodation type
 
 
-        Dim temp As Boolean = False
-        Dim txt As Object
-        txt = Nothing
-        gridCentre.GetText(3, 7, txt)
-        If txt = "X" Or txt = "x" Then
+        Dim isAccommodationSet As Boolean = False
+        Dim cellValue As Object
+        cellValue = Nothing
+        gridCentre.GetText(3, 7, cellValue)
+        If cellValue = "X" Or cellValue = "x" Then
             GetAccommodation = 1
-            temp = True
+            isAccommodationSet = True
         End If
-        txt = Nothing
-        gridCentre.GetText(6, 7, txt)
-        If txt = "X" Or txt = "x" Then
+        cellValue = Nothing
+        gridCentre.GetText(6, 7, cellValue)
+        If cellValue = "X" Or cellValue = "x" Then
             GetAccommodation = 2
-            temp = True
+            isAccommodationSet = True
         End If
-        txt = Nothing
-        gridCentre.GetText(9, 7, txt)
-        If txt = "X" Or txt = "x" Then
+        cellValue = Nothing
+        gridCentre.GetText(9, 7, cellValue)
+        If cellValue = "X" Or cellValue = "x" Then
             GetAccommodation = 5
-            temp = True
+            isAccommodationSet = True
         End If
-        txt = Nothing
-        gridCentre.GetText(3, 8, txt)
-        If txt = "X" Or txt = "x" Then
+        cellValue = Nothing
+        gridCentre.GetText(3, 8, cellValue)
+        If cellValue = "X" Or cellValue = "x" Then
             GetAccommodation = 3
-            temp = True
+            isAccommodationSet = True
         End If
-        txt = Nothing
-        gridCentre.GetText(6, 8, txt)
-        If txt = "X" Or txt = "x" Then
+        cellValue = Nothing
+        gridCentre.GetText(6, 8, cellValue)
+        If cellValue = "X" Or cellValue = "x" Then
             GetAccommodation = 4
-            temp = True
+            isAccommodationSet = True
         End If
-        txt = Nothing
-        gridCentre.GetText(9, 8, txt)
-        If txt = "X" Or txt = "x" Then
+        cellValue = Nothing
+        gridCentre.GetText(9, 8, cellValue)
+        If cellValue = "X" Or cellValue = "x" Then
             GetAccommodation = 6
-            temp = True
+            isAccommodationSet = True
         End If
-        If temp = False Then
+        If isAccommodationSet = False Then
             Dim msg As String = "You have not answered Question 1.3 and this will be logged as an error unless completed."
             UserMessage(msg)
         End If
