@@ -140,6 +140,7 @@ Public Class frmSelectSatellite
 
                 If UserQuestion(s) = False Then Exit Sub
 
+                OpenCon()
                 ' Val turns the cell text into a number, so "12" gives 12.
                 cn.Execute("delete from tbl_Satellite_information where SatelliteNumber = " & Val(vSatelliteNumber))
                 CloseCon()

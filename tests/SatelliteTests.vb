@@ -98,6 +98,17 @@ Public Class SatelliteTests
     End Sub
 
     <Fact>
+    Public Sub SatelliteRemovedFromAListOpenedFromTheMainMenuLeavesTheOthers()
+        Dim menu = MainMenu(1)
+        Query("insert into tbl_Satellite_Information (MainCentreNumber, ProvinceCD, Satellite_Name) values (?, 7, 'East Site'), (?, 7, 'North Site'), (?, 7, 'West Site')", Emis, Emis, Emis)
+        menu.cmdMenu5.PerformClick()
+        Dim list = Forms.frmSelectSatellite
+        ClickCell(list.gridSatellite, 2, 2)
+        Assert.Equal({"This action will remove North Site from this centre. Are you sure you want to continue?"}, Shown(Sub() list.cmdDelete.PerformClick(), DialogResult.Yes))
+        Assert.Equal({"2", "East Site,West Site"}, {list.txtNumber.Text, Query("select group_concat(Satellite_Name) from tbl_Satellite_Information")})
+    End Sub
+
+    <Fact>
     Public Sub PageTwoAsksForEachAnswerInTurnAndChecksTheCoordinates()
         Dim page = NewSatellite()
         Fill(page.gridCentre, 11, 10, 1, 5, 24, "Mamelodi", 8, 24, "0122")
